@@ -1,0 +1,22 @@
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+using System.CodeDom.Compiler;
+using System.ComponentModel.Design;
+using System.Diagnostics;
+
+
+namespace VSTManager.My
+{
+    [HideModuleName, DebuggerNonUserCode, StandardModule]
+    internal sealed class MySettingsProperty
+    {
+        [HelpKeyword("My.Settings")]
+        internal static MySettings Settings
+        {
+            get
+            {
+                return MySettings.Default;
+            }
+        }
+    }
+}

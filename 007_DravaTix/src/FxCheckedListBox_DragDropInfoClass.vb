@@ -1,0 +1,5 @@
+Partial Public Class frmMain
+
+    Private Class FxCheckedListBox_DragDropInfoClass
+    End Class
+End Class

@@ -1,0 +1,4 @@
+Imports DravaTix
+Namespace Global.KC_Classes
+
+End Namespace

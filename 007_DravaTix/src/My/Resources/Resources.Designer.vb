@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace My.Resources
+    
+End Namespace

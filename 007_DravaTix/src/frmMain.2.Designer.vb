@@ -1,0 +1,59 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents FxViewMenuToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem9 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuWebsite As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuProjectTools As ToolStripMenuItem
+    Friend WithEvents mnuCleanUp As ToolStripMenuItem
+    Friend WithEvents btnVolume As ToolStripButton
+    Friend WithEvents ToolStripSeparator9 As ToolStripSeparator
+    Friend WithEvents PictureBox1 As PictureBox
+    Friend WithEvents PictureBox2 As PictureBox
+    Friend WithEvents lblNoiseGate As Label
+    Friend WithEvents GroupBox1 As GroupBox
+    Friend WithEvents ToolTip2 As ToolTip
+    Friend WithEvents TabControl2 As TabControl
+    Friend WithEvents TabPage1 As TabPage
+    Friend WithEvents TabPage2 As TabPage
+    Friend WithEvents lblEQ As Label
+    Friend WithEvents EQButton5 As RadioButton
+    Friend WithEvents EQButton4 As RadioButton
+    Friend WithEvents EQButton3 As RadioButton
+    Friend WithEvents EQButton2 As RadioButton
+    Friend WithEvents EQButton1 As RadioButton
+    Friend WithEvents EQButton7 As RadioButton
+    Friend WithEvents PanelEamEffects As Panel
+    Friend WithEvents GfEffectPanel1 As GFEffectPanel
+    Friend WithEvents GfEffectPanel2 As GFEffectPanel
+    Friend WithEvents GfEffectPanel3 As GFEffectPanel
+    Friend WithEvents GfEffectPanel4 As GFEffectPanel
+    Friend WithEvents GfEffectPanel6 As GFEffectPanel
+    Friend WithEvents GfEffectPanel5 As GFEffectPanel
+    Friend WithEvents btnRecReady As btnScaledImage
+    Friend WithEvents TimerRecReadyActive As Timer
+    Friend WithEvents EQButton6 As RadioButton
+    Friend WithEvents PanelEQButtons As Panel
+    Friend WithEvents NoiseGateButton1 As RadioButton
+    Friend WithEvents NoiseGateButton5 As RadioButton
+    Friend WithEvents NoiseGateButton4 As RadioButton
+    Friend WithEvents NoiseGateButton3 As RadioButton
+    Friend WithEvents NoiseGateButton2 As RadioButton
+    Friend WithEvents mnuAudioInput As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnSplit As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnDelete As ToolStripButton
+    Friend WithEvents btnClipGain As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents mnuHelp As ToolStripMenuItem
+    Friend WithEvents mnuBuy As ToolStripMenuItem
+    Friend WithEvents mnuShortCuts As ToolStripMenuItem
+    Friend WithEvents mnuVideo As ToolStripMenuItem
+    Friend WithEvents mnuAddVideo As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuRemoveVideo As ToolStripMenuItem
+    Friend WithEvents mnuVideoVIew As ToolStripMenuItem
+    Friend WithEvents mnuVideoView_Snapshotbar As System.Windows.Forms.ToolStripMenuItem
+End Class

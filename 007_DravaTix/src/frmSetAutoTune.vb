@@ -1,0 +1,3 @@
+Partial Class frmSetAutoTune
+
+End Class

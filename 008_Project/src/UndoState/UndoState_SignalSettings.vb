@@ -1,0 +1,6 @@
+Imports AudioEngine
+Imports BriteRel
+
+Namespace UndoState
+
+End Namespace
