@@ -9,7 +9,20 @@ Public Class AudioChannel
     Inherits ChannelParentClass
     Implements iAudioChannel
     Implements iChannelCommonProperties
-    Public Sub SetHeight(NewHeight As Integer)
+    Private Event GetControllerOBJ As BriteRel.iAudioChannel.GetControllerOBJEventHandler Implements BriteRel.iAudioChannel.GetControllerOBJ
+    Public Event UpdateAllAux As BriteRel.iAudioChannel.UpdateAllAuxEventHandler Implements BriteRel.iAudioChannel.UpdateAllAux
+    Public Event UpdateAllInserts As BriteRel.iAudioChannel.UpdateAllInsertsEventHandler Implements BriteRel.iAudioChannel.UpdateAllInserts
+    Public Event UpdateAux As BriteRel.iAudioChannel.UpdateAuxEventHandler Implements BriteRel.iAudioChannel.UpdateAux
+    Public Event UpdateInsert As BriteRel.iAudioChannel.UpdateInsertEventHandler Implements BriteRel.iAudioChannel.UpdateInsert
+    Public Event UpdateProperties As BriteRel.iAudioChannel.UpdatePropertiesEventHandler Implements BriteRel.iAudioChannel.UpdateProperties
+    Public Event UpdateALL As BriteRel.iAudioChannel.UpdateALLEventHandler Implements BriteRel.iAudioChannel.UpdateALL
+    Public Event UpdateTitleBar As BriteRel.iAudioChannel.UpdateTitleBarEventHandler Implements BriteRel.iAudioChannel.UpdateTitleBar
+    Public Event StartPlayback As BriteRel.iAudioChannel.StartPlaybackEventHandler Implements BriteRel.iAudioChannel.StartPlayback
+    Public Event StopPlayback As BriteRel.iAudioChannel.StopPlaybackEventHandler Implements BriteRel.iAudioChannel.StopPlayback
+    Public Event UpdateAutomatedProperties As BriteRel.iAudioChannel.UpdateAutomatedPropertiesEventHandler Implements BriteRel.iAudioChannel.UpdateAutomatedProperties
+    Public Event Resize As BriteRel.iAudioChannel.ResizeEventHandler Implements BriteRel.iAudioChannel.Resize
+
+    Public Sub SetHeight(NewHeight As Integer) Implements iChannelCommonProperties.SetHeight
         wHeightPixels = NewHeight
     End Sub
 
@@ -39,24 +52,59 @@ Public Class AudioChannel
     Public Automation As List(Of AudioEngine.AutomationClass) = New List(Of AudioEngine.AutomationClass)
     Public Sends As List(Of SendClass) = New List(Of SendClass)
 
+    Public Project As ProjectClass
+    ''' <summary>
+    ''' Taken from Project.IDCounter in New; loading a project writes the saved ID back.
+    ''' </summary>
+    Public ID As Long
+    Public IsMusicChannel As Boolean
+    Public IsVideoAudio As Boolean
+    ''' <summary>
+    ''' RecorderID of the FileWriter that records this channel's input.
+    ''' </summary>
+    Public FileWriterID As Long
+    Public FxTemplate As String
+    ''' <summary>
+    ''' Outside every valid volume and pan range, so the setters can tell a reset request from a value.
+    ''' </summary>
+    Private Const Property_SetDefault As Double = -1.0E+30
+    Private wAudioEngineChannel As AudioEngine.AudioChannel
+    ''' <summary>
+    ''' Setting it makes Automation the engine channel's own list, so what Automation_Add and
+    ''' Automation_Remove do on the engine channel shows in Automation.
+    ''' </summary>
+    Public Property AudioEngineChannel As AudioEngine.AudioChannel
+        Get
+            Return wAudioEngineChannel
+        End Get
+        Set(value As AudioEngine.AudioChannel)
+            wAudioEngineChannel = value
+            Automation = value.AutomationObjs
+        End Set
+    End Property
+
 #Region "Enumerations"
     Public Enum AudioChannelType
-        Standard
+        Input
         Main
         SubGroup
+        Aux
     End Enum
 #End Region
 #Region "Public Properties"
     Private wType As AudioChannelType
+
     Public Property Type() As AudioChannelType
         Get
             Return wType
         End Get
         Set(ByVal value As AudioChannelType)
             wType = value
-            ' Non-standard channels hide the record button. Switching back to Standard does not
-            ' show it again.
-            If value <> AudioChannelType.Standard Then ShowRecordButton = False
+            ' Leaving the Input type hides the record button. Going back to Input does not show it
+            ' again.
+            If value <> AudioChannelType.Input Then
+                ShowRecordButton = False
+            End If
         End Set
     End Property
 
@@ -68,46 +116,37 @@ Public Class AudioChannel
         End Set
     End Property
 
-    Public ReadOnly Property InsertData(Index As Integer) As iAudioChannelDefinitions.InsertDataClass Implements iAudioChannel.GetInsert_Data_by_Index
+    ''' <summary>
+    ''' The aux ID is used as a channel ID to get the send's name. An index outside Sends throws.
+    ''' </summary>
+    Public ReadOnly Property AuxData(ByVal Index As Integer) As BriteRel.iAudioChannelDefinitions.AuxDataClass Implements BriteRel.iAudioChannel.AuxData
         Get
-            Dim Data As New iAudioChannelDefinitions.InsertDataClass
-            With AudioEngineChannel.FXList
-                ' Indices past the end throw; the data is read from the engine's insert list.
-                If Index > .Count - 1 Then Throw New Exception("Audiochannel::InsertData - Invalid Insert index")
-                Data.ID = CType(.Item(Index), DataFlow_ParentClass).ObjectID
-                Data.InsertNumber = Index
-                Data.Bypass = .Item(Index).Bypass
-                Data.Name = .Item(Index).DisplayName
+            Dim Cls As New BriteRel.iAudioChannelDefinitions.AuxDataClass
+            With Sends(Index)
+                Cls.AuxNumber = .AuxChannelNumber
+                Cls.ID = .AuxID
+                Cls.isPreFader = .IsPreFader
+                Cls.Level = .Level
+                Cls.Pan = .Pan
+                Cls.Muted = .Muted
+                Cls.Name = Project.AudioChannel(Cls.ID).ChannelName
             End With
-            Return Data
+            Return Cls
         End Get
     End Property
 
-    Public ReadOnly Property AuxData(Index As Integer) As iAudioChannelDefinitions.AuxDataClass Implements iAudioChannel.GetAux_Data_by_Index
+    ''' <summary>
+    ''' Returns Nothing when no send has this aux ID. Otherwise it uses the index overload.
+    ''' </summary>
+    Public ReadOnly Property AuxData(ByVal ID As Object) As BriteRel.iAudioChannelDefinitions.AuxDataClass Implements BriteRel.iAudioChannel.AuxData
         Get
-            Dim Data As New iAudioChannelDefinitions.AuxDataClass
-            Dim Chn As AudioChannel
-            Data.AuxNumber = Sends(Index).AuxChannelNumber
-            Data.ID = Sends(Index).AuxID
-            Data.isPreFader = Sends(Index).IsPreFader
-            Data.Level = Sends(Index).Level
-            Data.Pan = Sends(Index).Pan
-            Data.Muted = Sends(Index).Muted
-            ' The send's name is taken from the auxiliary channel it points to.
-            Chn = Project.AudioChannel(CLng(Data.ID))
-            Data.Name = Chn.ChannelName
-            Return Data
-        End Get
-    End Property
-
-    Public ReadOnly Property AuxData(ID As Object) As iAudioChannelDefinitions.AuxDataClass Implements iAudioChannel.GetAux_Data_by_ID
-        Get
-            Dim AuxID As Long = CLng(ID)
-            For i As Integer = 0 To Sends.Count - 1
-                Dim s As SendClass = Sends(i)
-                If s.AuxID = AuxID Then Return AuxData(i)
+            Dim LID As Int64
+            Dim ASend As SendClass
+            LID = ID
+            For N As Integer = 0 To Sends.Count - 1
+                ASend = Sends.Item(N)
+                If ASend.AuxID = LID Then Return AuxData(N)
             Next
-            ' Nothing when this channel has no send to that auxiliary.
             Return Nothing
         End Get
     End Property
@@ -141,80 +180,84 @@ Public Class AudioChannel
     End Property
 
     Private wEnabled As Boolean = True
-    Public Property Enabled As Boolean Implements iAudioChannel.Enabled, iChannelCommonProperties.Enabled
+    Public Property Enabled() As Boolean Implements BriteRel.iAudioChannel.Enabled
         Get
             Return wEnabled
         End Get
         Set(ByVal value As Boolean)
+
         End Set
     End Property
 
     Private wOutputID As Long = -1
-    Public Property OutputDeviceID As Long Implements iAudioChannel.OutputDeviceID, iChannelCommonProperties.OutputDeviceID
+    Public Property OutputDeviceID() As Int64
         Get
             Return wOutputID
         End Get
-        Set(ByVal value As Long)
-            ' Routing is only rebuilt while the engine is stalled. If the stall fails, an
-            ' exception is thrown and wOutputID keeps its old value.
+        Set(ByVal value As Int64)
+            ' The engine is stalled for the whole rerouting. If the stall fails, an exception is
+            ' thrown before wOutputID changes.
             Dim Result As ProjectClass.StallEngineResult
-            Dim ret As Boolean = Project.StallEngine(Result)
-            If ret Then
-                Dim OldOutput As Long
-                OldOutput = wOutputID
+            If Project.StallEngine(Result) Then
+                Dim OldValue As Int64
+                OldValue = wOutputID
                 wOutputID = value
-                ' When this bit is clear the low bits name a hardware output. If that output is
-                ' not valid, the ID falls back to output 1 and keeps only the 17592186044416 bit.
-                ' Example: with that bit set, the stored value becomes 17592186044417. When the
-                ' bit is set, FullOutputName reads the low bits as a channel ID.
+                ' Only outputs without the channel-output flag are hardware outputs. If that
+                ' device is no longer valid, the ID is replaced by the type flag alone plus 1.
                 If (wOutputID And 281474976710656L) = 0 Then
-                    Dim HwID As Long
-                    HwID = (wOutputID And 17592186044415L)
-                    If Not Project_Audio.HardwareOutputIsValid(HwID) Then
-                        Dim at As Long = (wOutputID And 17592186044416L)
-                        wOutputID = 1 + at
+                    Dim DevID As Int64
+                    DevID = wOutputID And 17592186044415L
+                    If Project_Audio.HardwareOutputIsValid(DevID) = False Then
+                        Dim devType As Int64
+                        devType = (wOutputID And 17592186044416L)
+                        wOutputID = devType + 1
                     End If
                 End If
-                If Me.Type <> AudioChannelType.Main Then
+                ' A Main fader is handled differently: channels are routed to it, and channels
+                ' that used the old output are rerouted.
+                If Type <> AudioChannelType.Main Then
+                    'Add input to selected device
                     Project.Audio.RouteChannelToOutput(Me)
                 Else
                     Project.Audio.RouteChannelsToMainFader(Me)
-                    Project.Audio.ReRouteChannels(OldOutput)
+                    Project.Audio.ReRouteChannels(OldValue)
                 End If
                 Project.Audio.RouteOutputsToDevice()
                 Project.ResumeEngine(Result)
             Else
-                Throw New Exception("Set OutputDeviceID - Error suspending engine")
+                Throw New System.Exception("Set OutputDeviceID - Error suspending engine")
             End If
         End Set
     End Property
 
     Private wInputID As Long = -1
     Private wInputVSTChannel As Integer = 0
-    Public Property InputDeviceID As Long Implements iAudioChannel.InputDeviceID, iChannelCommonProperties.InputDeviceID
+    Public Property InputDeviceID() As Int64
         Get
             Return wInputID
         End Get
-        Set(ByVal value As Long)
-            Dim Result As ProjectClass.StallEngineResult
-            ' -1 only clears the stored input. There is no stall, no re-setup of the channel input
-            ' and no idle check.
+        Set(ByVal value As Int64)
+            ' -1 is stored without touching the engine, per the comment below.
             If value = -1 Then
+                'audio engine already closed
                 wInputID = value
-                Exit Property
-            End If
-            ' The engine is stalled unless both the old and the new input carry the
-            ' 4503599627370496 bit. FullInputName reads inputs with that bit as VST instrument
-            ' IDs.
-            If ((wInputID And 4503599627370496L) = 0 OrElse ((value And 4503599627370496L) = 0)) Then Project.StallEngine(Result)
-            wInputID = value
-            ' The input is cleared and set up again from the new wInputID, so the assignment above
-            ' must come first.
-            Project.Audio.ClearChannelInput(ID)
-            Project.Audio.SetupChannelInput(ID)
-            Project.ResumeEngine(Result)
-            If (wInputID And 4503599627370496L) <> 0 Then
-                Me.Project.StartStopIdleIfNecessary()
+            Else
+                Dim Result As ProjectClass.StallEngineResult
+                ' The engine is stalled only when the old or the new input lacks the VST
+                ' instrument flag. A switch between two VST instrument inputs runs without a
+                ' stall.
+                If ((wInputID And 4503599627370496L) = 0) OrElse ((value And 4503599627370496L) = 0) Then
+                    Project.StallEngine(Result)
+                End If
+
+                wInputID = value
+                Project.Audio.ClearChannelInput(ID)
+                Project.Audio.SetupChannelInput(ID)
+                Project.ResumeEngine(Result)
+                ' A VST instrument input may need the idle processing started.
+                If (wInputID And 4503599627370496L) <> 0 Then
+                    Project.StartStopIdleIfNecessary()
+                End If
             End If
         End Set
     End Property
@@ -256,7 +299,7 @@ Public Class AudioChannel
     End Property
 
     Private wPhaseInvert As Boolean
-    Public Property PhaseInvert As Boolean Implements iAudioChannel.SignalPhaseInvert
+    Public Property PhaseInvert() As Boolean Implements BriteRel.iAudioChannel.PhaseInvert
         Get
             Return wPhaseInvert
         End Get
@@ -268,7 +311,7 @@ Public Class AudioChannel
     End Property
 
     Private wEventsColorRGB As Integer = 1
-    Public Property EventsColorRGB As Integer Implements iAudioChannel.EventsColorRGB
+    Public Property EventsColorRGB As Integer Implements iAudioChannel.EventsColorRGB, iChannelCommonProperties.EventsColorRGB
         Get
             Return wEventsColorRGB
         End Get
@@ -296,61 +339,64 @@ Public Class AudioChannel
     End Property
 
     Private wRecord As Boolean
-    Public Property Record As Boolean Implements iAudioChannel.Record
+    Public Property Record() As Boolean Implements BriteRel.iAudioChannel.Record
         Get
             Return wRecord
         End Get
         Set(ByVal value As Boolean)
-            Dim defInput As Long
-            Dim i As Long
-            ' Only Standard channels can be armed.
-            If value And Type <> AudioChannelType.Standard Then value = False
-            ' While playing or recording the whole assignment is ignored, including disarming.
-            If Not Me.Project.IsPlayingOrRecording Then
-                If Not Me.Project.Settings.MultipleInputs Then
-                    ' With a single input, the channel is forced onto the default input. This runs
-                    ' when disarming too, and when no default exists the input becomes -1.
-                    defInput = Project.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput)
-                    If value Then
-                        If defInput = -1 Then
-                            ' The user is asked once for a default input. If there is still none,
-                            ' arming is abandoned and nothing changes.
-                            Project.RaiseEvent_AskForDefaultInput(ID)
-                            defInput = Project.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput)
-                            If defInput = -1 Then
-                                MsgBox("Please select an input using the Options->Input menu", MsgBoxStyle.Exclamation)
-                                Exit Property
-                            End If
+            ' Only Input channels can be armed; arming any other type is turned into a disarm.
+            If value = True And Type <> AudioChannelType.Input Then
+                value = False
+            End If
+            ' While playing or recording, the whole setter is ignored, and the armed state does
+            ' not change.
+            If Project.IsPlayingOrRecording = False Then
+                ' In single-input mode, the channel's input is synced to the global default input
+                ' on disarm as well as on arm.
+                If Project.Settings.MultipleInputs = False Then
+                    'single input active
+                    Dim TestInput As Int64 = Project.Audio.GetInputDeviceID_By_Name(GlobalSettings.Engine.DefaultInput)
+                    ' If arming finds no default input, the user is asked to choose one and the
+                    ' lookup is repeated. If there is still none, the channel stays unarmed.
+                    If value AndAlso TestInput = -1 Then
+                        'check if there is an input selected
+                        Project.RaiseEvent_AskForDefaultInput(Me.ID)
+                        TestInput = Project.Audio.GetInputDeviceID_By_Name(GlobalSettings.Engine.DefaultInput)
+                        If TestInput = -1 Then
+                            MsgBox("Please select an input using the Options->Input menu", MsgBoxStyle.Exclamation)
+                            Exit Property
                         End If
                     End If
-                    If InputDeviceID <> defInput Then InputDeviceID = defInput
+                    If Me.InputDeviceID <> TestInput Then
+                        Me.InputDeviceID = TestInput
+                    End If
                 Else
-                    If InputDeviceID = -1 Then
-                        i = Project.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput)
-                        If i <> -1 Then
-                            InputDeviceID = i
-                        Else
-                            If Not AudioEngine.AE.ASIOInputs.Count = 0 Then
-                                InputDeviceID = AudioEngine.AE.ASIOInputs.First.ID
-                            End If
+                    ' In multiple-input mode, an input is assigned only if the channel has none.
+                    ' The default input is tried first, then the first ASIO input.
+                    If Me.InputDeviceID = -1 Then
+                        Dim ID As Int64 = Project.Audio.GetInputDeviceID_By_Name(GlobalSettings.Engine.DefaultInput)
+                        If ID <> -1 Then
+                            Me.InputDeviceID = ID
+                        ElseIf AE.ASIOInputs.Count > 0 Then
+                            Me.InputDeviceID = AE.ASIOInputs.First.ID
                         End If
                     End If
                 End If
-                ' With a single input, every other channel is disarmed through this same setter.
-                ' Each of them therefore also passes through the default-input step above.
-                If Not Project.Settings.MultipleInputs Then
-                    Dim c As AudioChannel
-                    For Each c In Project.AudioChannels
-                        If Not (c Is Me) Then
-                            If c.Record Then c.Record = False
+                ' Single-input mode allows one armed channel. Each other channel is disarmed
+                ' through its own setter, which also syncs its input.
+                If Project.Settings.MultipleInputs = False Then
+                    For Each channel In Project.AudioChannels
+                        If channel IsNot Me Then
+                            If channel.Record Then
+                                channel.Record = False
+                            End If
                         End If
                     Next
                 End If
                 wRecord = value
                 RaiseEvent UpdateProperties(Me)
                 Project.StartStopIdleIfNecessary()
-
-                ' Arming or disarming always turns off the VU meter's always-output mode.
+                ' Arming or disarming always switches the VU meter back out of always-output mode.
                 VU_Meter_AlwaysOutputMode = False
             End If
         End Set
@@ -380,37 +426,36 @@ Public Class AudioChannel
     End Property
 
     Private wSolo As Boolean
-    Public Property Solo As Boolean Implements iAudioChannel.Solo, iChannelCommonProperties.Solo
+    Public Property Solo() As Boolean Implements BriteRel.iAudioChannel.Solo
         Get
             Return wSolo
         End Get
         Set(ByVal value As Boolean)
             wSolo = value
+            ' Solo on a Main or SubGroup channel is passed to the channels routed into it. For a
+            ' Main, these are channels sharing its masked output ID. For a SubGroup, these are
+            ' channels whose masked output ID equals its own ID. The recursive set lets nested
+            ' subgroups cascade.
             If Type = AudioChannelType.Main OrElse Type = AudioChannelType.SubGroup Then
-                Dim TargetChnID As Long
-                Dim chn As AudioChannel
-                TargetChnID = Me.ID
-                ' A Main fader targets channels whose output matches its own output ID. A SubGroup
-                ' targets channels routed to itself. A soloed SubGroup passes the solo on to its
-                ' own members in turn.
-                If Type = AudioChannelType.Main Then TargetChnID = Me.OutputDeviceID And 17592186044415L
-                For Each chn In Project.AudioChannels
-                    If Not (chn.ID = Me.ID) AndAlso ((chn.OutputDeviceID And 17592186044415L) = TargetChnID) Then
-                        chn.Solo = value
+                Dim destID As Int64 = ID
+                If Type = AudioChannelType.Main Then destID = OutputDeviceID And 17592186044415L
+                'solo slave channels
+                For Each channel In Project.AudioChannels
+                    If channel.ID <> ID AndAlso (channel.OutputDeviceID And 17592186044415L) = destID Then
+                        channel.Solo = value
                     End If
                 Next
             End If
-            ' Solo and mute reach linked channels without an undo entry; pan and volume below use
-            ' PropertyChanged instead.
             If Selected Then Project.ChannelsLink.PropertyChanged_NoUndo(Me, Project_ChannelsLink.PropertyID.Solo, False, True)
             Project.Util.UpdateChannelsMute(Project.IsRecording, Project.IsPlaying, Project.Settings.RecordMode)
             RaiseEvent UpdateProperties(Me)
+
             RaiseEvent MsgToProject(Me, MsgToProjectENUM.ChannelSoloChanged, Nothing, Nothing)
         End Set
     End Property
 
     Private wMute As Boolean
-    Public Property Mute As Boolean Implements iAudioChannel.Mute, iChannelCommonProperties.Mute
+    Public Property Mute() As Boolean Implements BriteRel.iAudioChannel.Mute
         Get
             Return wMute
         End Get
@@ -424,46 +469,47 @@ Public Class AudioChannel
     End Property
 
     Private wPan As Double
-    Public Property Pan As Double Implements iAudioChannel.Pan
+    Public Property Pan() As Double Implements BriteRel.iAudioChannel.Pan
         Get
-            Dim a As AudioEngine.AutomationClass
-            Dim Pos As Double
-            Dim Value As Double
-            Dim tmp As Double
+            ' While the channel has pan automation, the getter reads automation instead of wPan.
+            ' During playback or recording it uses the value at the playback position, otherwise
+            ' point 1. The converted value is negated, so automation and wPan use opposite signs
+            ' for pan.
             If pvHasAutomation(AudioEngine.AutomationClass.AutomationType_ENUM.Pan) Then
-                a = pvGetAutomation(AudioEngine.AutomationClass.AutomationType_ENUM.Pan)
+                Dim Automation As AutomationClass = pvGetAutomation(AudioEngine.AutomationClass.AutomationType_ENUM.Pan)
                 If Project.IsPlayingOrRecording Then
-                    Pos = a.GetValueAtPosition(AudioEngine.AE.PlaybackBeatPos)
-                    Value = Me.Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, Pos)
-                    ' Only pan is negated on the way out of the curve. Volume and Trim return the
-                    ' converted value unchanged.
-                    Return -Value
+                    Dim MeasurePosition As Double = Automation.GetValueAtPosition(AE.PlaybackBeatPos)
+                    Return -1 * Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, MeasurePosition)
                 Else
-                    ' While stopped, the value is taken from point 1 of the curve rather than from
-                    ' the playback position.
-                    tmp = Me.Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, a.Points(1).Value)
-                    Return -tmp
+                    Return -1 * Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, Automation.Points(1).Value)
                 End If
             Else
                 Return wPan
             End If
         End Get
         Set(ByVal value As Double)
-            Dim Def As Boolean = False
-            ' Property_SetDefault is a marker value. It resets to 0, and Def = True tells the link
-            ' code that a default was requested.
+            Dim ResetProperty As Boolean = False
+
+            ' Property_SetDefault is a sentinel that resets the value to 0. It also tells linked
+            ' channels this is a reset. Any other value is clamped, for example 1.4 becomes 1.
             If value = Property_SetDefault Then
                 value = 0
-                Def = True
+                ResetProperty = True
             Else
-                ' Pan is clamped to -1..1 before it reaches the engine and the stored field.
-                value = FixBound(value, -1, 1)
+                value = GlobalDefinitions.Util.FixBound(value, -1, 1)
             End If
             AudioEngineChannel.Pan = value
             wPan = value
-            If util_ChangeAutoValue(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, wPan) Then Project.RaiseEvent_UpdateEventsView(Me, Me.ID)
+
+
+            If util_ChangeAutoValue(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, wPan) Then
+                Project.RaiseEvent_UpdateEventsView(Me, ID)
+            End If
+
             RaiseEvent UpdateProperties(Me)
-            If Selected Then Project.ChannelsLink.PropertyChanged(Me, Project_ChannelsLink.PropertyID.Pan, Def, False)
+            ' Linked propagation happens only from the selected channel, with undo. Mute and Solo
+            ' use the NoUndo variant instead.
+            If Selected Then Project.ChannelsLink.PropertyChanged(Me, Project_ChannelsLink.PropertyID.Pan, ResetProperty, False)
         End Set
     End Property
 
@@ -510,64 +556,50 @@ Public Class AudioChannel
     End Property
 
     Private wVolume As Double
-    Public Property Volume As Double Implements iAudioChannel.Volume
+    Public Property Volume() As Double Implements BriteRel.iAudioChannel.Volume
         Get
-            Dim a As AudioEngine.AutomationClass
-            Dim Pos As Double
-            Dim Value As Double
-            Dim tmp As Double
             If pvHasAutomation(AudioEngine.AutomationClass.AutomationType_ENUM.Volume) Then
-                a = pvGetAutomation(AudioEngine.AutomationClass.AutomationType_ENUM.Volume)
-                If Me.Project.IsPlayingOrRecording Then
-                    Pos = a.GetValueAtPosition(AudioEngine.AE.PlaybackBeatPos)
-                    Value = Me.Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, Pos)
-                    Return Value
+                Dim Automation As AutomationClass = pvGetAutomation(AudioEngine.AutomationClass.AutomationType_ENUM.Volume)
+                If Project.IsPlayingOrRecording Then
+                    Dim MeasurePosition As Double = Automation.GetValueAtPosition(AE.PlaybackBeatPos)
+                    Return Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, MeasurePosition)
                 Else
-                    tmp = Me.Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, a.Points(1).Value)
-                    Return tmp
+                    Return Project.Edit.Automation.Audio_AutomationToValue(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, Automation.Points(1).Value)
                 End If
             Else
                 Return wVolume
             End If
         End Get
         Set(ByVal value As Double)
-            Dim Def As Boolean = False
+            Dim IsResetProperty As Boolean = False
+
+            ' Same sentinel handling as Pan. Other values are clamped to -60 to 6, for example -75
+            ' becomes -60.
             If value = Property_SetDefault Then
                 value = 0
-                Def = True
+                IsResetProperty = True
             Else
-                ' Volume is clamped to -60..6. Trim has no clamp.
-                value = FixBound(value, -60, 6)
+                value = GlobalDefinitions.Util.FixBound(value, -60, 6)
             End If
+
+            'update engine
             AudioEngineChannel.Volume = value
             wVolume = value
-            If util_ChangeAutoValue(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, wVolume) Then Project.RaiseEvent_UpdateEventsView(Me, Me.ID)
+
+            If util_ChangeAutoValue(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, wVolume) Then
+                Project.RaiseEvent_UpdateEventsView(Me, ID)
+            End If
+
             RaiseEvent UpdateProperties(Me)
-            If Selected Then Project.ChannelsLink.PropertyChanged(Me, Project_ChannelsLink.PropertyID.Volume, Def, False)
+            If Selected Then Project.ChannelsLink.PropertyChanged(Me, Project_ChannelsLink.PropertyID.Volume, IsResetProperty, False)
         End Set
     End Property
 
-    Public Event Resize(ByVal Sender As Object, ByVal Start As Boolean) Implements iAudioChannel.Resize
-
-
-    Public Event StartPlayback() Implements iAudioChannel.StartPlayback
-    Public Event StopPlayback() Implements iAudioChannel.StopPlayback
-
-
-    Public Event UpdateAutomatedProperties() Implements iAudioChannel.UpdateAutomatedProperties
-
     Private wAutomationMode As iAudioChannelDefinitions.AutomationMode_Enum = Nothing
-    Public Event UpdateAllAux(ByVal Sender As Object) Implements iAudioChannel.UpdateAllAux
-    Public Event UpdateAllInserts(ByVal Sender As Object) Implements iAudioChannel.UpdateAllInserts
-    Public Event UpdateAux(ByVal Sender As Object, ByVal ID As Object) Implements iAudioChannel.UpdateAux
-    Public Event UpdateInsert(ByVal Sender As Object, ByVal ID As Object) Implements iAudioChannel.UpdateInsert
-    Public Event UpdateProperties(ByVal Sender As Object) Implements iAudioChannel.UpdateProperties
-    Public Event UpdateALL(ByVal Sender As Object) Implements iAudioChannel.UpdateAll
-    Public Event UpdateTitleBar(ByVal Sender As Object) Implements iAudioChannel.UpdateTitleBar
 
 #Region "Channel Selected"
     Private wSelected As Boolean
-    Public Property Selected As Boolean
+    Public Property Selected As Boolean Implements iAudioChannel.Selected, iChannelCommonProperties.Selected
         Get
             Return wSelected
         End Get
@@ -587,6 +619,7 @@ Public Class AudioChannel
     Public Event MsgToProject(Sender As Object, MsgID As MsgToProjectENUM, Data1 As Object, Data2 As Object)
 
     Public Event TitleBar_RightClick(ChannelID As Long)
+
 
     Public ReadOnly Property FullOutputName As String
         Get
@@ -608,13 +641,13 @@ Public Class AudioChannel
         End Get
     End Property
 
-    Public ReadOnly Property OutputName As String Implements iAudioChannel.OutputName, iChannelCommonProperties.OutputName
+    Public ReadOnly Property OutputName() As String Implements BriteRel.iAudioChannel.OutputName
         Get
             Return Project_Audio.FormatDeviceName(FullOutputName)
         End Get
     End Property
 
-    Public ReadOnly Property InputName As String Implements iAudioChannel.InputName, iChannelCommonProperties.InputName
+    Public ReadOnly Property InputName() As String Implements BriteRel.iAudioChannel.InputName
         Get
             Return Project_Audio.FormatDeviceName(FullInputName)
         End Get
@@ -716,25 +749,23 @@ Public Class AudioChannel
         End If
     End Function
 
-    Public Function ShowOutputDeviceMenu(OwnerCtrl As Control, X As Integer, Y As Integer) As Boolean Implements iAudioChannel.ShowOutputDeviceMenu
-        If Project.IsRecording Then
-            Return False
-        Else
-            Dim NewID As Long = Project.Audio.ShowOutputDevicesMenu(wOutputID, OwnerCtrl, X, Y, Type = AudioChannelType.Main, Type <> AudioChannelType.Standard)
-            If NewID <> -1 Then
-                ' Each output may carry only one Main fader. A refused choice leaves the output
-                ' unchanged.
-                If Type = AudioChannelType.Main AndAlso Not Project.Audio.ValidMainFaderOutput(NewID) Then
+    Public Function ShowOutputDeviceMenu(ByVal OwnerCtrl As System.Windows.Forms.Control, ByVal X As Integer, ByVal Y As Integer) As Boolean Implements BriteRel.iAudioChannel.ShowOutputDeviceMenu
+        If Project.IsRecording Then Return False
+
+        Dim retval As Int64 = Project.Audio.ShowOutputDevicesMenu(wOutputID, OwnerCtrl, X, Y, Type = AudioChannelType.Main, Type <> AudioChannelType.Input)
+        If retval <> -1 Then
+            If Type = AudioChannelType.Main Then
+                ' Two Main faders may not share one output. This is checked before the value is
+                ' assigned, so a rejected choice leaves the routing unchanged.
+                If Project.Audio.ValidMainFaderOutput(retval) = False Then
                     MsgBox("Selected output already has a Main fader assigned to it", MsgBoxStyle.OkOnly, "Easy audio mixer")
                     Return False
-                Else
-                    OutputDeviceID = NewID
-                    Return True
                 End If
-            Else
-                Return False
             End If
+            OutputDeviceID = retval
+            Return True
         End If
+        Return False
     End Function
 
     Public Function ChangeInsertSettings(InsertList As List(Of iAudioChannelDefinitions.InsertDataClass)) As Boolean Implements iAudioChannel.ChangeInsertSettings
@@ -789,28 +820,31 @@ Public Class AudioChannel
         End If
     End Sub
 
-    Public Sub RemoveInsert(ID As Object) Implements iAudioChannel.RemoveInsert
-        ' The undo snapshot is taken before the search, so an undo entry is added even when no
-        ' insert matches ID.
-        Dim undo As New UndoClass("remove insert", Me.ID, UndoState.UndoStateTypeENUM.FxList, UndoClass.InternalType.None)
-        Dim ufx1 As New UndoState.FxListPlusVSTData
-        ufx1.ChannelID = Me.ID
-        ufx1.UndoFolder = Project.Paths.UndoPath
-        ufx1.UndoType = UndoState.UndoStateTypeENUM.FxList
-        ufx1.SaveState(Project, Me.ID)
-        Dim ufx2 As New UndoState.ChannelFxTemplate
-        ufx2.SaveState(Project, Me.ID)
-        undo.States.Add(ufx1)
-        undo.States.Add(ufx2)
-        Project.Undo.AddUndo(undo)
-        For Each fx As AudioEngine.VSTFx In AudioEngineChannel.FXList
-            If CType(fx, DataFlow_ParentClass).ObjectID = ID Then
+    Public Sub RemoveInsert(ByVal ID As Object)
+        Dim RemState As UndoState.FxListPlusVSTData
+        Dim FxTemplate As UndoState.ChannelFxTemplate
+
+        ' The undo state, with plug-in data and the FX template, is saved before anything is
+        ' removed. This happens even if no insert has the given ID.
+        Dim Undo As New UndoClass("remove insert", Me.ID, BriteRel.UndoStateTypeENUM.FxList, UndoClass.InternalType.None)
+        RemState = New UndoState.FxListPlusVSTData
+        RemState.ChannelID = Me.ID
+        RemState.UndoFolder = Project.Paths.UndoPath
+        RemState.UndoType = BriteRel.UndoStateTypeENUM.FxList
+        RemState.SaveState(Project, Me.ID)
+        FxTemplate = New UndoState.ChannelFxTemplate
+        FxTemplate.SaveState(Project, Me.ID)
+        Undo.States.Add(RemState)
+        Undo.States.Add(FxTemplate)
+        Project.Undo.AddUndo(Undo)
+
+        For Each item In AudioEngineChannel.FXList
+            If CType(item, DataFlow_ParentClass).ObjectID = ID Then
+                ' The insert leaves the list under the lock and is freed only after that.
                 AudioEngineChannel.LockChannel()
-                ' The list is changed inside For Each, so the loop must exit right after Remove.
-                ' The plug-in is freed only after the channel is unlocked.
-                AudioEngineChannel.FXList.Remove(fx)
+                AudioEngineChannel.FXList.Remove(item)
                 AudioEngineChannel.UnlockChannel()
-                fx.Free(False)
+                item.Free(False)
                 Exit For
             End If
         Next
@@ -902,7 +936,7 @@ Public Class AudioChannel
                 If vst.LoadVST(Answer, Project.GetHashCode()) Then
                     ' Undo is saved only after the DLL loads. Mode 101 stores the list together
                     ' with the VST data.
-                    SaveUndoState("Add " & BriteRel.Settings.InsertCaption, UndoStateTypeENUM.ChannelFx, 0, 101, True)
+                    SaveUndoState("Add " & BriteRel.Settings.InsertCaption, UndoStateTypeENUM.FxList, 0, 101, True)
                     AddVstToChannel(vst, Answer, True)
                     RaiseEvent UpdateAllInserts(Me)
                     RaiseEvent MsgToProject(Me, MsgToProjectENUM.ChannelVSTListChanged, ID, Nothing)
@@ -990,7 +1024,7 @@ Public Class AudioChannel
         RaiseEvent StopPlayback()
     End Sub
 
-    Public Sub SaveUndoState(Title As String, UndoType As UndoStateTypeENUM, TypeID As Integer, DataStoreMode As Integer, ForceUndo As Boolean)
+    Public Sub SaveUndoState(Title As String, UndoType As UndoStateTypeENUM, TypeID As Integer, DataStoreMode As Integer, ForceUndo As Boolean) Implements iAudioChannel.SaveUndoState
         Dim AddUndo As Boolean
         ' ForceUndo skips the check on whether a new entry is needed. DataStoreMode 100 stores
         ' only the insert list; any other value also stores VST data in the undo folder.
@@ -1005,13 +1039,13 @@ Public Class AudioChannel
             undo = New UndoClass(Title, ID, UndoType, TypeID)
             Select Case UndoType
 
-                Case UndoStateTypeENUM.AudioEvents
-                Case UndoStateTypeENUM.ChannelFx
+                Case UndoStateTypeENUM.Events
+                Case UndoStateTypeENUM.FxList
                     If DataStoreMode = 100 Then
                         Dim ufx1 As UndoState.FxList
                         ufx1 = New UndoState.FxList
                         ufx1.ChannelID = ID
-                        ufx1.UndoType = UndoState.UndoStateTypeENUM.FxList
+                        ufx1.UndoType = BriteRel.UndoStateTypeENUM.FxList
                         ufx1.SaveState(Project, ID)
                         undo.States.Add(ufx1)
                     Else
@@ -1019,7 +1053,7 @@ Public Class AudioChannel
                         ufx1 = New UndoState.FxListPlusVSTData
                         ufx1.UndoFolder = Project.Paths.UndoPath
                         ufx1.ChannelID = ID
-                        ufx1.UndoType = UndoState.UndoStateTypeENUM.FxList
+                        ufx1.UndoType = BriteRel.UndoStateTypeENUM.FxList
                         ufx1.SaveState(Project, ID)
                         undo.States.Add(ufx1)
                     End If
@@ -1027,7 +1061,7 @@ Public Class AudioChannel
                     Ufx2 = New UndoState.ChannelFxTemplate
                     Ufx2.SaveState(Project, ID)
                     undo.States.Add(Ufx2)
-                Case UndoStateTypeENUM.ChannelSignal
+                Case UndoStateTypeENUM.SignalSettings
                     Dim Us As UndoState.ChannelSignalSettings
                     Us = New UndoState.ChannelSignalSettings
                     Us.SaveState(Project, ID)
@@ -1050,7 +1084,7 @@ Public Class AudioChannel
     End Property
 
     Private wEditMode As Definitions.EditModeENUM
-    Public Property EditMode As Definitions.EditModeENUM Implements iAudioChannel.EditMode
+    Public Property EditMode As Definitions.EditModeENUM Implements iChannelCommonProperties.EditMode
         Get
             Return wEditMode
         End Get
@@ -1076,7 +1110,7 @@ Public Class AudioChannel
         ' An empty answer, including a cancelled box, leaves the name unchanged. The snapshot is
         ' taken before renaming so undo restores the old name.
         If a <> "" Then
-            undo = New UndoClass("change track name", ID, UndoState.UndoStateTypeENUM.ChannelSettings, UndoClass.InternalType.None)
+            undo = New UndoClass("change track name", ID, BriteRel.UndoStateTypeENUM.ChannelSettings, UndoClass.InternalType.None)
             Dim undo2 As UndoState.ChannelPropertiesChange
             undo2 = New UndoState.ChannelPropertiesChange
             undo2.SaveState(Project, ID)
@@ -1090,19 +1124,19 @@ Public Class AudioChannel
         RaiseEvent TitleBar_RightClick(ID)
     End Sub
 
-    Public Property VoiceRemoval As Double Implements iAudioChannel.VoiceRemoval
+    Public Property VoiceRemoval() As Double
         Get
             Return AudioEngineChannel.VoiceRemoval
         End Get
-        Set(value As Double)
-            ' Clamped to 0..1; the value is kept only in the engine channel.
-            AudioEngineChannel.VoiceRemoval = GlobalDefinitions.FixBound(value, 0, 1)
+        Set(ByVal value As Double)
+            ' Voice removal is kept only in the engine channel and clamped to 0 to 1, for example
+            ' 1.2 becomes 1.
+            AudioEngineChannel.VoiceRemoval = GlobalDefinitions.Util.FixBound(value, 0, 1)
         End Set
     End Property
+    Public Event Update As BriteRel.iAudioChannel.UpdateEventHandler Implements BriteRel.iAudioChannel.Update
+    Event UpdateVUMeterMode(ByVal Sender As Object) Implements BriteRel.iAudioChannel.UpdateVUMeterMode
 
-    Public Event Update(ByVal Sender As Object, ObjID As Long) Implements iAudioChannel.Update
-
-    Public Event UpdateVUMeterMode(Sender As Object) Implements iAudioChannel.UpdateVUMeterMode
     Public Property VU_Meter_AlwaysOutputMode As Boolean Implements iAudioChannel.VU_Meter_AlwaysOutputMode
         Get
             Return wVUMeterAlwaysOutput
@@ -1114,7 +1148,7 @@ Public Class AudioChannel
     End Property
 
     Private wVisible As Boolean = True
-    Public Property Visible As Boolean Implements iAudioChannel.Visible
+    Public Property Visible As Boolean Implements iChannelCommonProperties.Visible
         Get
             Return wVisible
         End Get
@@ -1123,13 +1157,13 @@ Public Class AudioChannel
         End Set
     End Property
 
-    Private ReadOnly Property iID As Long Implements iAudioChannel.ID
+    Public ReadOnly Property iID() As Long Implements iChannelCommonProperties.iID
         Get
             Return ID
         End Get
     End Property
 
-    Public Property Title As String Implements iAudioChannel.Title
+    Public Property Title As String Implements iChannelCommonProperties.Title
         Get
             Return ChannelName
         End Get
@@ -1205,13 +1239,18 @@ Public Class AudioChannel
             Return q
         End Get
     End Property
-    Private Event GetControllerOBJ(ByRef Controller As AudioChannelController) Implements iAudioChannel.GetControllerOBJ
 #End Region
 #End Region
 
-    Public ReadOnly Property Value_SetDefault As Double Implements iAudioChannel.Property_SetDefault
+    Public ReadOnly Property Value_SetDefault As Double Implements BriteRel.iAudioChannel.Value_SetDefault
         Get
             Return Property_SetDefault
+        End Get
+    End Property
+
+    Private ReadOnly Property iAudioChannel_ID As Long Implements BriteRel.iAudioChannel.ID
+        Get
+            Return ID
         End Get
     End Property
 

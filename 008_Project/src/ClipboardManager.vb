@@ -61,7 +61,7 @@ Public Class ClipboardManager
         If CutMode Then
             UndoItem = New UndoClass
             UndoItem.ChannelID = 0
-            UndoItem.UndoType = UndoState.UndoStateTypeENUM.MultipleChannels
+            UndoItem.UndoType = BriteRel.UndoStateTypeENUM.MultipleChannels
             UndoItem.Title = "cut"
 
             ' The ReDim upper bound gives one slot more than the total channel count. Slots not
@@ -389,7 +389,7 @@ Public Class ClipboardManager
         ' All pasted channels form one "paste" undo step.
         UndoItem = New UndoClass
         UndoItem.ChannelID = 0
-        UndoItem.UndoType = UndoState.UndoStateTypeENUM.MultipleChannels
+        UndoItem.UndoType = BriteRel.UndoStateTypeENUM.MultipleChannels
         UndoItem.Title = "paste"
 
         REM paste data
@@ -410,7 +410,7 @@ Public Class ClipboardManager
                 PasteCount += 1
 
                 REM get all data in this group
-                For Each data In CG.Data
+                For Each data As ClipboardStorage_ParentClass In CG.Data
                     ' Keeps each entry's distance from the earliest copied beat. An entry starting
                     ' at 12 with an origin of 8, pasted at 32, goes to 36.
                     Dim EventBeatN As Double = data.GetFirstEventBeatN - FirstEventBeatN + BeatPos

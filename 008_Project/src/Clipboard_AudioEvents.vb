@@ -31,7 +31,7 @@ Public Class Clipboard_AudioEvents
         ' SplitEventManual.
         Const PrecisionFactor As Double = 0.0001
         Dim Clock As AudioEngine.MidiClock = Project.AudioEngineOBJ.MidiClock
-        Dim BrushArea As Defs.BrushAreaStruct = Project.GetBrushArea(chn.ID)
+        Dim BrushArea As Defs.BrushAreaStruct = Project.ChannelBrushArea(chn.ID)
         ' An empty or invalid brush area copies nothing.
         If BrushArea.Empty = True OrElse BrushArea.ValidArea = False Then Exit Function
 

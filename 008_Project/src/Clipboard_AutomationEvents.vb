@@ -55,7 +55,7 @@ Public Class Clipboard_AutomationEvents
 
         Dim BrushArea As New Defs.BrushAreaStruct
         If Me.BrushCopyMode = True Then
-            BrushArea = Project.GetBrushArea(Me.ChannelID)
+            BrushArea = Project.ChannelBrushArea(Me.ChannelID)
             ' An empty brush area returns False.
             If BrushArea.Empty = True Then Exit Function 'not inside the area
         End If
@@ -149,7 +149,7 @@ Public Class Clipboard_AutomationEvents
     ''' Points must not be empty. Points(0) lands at BeatN. With points from 8 to 12 pasted at 20,
     ''' EndPos is 24.
     ''' </summary>
-    Public Function PasteAt(ByVal Project As ProjectClass, ByVal ChannelID As Long, ByVal BeatN As Double, ByVal AutomationID As Long) As Boolean
+    Public Overloads Function PasteAt(ByVal Project As ProjectClass, ByVal ChannelID As Long, ByVal BeatN As Double, ByVal AutomationID As Long) As Boolean
         Dim Automation As AudioEngine.AutomationClass = Project.Util.GetAutomationObj(ChannelID, AutomationID)
         Dim StartPos As Double = Points(0).BeatN, EndPos As Double = Points(Points.Count - 1).BeatN - StartPos + BeatN
         Automation.LockEventList()

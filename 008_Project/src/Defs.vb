@@ -22,6 +22,12 @@ Public Class Defs
             End Get
         End Property
 
+        Public ReadOnly Property ValidArea As Boolean
+            Get
+                Return StartBeatN >= 0 AndAlso EndBeatN > StartBeatN
+            End Get
+        End Property
+
         Public Sub Clear()
             StartBeatN = 0
             EndBeatN = 0

@@ -1079,7 +1079,7 @@ L1:
     Public Function Mute_SelectedClips(ByVal Muted As Boolean, ByVal AddUndo As Boolean) As List(Of Int64)
         Dim US As UndoClass
         If AddUndo Then
-            US = New UndoClass("change clip mute", 0, UndoState.UndoStateTypeENUM.Events, UndoClass.InternalType.None)
+            US = New UndoClass("change clip mute", 0, BriteRel.UndoStateTypeENUM.Events, UndoClass.InternalType.None)
         End If
 
         Dim ChannelList As New List(Of Int64)

@@ -93,6 +93,7 @@ Public Partial Class EditTrackClass
             .UnlockChannel()
         End With
         Ch.RaiseEvent_UpdateAllInserts()
+        Return True
     End Function
     ''' <summary>
     ''' Remove given FX from given track
@@ -118,6 +119,7 @@ Public Partial Class EditTrackClass
             .UnlockChannel()
         End With
         Ch.RaiseEvent_UpdateAllInserts()
+        Return True
     End Function
 
     ''' <summary>

@@ -78,9 +78,8 @@ Public Class Export
             ' The bounce length is the project length in beats, converted to samples.
             .AudioEngineOBJ.FastBounceObj.TotalSamples = .AudioEngineOBJ.MidiClock.GetSample_From_BeatN(.Util.GetProjectLength, 0)
         End With
-        If Project.AudioEngineOBJ.Init(AudioEngine.AE.EngineRunMode_ENUM.FastBouncing, 0) = True Then
+        If Project.AudioEngineOBJ.Init(AudioEngine.AE.EngineRunMode_ENUM.FastBounce, 0) = True Then
             Dim Dlg As iExportForm = ExportFormOBJ.Create
-            Dlg.Create()
             Project.AudioEngineOBJ.FastBounceObj.SilenceSamples = SilenceSamples
             Dlg.FastBounceObj = Project.AudioEngineOBJ.FastBounceObj
             Dlg.AudioEngineOBJ = Project.AudioEngineOBJ
@@ -124,6 +123,7 @@ Public Class Export
                     Case AudioFormatEnum.Mp3
                         ' Each path is quoted so paths with spaces stay single arguments. The
                         ' bitrate comes from the main window setting.
+                        Dim EncoderRan As Boolean = False
                         Dim PrStr As String = """" & Project.AudioEngineOBJ.FastBounceObj.FilePath & """ " & """" & FilePath & """ " & """-bitrate:" & GlobalSettings.MainWindow.MP3ExportBitrate & """ ""-start"""
                         Try
                             ' Blocks until the encoder exits; the temporary WAV is deleted only
@@ -131,18 +131,27 @@ Public Class Export
                             With System.Diagnostics.Process.Start(Util.GetAbsolutePath(GlobalSettings.MP3EncoderExe, True), PrStr)
                                 .WaitForExit()
                             End With
+                            EncoderRan = True
                         Catch ex As Exception
                             MsgBox("Error running mp3 converter", MsgBoxStyle.Critical, "Easy audio mixer")
                         End Try
                         Application.DoEvents()
                         IO.File.Delete(Project.AudioEngineOBJ.FastBounceObj.FilePath)
-                        Return True
+                        Return EncoderRan
                     Case AudioFormatEnum.Mp4
                         Dim rt As Boolean = ExportToMP4(Project.AudioEngineOBJ.FastBounceObj.FilePath, FilePath)
                         Application.DoEvents()
                         IO.File.Delete(Project.AudioEngineOBJ.FastBounceObj.FilePath)
                         Return rt
                 End Select
+            Else
+                ' A cancelled bounce releases the engine and removes the temporary file too.
+                Project.AudioEngineOBJ.Stop()
+                Project.AudioEngineOBJ.Free(False, True)
+                If wFormat > AudioFormatEnum.Wave Then
+                    Try : IO.File.Delete(Project.AudioEngineOBJ.FastBounceObj.FilePath) : Catch ex As Exception : End Try
+                End If
+                Return False
             End If
         Else
             MsgBox("Error: " & Project.AudioEngineOBJ.ErrorString, MsgBoxStyle.Exclamation, "Export")

@@ -5,6 +5,7 @@ Imports System.Drawing
 Imports BriteRel
 Imports AudioEngine
 Imports GlobalDefinitions
+Imports VstInstruments
 Public Class MidiChannel
     Inherits ChannelParentClass
     Implements iMidiChannel
@@ -13,12 +14,12 @@ Public Class MidiChannel
     Public Shadows Event TitleBar_RightClick(ChannelID As Long)
     Public Event ChannelSelected(ID As Long)
     Public Event UpdateALL As iMidiChannel.UpdateALLEventHandler Implements iMidiChannel.UpdateALL
-    Public Event UpdateAutomatedProperties(Controll As iMidiChannel, AutoType As AutomationClass.AutomationType_ENUM, ControllerNumber As Integer, NewValue As Double) Implements iMidiChannel.UpdateAutomatedProperties
+    Public Event UpdateAutomatedProperties As iMidiChannel.UpdateAutomatedPropertiesEventHandler Implements iMidiChannel.UpdateAutomatedProperties
     Public Event UpdateTitleBar As iMidiChannel.UpdateTitleBarEventHandler Implements iMidiChannel.UpdateTitleBar
     Public Event UpdateProperties As iMidiChannel.UpdatePropertiesEventHandler Implements iMidiChannel.UpdateProperties
     Public Event UpdateInstrumentSettings As iMidiChannel.UpdateInstrumentSettingsEventHandler Implements iMidiChannel.UpdateInstrumentSettings
-    Public Event StartPlayback() Implements iMidiChannel.StartPlayback
-    Public Event StopPlayback() Implements iMidiChannel.StopPlayback
+    Public Event StartPlayback As iMidiChannel.StartPlaybackEventHandler Implements iMidiChannel.StartPlayback
+    Public Event StopPlayback As iMidiChannel.StopPlaybackEventHandler Implements iMidiChannel.StopPlayback
 
     Private Shared MidiOutput_SelectedChannel As Integer = -1
     Private Shared mnuOutputMidiChannel As ContextMenu
@@ -48,6 +49,24 @@ Public Class MidiChannel
     Private wSelected As Boolean
     Private wEditMode As Definitions.EditModeENUM
     Public AudioEngineEvents As MidiEventsData
+    Public Project As ProjectClass
+    ''' <summary>
+    ''' Taken from Project.IDCounter in New.
+    ''' </summary>
+    Public ID As Long
+    Private wAudioEngineChannel As AudioEngine.MidiChannel
+    ''' <summary>
+    ''' Setting it makes Automation the engine channel's own list, as for audio channels.
+    ''' </summary>
+    Public Property AudioEngineChannel As AudioEngine.MidiChannel
+        Get
+            Return wAudioEngineChannel
+        End Get
+        Set(value As AudioEngine.MidiChannel)
+            wAudioEngineChannel = value
+            Automation = value.AutomationObjs
+        End Set
+    End Property
 
     Public Sub New(Project As ProjectClass)
         Me.Project = Project
@@ -61,12 +80,11 @@ Public Class MidiChannel
         End If
     End Sub
 
-    Public Property UseGMSet As Boolean Implements iMidiChannel.UseGMSet
+    Public Property UseGMSet() As Boolean
         Get
-            'GM set must be always used
             Return True
         End Get
-        Set(value As Boolean)
+        Set(ByVal value As Boolean)
         End Set
     End Property
 
@@ -110,16 +128,15 @@ Public Class MidiChannel
         End Set
     End Property
 
-    Public Property ChannelNumber As Integer Implements iMidiChannel.ChannelNumber
-        'What is the meaning of this property??
+    Public Property ChannelNumber() As Integer Implements iMidiChannel.ChannelNumber
         Get
             Return wChannelNumber
         End Get
-        Set(value As Integer)
-
-            wChannelName = CStr(value)
+        Set(ByVal NewValue As Integer)
+            wChannelNumber = NewValue
         End Set
     End Property
+
 
     Public Property Enabled As Boolean Implements iMidiChannel.Enabled
         Get
@@ -129,7 +146,7 @@ Public Class MidiChannel
             wEnabled = value
         End Set
     End Property
-    Public Property EventsColorRGB As Integer Implements iMidiChannel.EventsColorRGB
+    Public Property EventsColorRGB As Integer Implements iMidiChannel.EventsColorRGB, iChannelCommonProperties.EventsColorRGB
         Get
             Return wEventsColorRGB
         End Get
@@ -266,54 +283,48 @@ Public Class MidiChannel
         End Set
     End Property
 
-    Public Event Resize(control As iMidiChannel, newheight As Integer) Implements iMidiChannel.Resize
+    Public Event Resize As iMidiChannel.ResizeEventHandler Implements iMidiChannel.Resize
 
-    Public Overloads Function ShowInputDeviceMenu(Owner As Control, x As Integer, y As Integer) As Boolean
-
+    Public Function ShowInputDeviceMenu(ByVal Owner As Control, ByVal X As Integer, ByVal Y As Integer) As Boolean Implements iMidiChannel.ShowInputDeviceMenu
         Dim mnu As New ContextMenu
         mnu.MenuItems.Add("Input 1", AddressOf InputMenu_Click)
         mnu.MenuItems.Add("Input 2", AddressOf InputMenu_Click)
-        Dim oldValue = wInput
-
-        mnu.Show(Owner, New Point(x, y))
-        ' Lets the pending menu click be handled before the old value is compared.
+        Dim OldName As String = wInput
+        ' Show returns once the menu closes. DoEvents then lets the queued click handler update
+        ' wInput before the comparison below.
+        mnu.Show(Owner, New Point(X, Y))
         Application.DoEvents()
-        ' Picking the input that is already set returns False.
-        If oldValue <> wInput Then Return True
+        ' True only when a different input was picked. Picking the current one counts as no
+        ' change.
+        If OldName <> wInput Then Return True
         Return False
-
     End Function
-    Private Sub InputMenu_Click(sender As Object, e As EventArgs)
+
+    Private Sub InputMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         wInput = CType(sender, MenuItem).Text
     End Sub
 
-    Public Overloads Function ShowOutputDeviceMenu(Owner As Control, x As Integer, y As Integer) As Boolean
 
+    Public Function ShowOutputDeviceMenu(ByVal Owner As Control, ByVal X As Integer, ByVal Y As Integer) As Boolean Implements iMidiChannel.ShowOutputDeviceMenu
         Dim mnu As New ContextMenu
-
-        For Each VSTi In Project.VSTi.VSTInstrumentList
-            Dim mi = mnu.MenuItems.Add(VSTi.DisplayName, AddressOf OutputMenu_Click)
-            ' The handler reads the instrument ID back from the Tag.
-            mi.Tag = VSTi.ID
+        For Each VSTInstr As VstInstrument In Project.VSTi.VSTInstrumentList
+            Dim MnuItem As MenuItem = mnu.MenuItems.Add(VSTInstr.DisplayName, AddressOf OutputMenu_Click)
+            MnuItem.Tag = VSTInstr.ID
         Next
-
-
-        Dim oldID As String = CStr(wOutputInstID)
-        mnu.Show(Owner, New Point(x, y))
+        Dim OldVal As String = CStr(wOutputInstID)
+        ' The click handler sets OutputInstrumentID, which moves the channel between instruments.
+        ' The return value below reports whether the ID changed.
+        mnu.Show(Owner, New Point(X, Y))
         Application.DoEvents()
-        ' Returns True only if the pick changed the instrument. Picking the current one returns
-        ' False, even though the setter still ran.
-        If CDbl(oldID) <> wOutputInstID Then Return True
+        If CDbl(OldVal) <> wOutputInstID Then Return True
         Return False
-
-
     End Function
 
-    Private Sub OutputMenu_Click(sender As Object, e As EventArgs)
-        Dim InstrumentID = CLng(CType(sender, MenuItem).Tag)
-        Me.OutputInstrumentID = InstrumentID
-
+    Private Sub OutputMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim ID As Long = CLng(CType(sender, MenuItem).Tag)
+        OutputInstrumentID = ID
     End Sub
+
     Public Property Solo As Boolean Implements iMidiChannel.Solo
         Get
             Return wSolo
@@ -338,32 +349,36 @@ Public Class MidiChannel
     End Property
 
 
-    Public Overloads Property Volume As Integer
+    Public Property Volume() As Integer Implements iMidiChannel.Volume
         Get
             Return wVolume
         End Get
-        Set(value As Integer)
-            wVolume = value
-            AudioEngineChannel.Volume = value
+        Set(ByVal NewValue As Integer)
+            wVolume = NewValue
+            AudioEngineChannel.Volume = NewValue
             ' Controller 7 is the MIDI channel volume controller.
-            util_ChangeAutoValue(7, value)
+            util_ChangeAutoValue(7, NewValue)
         End Set
     End Property
 
-    Public Overloads Property ShowInput() As Boolean  'This is not for midi channels
+    Public Property ShowInput() As Boolean Implements iMidiChannel.ShowInput
         Get
             Return True
         End Get
         Set(ByVal value As Boolean)
+
         End Set
     End Property
-    Public Overloads Property ShowRecordButton() As Boolean  'This is not for midi channels
+
+    Public Property ShowRecordButton() As Boolean Implements iMidiChannel.ShowRecordButton
         Get
             Return True
         End Get
         Set(ByVal value As Boolean)
+
         End Set
     End Property
+
 
     Public Property Velocity As Integer Implements iMidiChannel.Velocity
         Get
@@ -410,7 +425,7 @@ Public Class MidiChannel
             End Try
             ' The undo state is saved before the bank changes, so it holds the old bank. ForceUndo
             ' is False, so Project.Undo.ShouldAddUndo decides whether a step is added.
-            SaveUndoState("Change bank", UndoStateTypeENUM.Instrument, 3, 0, False)
+            SaveUndoState("Change bank", UndoStateTypeENUM.MidiInstrumentSettings, 3, 0, False)
             bankN = Util.FixBound(bankN, 0, 16384)
             AudioEngineChannel.Bank = bankN
             Return True
@@ -434,7 +449,7 @@ Public Class MidiChannel
         If MidiGMSet.mnuSelectedPatch <> -1 Then
             ' Saved before the patch changes so the step holds the old patch. This step is always
             ' added.
-            SaveUndoState("Change Patch", UndoStateTypeENUM.Instrument, 2, 0, True)
+            SaveUndoState("Change Patch", UndoStateTypeENUM.MidiInstrumentSettings, 2, 0, True)
             ' 1000 is the menu's "None" entry; it clears the patch instead of setting program
             ' 1000.
             If MidiGMSet.mnuSelectedPatch = 1000 Then 'None
@@ -457,10 +472,11 @@ Public Class MidiChannel
         End Set
     End Property
 
-
-    Public Sub SetHeight(NewHeight As Integer) Implements iMidiChannel.SetHeight
+    Public Sub SetHeight(ByVal NewHeight As Integer) Implements iChannelCommonProperties.SetHeight
+        ' Stores the height only. No Resize or update event is raised here.
         wHeightPixels = NewHeight
     End Sub
+
 
     Public Overrides ReadOnly Property EventsObj As Object
         Get
@@ -468,7 +484,7 @@ Public Class MidiChannel
         End Get
     End Property
 
-    Public Property Selected As Boolean Implements iMidiChannel.Selected
+    Public Property Selected As Boolean Implements iMidiChannel.Selected, iChannelCommonProperties.Selected
         Get
             Return wSelected
         End Get
@@ -482,20 +498,20 @@ Public Class MidiChannel
         End Set
     End Property
 
-    Public Sub RaiseEvent_UpdateProperties() Implements iMidiChannel.RaiseEvent_UpdateProperties
+    Public Sub RaiseEvent_UpdateProperties()
         RaiseEvent UpdateProperties(Me)
     End Sub
 
-    Public Sub RaiseEvent_UpdateInstrumentSettings() Implements iMidiChannel.RaiseEvent_UpdateInstrumentSettings
+    Public Sub RaiseEvent_UpdateInstrumentSettings()
         RaiseEvent UpdateInstrumentSettings(Me)
     End Sub
 
 
-    Public Sub RaiseEvent_StartPlayback() Implements iMidiChannel.RaiseEvent_StartPlayback
+    Public Sub RaiseEvent_StartPlayback()
         RaiseEvent StartPlayback()
     End Sub
 
-    Public Sub RaiseEvent_StopPlayback() Implements iMidiChannel.RaiseEvent_StopPlayback
+    Public Sub RaiseEvent_StopPlayback()
         RaiseEvent StopPlayback()
     End Sub
 
@@ -503,7 +519,7 @@ Public Class MidiChannel
     ''' Saves an undo step for the channel's current state, so callers call it before they change
     ''' anything. ForceUndo skips the ShouldAddUndo check.
     ''' </summary>
-    Public Overloads Sub SaveUndoState(Title As String, UndoType As UndoStateTypeENUM, TypeID As Integer, DataStoreMode As Integer, ForceUndo As Boolean)
+    Public Sub SaveUndoState(Title As String, UndoType As UndoStateTypeENUM, TypeID As Integer, DataStoreMode As Integer, ForceUndo As Boolean) Implements iMidiChannel.SaveUndoState
 
         'NOte: DataStoreMode not used in Midi
 
@@ -518,15 +534,15 @@ Public Class MidiChannel
             ' patch and 3 for bank.
             Dim Undo As New UndoClass(Title, ID, UndoType, CType(TypeID, UndoClass.InternalType))
             Select Case UndoType
-                Case UndoStateTypeENUM.ChannelSignalSettings
+                Case UndoStateTypeENUM.SignalSettings
                     Dim USs As New UndoState.ChannelSignalSettings
                     USs.SaveState(Project, ID)
                     Undo.States.Add(USs)
-                Case UndoStateTypeENUM.Instrument
+                Case UndoStateTypeENUM.MidiInstrumentSettings
                     Dim US As New UndoState.ChannelInstrumentSettings
                     US.SaveState(Project, ID)
                     Undo.States.Add(US)
-                ' Only ChannelSignalSettings and Instrument undo types are handled; any other type
+                ' Only SignalSettings and MidiInstrumentSettings undo types are handled; any other type
                 ' throws.
                 Case Else
                     Throw New Exception("TODO")
@@ -537,7 +553,7 @@ Public Class MidiChannel
         End If
     End Sub
 
-    Public Property EditMode As Definitions.EditModeENUM Implements iMidiChannel.EditMode
+    Public Property EditMode As Definitions.EditModeENUM Implements iChannelCommonProperties.EditMode
         Get
             Return wEditMode
         End Get
@@ -561,7 +577,7 @@ Public Class MidiChannel
         ' An empty name, or Cancel, keeps the current name.
         If chName <> "" Then
             ' The undo state is captured before the rename so it holds the old name.
-            Dim undo = New UndoClass("change track name", ID, UndoState.UndoStateTypeENUM.ChannelSettings, UndoClass.InternalType.None)
+            Dim undo = New UndoClass("change track name", ID, BriteRel.UndoStateTypeENUM.ChannelSettings, UndoClass.InternalType.None)
             Dim s1 = New UndoState.ChannelPropertiesChange
             s1.SaveState(Project, ID)
             undo.States.Add(s1)
@@ -579,7 +595,7 @@ Public Class MidiChannel
     Private Sub MidiChannel_UpdateALL() Handles Me.UpdateALL
     End Sub
 
-    Public Property Visible As Boolean Implements iMidiChannel.Visible
+    Public Property Visible As Boolean Implements iChannelCommonProperties.Visible
         Get
             Return wVisible
         End Get
@@ -592,12 +608,17 @@ Public Class MidiChannel
     '            iMidiChannel
     ' -------------------------------------------------------------------------------------------------------------------------------------------------
 
-    Public ReadOnly Property iID As Long Implements iMidiChannel.ID
+    Public ReadOnly Property iID As Long Implements iChannelCommonProperties.iID
         Get
             Return ID
         End Get
     End Property
-    Public Property Title As String Implements iMidiChannel.Title
+    Private ReadOnly Property iMidiChannel_ID() As Long Implements iMidiChannel.ID
+        Get
+            Return ID
+        End Get
+    End Property
+    Public Property Title As String Implements iChannelCommonProperties.Title
         Get
             Return ChannelName
         End Get
@@ -630,7 +651,7 @@ Public Class MidiChannel
         Application.DoEvents()
 
         If MidiOutput_SelectedChannel <> -1 Then
-            SaveUndoState("Change midi output channel", UndoStateTypeENUM.Instrument, 1, 0, False)
+            SaveUndoState("Change midi output channel", UndoStateTypeENUM.MidiInstrumentSettings, 1, 0, False)
             ' The setter masks the pick to 0..15.
             OutputMidiChannel = MidiOutput_SelectedChannel
             RaiseEvent UpdateInstrumentSettings(Me)
@@ -655,11 +676,9 @@ Public Class MidiChannel
             mnuOutputMidiChannel.MenuItems.Add(mi)
         Next
     End Sub
-    Private Shared Sub MidiOutputChannelMenuCallBack(sender As Object, e As EventArgs)
-
-        ' Stores the number shown on the item, 1 to 16, read back from its text.
-        MidiOutput_SelectedChannel = CInt(CType(sender, MenuItem).Text)
-
+    Private Shared Sub MidiOutputChannelMenuCallBack(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Menu text is 1..16, and this turns it back into the 0-based channel 0..15.
+        MidiOutput_SelectedChannel = CInt(CType(sender, MenuItem).Text) - 1
     End Sub
 
 End Class

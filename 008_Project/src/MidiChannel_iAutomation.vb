@@ -3,13 +3,14 @@ Imports AudioEngine.AutomationClass
 
 Partial Public Class MidiChannel_iAutomation
     Implements BriteRel.iAutomation
+    Private Owner As MidiChannel
 
     ''' <summary>
     ''' Returns True on the first curve in Owner.Automation of the given type, and False when
     ''' the channel has no curves or none of that type.
     ''' </summary>
     Private Function pvHasAutomation(ByVal AutomationType As AutomationType_ENUM) As Boolean
-        For Each Automation In Owner.Automation
+        For Each Automation As AudioEngine.AutomationClass In Owner.Automation
             If Automation.AutomationType = AutomationType Then Return True
         Next
         Return False
@@ -19,7 +20,7 @@ Partial Public Class MidiChannel_iAutomation
     ''' value, so a missing curve gives an empty colour.
     ''' </summary>
     Private Function pvAutomationColor(ByVal AutomationType As AutomationType_ENUM) As Color
-        For Each Automation In Owner.Automation
+        For Each Automation As AudioEngine.AutomationClass In Owner.Automation
             If Automation.AutomationType = AutomationType Then Return Automation.Color
         Next
         Return Nothing

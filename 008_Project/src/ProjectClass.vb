@@ -86,6 +86,34 @@ Public Class ProjectClass
         End Get
     End Property
 
+    ''' <summary>
+    ''' The channels' update events, forwarded with the channel as Sender.
+    ''' </summary>
+    Event UpdateAllAux(ByVal Sender As Object)
+    Event UpdateAllChannelInserts(ByVal Sender As Object)
+    Event UpdateChannelProperties(ByVal Sender As Object)
+    Event UpdateAutomatedProperties(ByVal Sender As Object)
+    Event UpdateAllControls(ByVal Sender As Object)
+    Event UpdateChannelTitleBar(ByVal Sender As Object)
+    Public Sub RaiseEvent_UpdateAllAux(ByVal Sender As Object)
+        RaiseEvent UpdateAllAux(Sender)
+    End Sub
+    Public Sub RaiseEvent_UpdateAllChannelInserts(ByVal Sender As Object)
+        RaiseEvent UpdateAllChannelInserts(Sender)
+    End Sub
+    Public Sub RaiseEvent_UpdateChannelProperties(ByVal Sender As Object)
+        RaiseEvent UpdateChannelProperties(Sender)
+    End Sub
+    Public Sub RaiseEvent_UpdateAutomatedProperties(ByVal Sender As Object)
+        RaiseEvent UpdateAutomatedProperties(Sender)
+    End Sub
+    Public Sub RaiseEvent_UpdateAllControls(ByVal Sender As Object)
+        RaiseEvent UpdateAllControls(Sender)
+    End Sub
+    Public Sub RaiseEvent_UpdateChannelTitleBar(ByVal Sender As Object)
+        RaiseEvent UpdateChannelTitleBar(Sender)
+    End Sub
+
     Public Sub RaiseEvent_ProjectLengthChanged(ByVal Sender As Object)
         RaiseEvent ProjectLengthChanged(Sender)
     End Sub
@@ -913,7 +941,7 @@ Public Class ProjectClass
         For Each E As RecordedEventData In Me.RecordedEvents
             If E.RecordingCounter <> CurRec Then
                 If u IsNot Nothing Then If u.States.Count > 0 Then Undo.AddUndo(u)
-                u = New UndoClass : u.ChannelID = 0 : u.UndoType = UndoState.UndoStateTypeENUM.Events : u.Title = "recording " & E.RecordingCounter
+                u = New UndoClass : u.ChannelID = 0 : u.UndoType = BriteRel.UndoStateTypeENUM.Events : u.Title = "recording " & E.RecordingCounter
                 CurRec = E.RecordingCounter
             End If
             Dim Info As New AudioFileInfo(E.FilePath)
@@ -994,7 +1022,7 @@ Public Class ProjectClass
 
     Function MessageToHost(ByVal Message As AudioEngine.AE.MessageToHostENUM) As Integer
         Select Case Message
-            Case AudioEngine.AE.MessageToHostENUM.IsPlaying
+            Case AudioEngine.AE.MessageToHostENUM.IsPlaying, AudioEngine.AE.MessageToHostENUM.CanEnableInput
                 ' Any other message falls through and returns 0, the Integer default.
                 Return -1
         End Select

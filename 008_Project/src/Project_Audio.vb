@@ -46,7 +46,7 @@ Public Class Project_Audio
         Next
 
         ' The aux menu holds this single item, which ShowAuxWorkAreaContextMenu reaches as
-        ' MenuItems(0).
+        ' MenuItems(0) and fills with the aux channels.
         AuxWorkAreaContextMenu.MenuItems.Add("Insert send")
     End Sub
 
@@ -113,6 +113,39 @@ Retry:
         End With
     End Sub
 
+    ''' <summary>
+    ''' Plugs the input that the channel's InputDeviceID names into its engine channel: a VST
+    ''' instrument connector for an instrument ID, else a device input of one device, or of two
+    ''' for a stereo ID. An ID that names nothing leaves the channel without an input.
+    ''' </summary>
+    Public Sub SetupChannelInput(ByVal ChannelID As Long)
+        Dim Chn As AudioChannel = Project.AudioChannel(ChannelID)
+        Dim InputID As Long = Chn.InputDeviceID
+        If (InputID And VstInstrumentFlag) > 0 Then
+            Dim Instrument As VstInstruments.VstInstrument = Project.VSTi.GetVSTInstrument(InputID And IDMask)
+            If Instrument Is Nothing Then Exit Sub
+            Dim Conn As New VSTInstrumentConnector
+            Conn.VSTInputObj = Instrument.VSTFx
+            Conn.VSTOutputChannel = Chn.InputDeviceVSTChannel
+            Chn.AudioEngineChannel.PlugChannel(Conn)
+        Else
+            Dim DevIndex As Integer = -1
+            For I As Integer = 0 To AE.ASIOInputs.Count - 1
+                If AE.ASIOInputs(I).ID = (InputID And IDMask) Then DevIndex = I : Exit For
+            Next
+            If DevIndex = -1 Then Exit Sub
+            Dim Inp As New DeviceInput(AE.SampleRate)
+            Inp.DeviceIDs(0) = AE.ASIOInputs(DevIndex)
+            If (InputID And StereoFlag) > 0 AndAlso DevIndex < AE.ASIOInputs.Count - 1 Then
+                Inp.DeviceIDs(1) = AE.ASIOInputs(DevIndex + 1)
+                Inp.TotalDevices = 2
+            End If
+            Inp.MessageToHost = AddressOf Project.MessageToHost
+            Inp.Enabled = True
+            Chn.AudioEngineChannel.PlugChannel(Inp)
+        End If
+    End Sub
+
     Public Function GetInputDeviceID_by_Name(ByVal InputName As String) As Long
         ' Returns -1 when there are no inputs or no name matches. Exact mono names are tried
         ' before joined pair names, so a mono input with the same name wins.
@@ -126,7 +159,7 @@ Retry:
             Next
 
             'Look for STEREO INPUTS NOW:
-            For I = 0 To AE.ASIOInputs.Count - 1 Step 2
+            For I = 0 To AE.ASIOInputs.Count - 2 Step 2
                 Dim Dev As DeviceID = AE.ASIOInputs(I)
                 CurName = LCase(JoinInputNames(Dev.DisplayName, AE.ASIOInputs(I + 1).DisplayName))
                 If CurName = LCaseInputName Then
@@ -156,7 +189,7 @@ Retry:
             Next
 
             Dim mStereo As New MenuItem("Stereo")
-            For I = 0 To AE.ASIOInputs.Count - 1 Step 2
+            For I = 0 To AE.ASIOInputs.Count - 2 Step 2
                 Dim IN_Dev As DeviceID = AE.ASIOInputs(I)
                 Dim wItem As New MenuItem(JoinInputNames(IN_Dev.DisplayName, AE.ASIOInputs(I + 1).DisplayName), AddressOf InputMenu_Click)
                 wItem.Tag = IN_Dev.ID + StereoFlag
@@ -251,7 +284,7 @@ Retry:
                 If StrComp(wItem.Text, SelectedInputTitle, CompareMethod.Text) = 0 Then wList.SelectedItem = wItem
             Next
 
-            For I = 0 To AE.ASIOInputs.Count - 1 Step 2
+            For I = 0 To AE.ASIOInputs.Count - 2 Step 2
                 Dim IN_Dev As DeviceID = AE.ASIOInputs(I)
                 Dim wItem As New StringWithTag_EX1(Of DeviceID)(JoinInputNames(IN_Dev.DisplayName, AE.ASIOInputs(I + 1).DisplayName))
 
@@ -286,7 +319,7 @@ Retry:
 
             Dim mStereo As New MenuItem("Stereo")
 
-            For I = 0 To AE.ASIOOutputs.Count - 1 Step 2
+            For I = 0 To AE.ASIOOutputs.Count - 2 Step 2
                 Dim Out_Dev As DeviceID = AE.ASIOOutputs(I)
                 Dim wItem As New MenuItem(pvJoinOutputNames(Out_Dev.DisplayName, AE.ASIOOutputs(I + 1).DisplayName), AddressOf OutputMenu_Click)
                 wItem.Tag = Out_Dev.ID + StereoFlag
@@ -343,7 +376,8 @@ Retry:
 
             ' A stereo ID names the found device and the next one. Without the flag, or when
             ' the device is the last input, the single name is returned. A VST ID with no
-            ' matching instrument returns "Error".
+            ' matching instrument returns "Error", an input that is not in the list "-".
+            If I = AE.ASIOInputs.Count Then Return "-"
             If I < AE.ASIOInputs.Count - 1 And (InputID And StereoFlag) > 0 Then
                 Return JoinInputNames(AE.ASIOInputs(I).DisplayName, _
                                       AE.ASIOInputs(I + 1).DisplayName)
@@ -404,6 +438,7 @@ Retry:
             I += 1
         Next
 
+        If I = AE.ASIOOutputs.Count Then Return "-"
         If I < AE.ASIOOutputs.Count - 1 And (OutputID And StereoFlag) > 0 Then
             Return pvJoinOutputNames(AE.ASIOOutputs(I).DisplayName, _
                                      AE.ASIOOutputs(I + 1).DisplayName)
@@ -762,7 +797,15 @@ Retry:
         System.Windows.Forms.Application.DoEvents()
         System.Windows.Forms.Cursor.Current = Cursors.Arrow
 
-        AddHandler AuxWorkAreaContextMenu.MenuItems(0).Click, AddressOf AuxWorkAreaContextMenu_Click
+        ' One sub-item per aux channel, its Tag the channel ID that the click hands back.
+        With AuxWorkAreaContextMenu.MenuItems(0).MenuItems
+            .Clear()
+            For Each Chn As AudioChannel In Project.AudioChannels
+                If Chn.Type = AudioChannel.AudioChannelType.Aux Then
+                    .Add(Chn.ChannelName, AddressOf AuxWorkAreaContextMenu_Click).Tag = CStr(Chn.ID)
+                End If
+            Next
+        End With
 
         AuxWorkAreaContextMenu.Show(OwnerCtrl, New Point(X, Y))
     End Sub

@@ -851,7 +851,7 @@ Public Class Project_Util
         'Save parameters to temp file:
         Dim TempFilePath As String = IO.Path.GetTempFileName
         Dim vtParams As New GlobalDefinitions.vtParameters
-        vtParams.Mode = GlobalDefinitions.vtParameters.ModeEnum.ExtractPictures
+        vtParams.Mode = GlobalDefinitions.vtParameters.ModeEnum.Extract
         With vtParams.ExtractOptions
             .FrameIntervalSecs = 2.0
             .OutputAudioFile = DestWavPath
@@ -911,7 +911,7 @@ Public Class Project_Util
                         ' so the undo entry can restore them.
                         undo_VideoFile.SaveState(Project, 0)
                         Dim undo_MultiChn As New UndoState.ChannelOrder
-                        undo_MultiChn.UndoType = UndoState.UndoStateTypeENUM.MultipleChannels
+                        undo_MultiChn.UndoType = BriteRel.UndoStateTypeENUM.MultipleChannels
                         undo_MultiChn.SaveState(Project, 0)
 
                         If ExtractAudioOnly = False Then
@@ -924,11 +924,12 @@ Public Class Project_Util
                         End If
 
                         Dim ChannelID As Long
-                        Dim Undo_AddChannel As New UndoClass("add video to project", ChannelID, UndoState.UndoStateTypeENUM.Video, UndoClass.InternalType.None)
+                        Dim Undo_AddChannel As New UndoClass("add video to project", ChannelID, BriteRel.UndoStateTypeENUM.Video, UndoClass.InternalType.None)
 
                         If .ExitCode = 0 Then
                             'Add wav file to project:
                             ChannelID = Project.Edit.Track.AddNewMusicTrack()
+                            Undo_AddChannel.ChannelID = ChannelID
                             Project.AudioChannel(ChannelID).ChannelName = "Video"
                             Project.AudioChannel(ChannelID).IsVideoAudio = Not ExtractAudioOnly
                             'Place in first place:
@@ -947,7 +948,7 @@ Public Class Project_Util
 
                             Dim Undo_Channel As New UndoState.ChannelAdded
                             Undo_Channel.ChannelID = ChannelID
-                            Undo_Channel.UndoType = UndoState.UndoStateTypeENUM.Track
+                            Undo_Channel.UndoType = BriteRel.UndoStateTypeENUM.Track
                             Undo_Channel.SaveState(Project, ChannelID)
                             Undo_AddChannel.States.Add(Undo_Channel)
                         End If
@@ -957,6 +958,7 @@ Public Class Project_Util
                         Project.Undo.AddUndo(Undo_AddChannel)
 
                         Project.RaiseEvent_ProjectLengthChanged(Me)
+                        AddVideoFile = True
                     End If
                 End With
             Else

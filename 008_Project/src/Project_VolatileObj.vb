@@ -8,6 +8,12 @@ Imports BriteRel
 
 Public Interface iChannelCommonProperties
     Sub SetHeight(ByVal NewHeight As Integer)
+    Property Selected() As Boolean
+    ReadOnly Property iID() As Long
+    Property Title() As String
+    Property Visible() As Boolean
+    Property EventsColorRGB() As Integer
+    Property EditMode() As GlobalDefinitions.Definitions.EditModeENUM
 End Interface
 
 ''' <summary>
@@ -133,7 +139,7 @@ Public Class Project_ChannelsLink
                     ' capture and is of type SignalSettings.
                     Dim UndoObj As UndoClass = wProject.Undo.LastUndoObj
                     If UndoObj.GetHashCode <> LastUndoHash Then
-                        If UndoObj.UndoType <> Project.UndoState.UndoStateTypeENUM.SignalSettings Then Continue For
+                        If UndoObj.UndoType <> BriteRel.UndoStateTypeENUM.SignalSettings Then Continue For
                     Else
                         Continue For
                     End If
@@ -324,7 +330,7 @@ Public Class PropertyListClass
     ''' The getter returns "" for a missing name, the same as for an empty value; PropertyExists
     ''' tells them apart. The setter only changes an existing entry and ignores a missing name.
     ''' </summary>
-    Public Property [Property](ByVal Name As String) As String
+    Default Public Property [Property](ByVal Name As String) As String
         Get
             For Each pw As PropertyClass In Properties
                 If pw.PropertyName = Name Then

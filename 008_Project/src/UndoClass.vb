@@ -1,4 +1,5 @@
 Imports System.Xml.Serialization
+Imports BriteRel
 
 Public Class SelectedClipsGain
     Implements IComparable(Of SelectedClipsGain)
@@ -100,11 +101,11 @@ End Class
 Public Class UndoClass
     Public States As New List(Of UndoState.UndoState_ParentClass)
     Public Title As String
-    Public UndoType As UndoState.UndoStateTypeENUM
+    Public UndoType As BriteRel.UndoStateTypeENUM
     Public InternalTypeID As InternalType
     Public ChannelID As Long
 
-    Public Sub New(Title As String, ChannelID As Long, UndoType As UndoState.UndoStateTypeENUM, TypeID As InternalType)
+    Public Sub New(Title As String, ChannelID As Long, UndoType As BriteRel.UndoStateTypeENUM, TypeID As InternalType)
         Me.Title = Title
         Me.UndoType = UndoType
         Me.ChannelID = ChannelID
@@ -333,7 +334,7 @@ Namespace UndoState
             If TypeOf (Chn) Is AudioChannel Then
                 Dim AudChn As AudioChannel = Chn
                 AudChn.AudioEngineChannel.Automation_LockChannel()
-                For A = 0 To AudChn.Automation.Count
+                For A = 0 To AudChn.Automation.Count - 1
                     Dim ObjInList = AudChn.Automation(A)
                     If ObjInList.ID = Me.AutomationID Then
                         AudChn.Automation(A) = Me.copyObj
@@ -345,7 +346,7 @@ Namespace UndoState
             ElseIf TypeOf (Chn) Is MidiChannel Then
                 Dim MidChn As MidiChannel = Chn
                 MidChn.AudioEngineChannel.Automation_LockChannel()
-                For A = 0 To MidChn.Automation.Count
+                For A = 0 To MidChn.Automation.Count - 1
                     Dim ObjInList = MidChn.Automation(A)
                     If ObjInList.ID = Me.AutomationID Then
                         MidChn.Automation(A) = Me.copyObj

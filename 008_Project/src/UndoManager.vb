@@ -9,7 +9,7 @@ Public Class UndoManager
     Public Event evUpdateUndoRedoList()
     Public Event evDoBackup()
     ''' <summary>
-    ''' Set on every AddUndo; this class never clears it.
+    ''' Set on every AddUndo, DoUndo and DoRedo; this class never clears it.
     ''' </summary>
     Public UndoAdded As Boolean
     Public TotalUndoCount As Integer
@@ -89,6 +89,7 @@ Public Class UndoManager
             Dim Stat = UndoList.Pop
             Dim OppStat = CreateOppositeFromUndo(Stat)
             RedoList.Push(OppStat)
+            UndoAdded = True
             For Each UndoPart In Stat.States
                 ' -1 is passed as the caller ID, so each state restores against the channel ID
                 ' it stored itself.
@@ -159,6 +160,7 @@ Public Class UndoManager
             Dim redoStat = RedoList.Pop
             Dim undoStat = CreateOppositeFromUndo(redoStat)
             UndoList.Push(undoStat)
+            UndoAdded = True
             For Each state In redoStat.States
                 state.RestoreState(Project, -1)
             Next

@@ -28,6 +28,7 @@ Public Class VSTUtil
                     ' The channel the menu is shown for is left out, so effects are only
                     ' offered from other channels.
                     If ChnID <> ChannelID Then
+                        mnuPar = Nothing
                         Dim BaseChn As Object = .Channel(ChnID)
                         If TypeOf (BaseChn) Is AudioChannel Then
                             Dim Chn As AudioChannel = CType(BaseChn, AudioChannel)

@@ -351,6 +351,7 @@ Namespace SaveFiles
 			Public MonitorInput As Boolean
 			Public IsMusicChannel As Boolean
 			Public IsVideoAudio As Boolean
+			Public Type As Project.AudioChannel.AudioChannelType
 
 			Public FXList As New List(Of FxInfo)
 			Public EventsList As New List(Of AudioEngine.WaveEventClass)
@@ -427,8 +428,11 @@ LoadVerifyPaths:
 				Throw New Exception("Project is empty")
 			End If
 
-			TrackEditor.AlignXValue = TrackEditorAlign
-			TrackEditor.UseMultipleInput = ProjectSettings.MultipleInputs
+			' An inspected project leaves the open editor's settings alone.
+			If Not InspectMode Then
+				TrackEditor.AlignXValue = TrackEditorAlign
+				TrackEditor.UseMultipleInput = ProjectSettings.MultipleInputs
+			End If
 			wProject = Project
 			wProject.Paths.SetMainPath(Path.GetDirectoryName(ProjectFilePath), False)
 			'restore project settings values

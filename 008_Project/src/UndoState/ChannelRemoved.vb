@@ -4,7 +4,8 @@ Imports BriteRel.iCustomEventDefinitions
 Namespace UndoState
 ''' <summary>
 ''' Snapshot of a deleted audio track: effects, signal settings, events, aux sends, automation and
-''' channel fields, used to rebuild the track on undo. MIDI channels save and restore nothing here.
+''' channel fields, used to rebuild the track on undo. MIDI channels keep their signal, instrument,
+''' events, automation and channel fields.
 ''' </summary>
 Public Class ChannelRemoved
     Inherits UndoState_ParentClass
@@ -29,6 +30,9 @@ Public Class ChannelRemoved
     Private wEventsColorRGB As Integer = 1
     Private wTitleColorIndex As Integer = 1
     Private wHeightPixels As Integer
+    Private wType As AudioChannel.AudioChannelType
+    Private InstrumentSettings As New ChannelInstrumentSettings
+    Private wOutputInstrumentID As Long
 
     Sub New()
         StallsAudioEngine = True
@@ -107,6 +111,21 @@ Public Class ChannelRemoved
 
 
     Private Sub SaveMidiChannelSettings(ByVal Project As Project.ProjectClass, ByVal chn As MidiChannel)
+        SignalSettings.SaveState(Project, ChannelID)
+        InstrumentSettings.SaveState(Project, ChannelID)
+        Events.SaveState(Project, ChannelID)
+        For Each aobj In chn.Automation
+            Dim Newobj As New AutomationObjCopy
+            Newobj.AutomationID = aobj.ID
+            Newobj.SaveState(Project, ChannelID)
+            AutomationStates.Add(Newobj)
+        Next
+        wChannelNumber = chn.ChannelNumber
+        wChannelName = chn.ChannelName
+        wEventsColorRGB = chn.EventsColorRGB
+        wTitleColorIndex = chn.TitleColorIndex
+        wHeightPixels = chn.HeightPixels
+        wOutputInstrumentID = chn.OutputInstrumentID
     End Sub
 
     Private Sub RestoreAudioTrack(ByVal Project As Project.ProjectClass)
@@ -122,6 +141,9 @@ Public Class ChannelRemoved
             chn.TitleColorIndex = wTitleColorIndex
             chn.IsVideoAudio = IsVideoAudio
             chn.IsMusicChannel = IsMusicChannel
+            chn.InputDeviceVSTChannel = wInputVSTChannel
+            chn.InputDeviceID = wInputID
+            chn.SetHeight(wHeightPixels)
             Project.RaiseEvent_UpdateTracksView(Me)
 
             'signal
@@ -151,6 +173,26 @@ Public Class ChannelRemoved
     End Sub
 
     Private Sub RestoreMidiTrack(ByVal Project As Project.ProjectClass)
+        ' The new channel takes back the removed channel's ID, in its list and in ChannelsOrder.
+        Dim NewID As Long = Project.Edit.Track.AddNewMidiTrack()
+        Dim chn As MidiChannel = Project.MidiChannel(NewID)
+        chn.ID = ChannelID
+        Project.ChannelsOrder(Project.ChannelOrder(NewID)) = ChannelID
+        chn.ChannelName = wChannelName
+        chn.ChannelNumber = wChannelNumber
+        chn.EventsColorRGB = wEventsColorRGB
+        chn.TitleColorIndex = wTitleColorIndex
+        chn.SetHeight(wHeightPixels)
+        If wOutputInstrumentID <> 0 Then chn.OutputInstrumentID = wOutputInstrumentID
+        SignalSettings.RestoreState(Project, ChannelID)
+        InstrumentSettings.RestoreState(Project, ChannelID)
+        Events.RestoreState(Project, ChannelID)
+        chn.AudioEngineChannel.Automation_LockChannel()
+        For Each autoObj In AutomationStates
+            chn.Automation.Add(autoObj.copyObj)
+        Next
+        chn.AudioEngineChannel.Automation_UnLockChannel()
+        Project.RaiseEvent_UpdateTracksView(Me)
     End Sub
 
 End Class

@@ -107,7 +107,7 @@ Public Class EventsCopy
             ' An empty snapshot loads nothing. A plug-in that fails LoadVstEX is skipped and not
             ' added to the pool.
             If .Items.Count > 0 Then
-                For Each data In .Items
+                For Each data As AudioEngine.VSTDataSnapshot_Class.VSTData_Item_Class In .Items
                     Dim VSTpath As String = data.VSTPath
                     Dim VSTOBj As AudioEngine.VSTFx = VSTManager.Manager.GetVSTObj(VSTpath, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
                     If VSTUtil.LoadVstEX(VSTOBj, VSTpath, Project.GetHashCode) Then

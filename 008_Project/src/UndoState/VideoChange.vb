@@ -1,4 +1,5 @@
 Imports AudioEngine
+Imports BriteRel
 
 Namespace UndoState
 
