@@ -14,7 +14,7 @@ Public Class AtomsTypes
 
         Public Overrides Sub ConvertData()
             Dim mtLength As Int32 = MajorType.Length
-            ReDim Data(mtLength + 8 + CompatibleBrands.Length - 1)
+            ReDim Data(mtLength + 4 + CompatibleBrands.Length - 1)
             ' Written with no length prefix, so MajorType must be exactly four characters or the
             ' version field lands at the wrong offset.
             WriteStringToByteArray(MajorType)
@@ -31,6 +31,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New(wSampleRate As UInt32, wDurationInSamples As UInt32, UTCTime As UInt32)
+            Name = "mvhd"
+            DataStruct = New AtomDataStruct(wSampleRate, wDurationInSamples, UTCTime)
+        End Sub
 
         ''' <summary>
         ''' Pack:=1 means the marshaled size is exactly the sum of the field sizes, with field order
@@ -143,6 +147,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New(wDurationInSamples As UInt32, UTCTime As UInt32)
+            Name = "tkhd"
+            DataStruct = New AtomDataStruct(wDurationInSamples, UTCTime)
+        End Sub
 
 
         Public Overrides Sub ConvertData()
@@ -249,6 +257,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New(wSampleRate As UInt32, wDurationInSamples As UInt32, UTCTime As UInt32)
+            Name = "mdhd"
+            DataStruct = New AtomDataStruct(wSampleRate, wDurationInSamples, UTCTime)
+        End Sub
 
         Public Overrides Sub ConvertData()
             Dim wDataStructSize As Int32 = Runtime.InteropServices.Marshal.SizeOf(DataStruct)
@@ -302,6 +314,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New()
+            Name = "hdlr"
+            DataStruct = New AtomDataStruct(0)
+        End Sub
 
         Public Overrides Sub ConvertData()
             Dim wDataStructSize As Int32 = Runtime.InteropServices.Marshal.SizeOf(DataStruct)
@@ -384,6 +400,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New()
+            Name = "dref"
+            DataStruct = New AtomDataStruct(0)
+        End Sub
 
         Public Overrides Sub ConvertData()
             Dim wDataStructSize As Int32 = Runtime.InteropServices.Marshal.SizeOf(DataStruct)
@@ -432,6 +452,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New(wSampleRate As UInt32)
+            Name = "stsd"
+            DataStruct = New AtomDataStruct(wSampleRate)
+        End Sub
 
         Public Overrides Sub ConvertData()
             Dim wDataStructSize As Int32 = Runtime.InteropServices.Marshal.SizeOf(DataStruct)
@@ -507,6 +531,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New(wAvgBitRate As UInt32)
+            Name = "esds"
+            DataStruct = New AtomDataStruct(wAvgBitRate)
+        End Sub
 
         Public Overrides Sub ConvertData()
             Dim wDataStructSize As Int32 = Runtime.InteropServices.Marshal.SizeOf(DataStruct)
@@ -697,6 +725,10 @@ Public Class AtomsTypes
         Inherits AtomWriter.Node
 
         Public DataStruct As AtomDataStruct
+        Public Sub New()
+            Name = "stsc"
+            DataStruct = New AtomDataStruct(0)
+        End Sub
 
         ''' <summary>
         ''' Passes the six chunk fields through util.toUInt32 in place. NumberOfEntries and
@@ -712,12 +744,20 @@ Public Class AtomsTypes
         End Sub
 
         Public Overrides Sub ConvertData()
+            ' With a single chunk both entries would start at chunk 1: only one entry is written,
+            ' holding the last chunk's block count.
+            Dim SingleChunk As Boolean = DataStruct.LastChunkStartIndex = DataStruct.FirstChunkStartIndex
+            If SingleChunk Then
+                DataStruct.NumberOfEntries = util.toUInt32(1)
+                DataStruct.FirstSamplesPerChunk = DataStruct.LastSamplesPerChunk
+            End If
             Dim wDataStructSize As Int32 = Runtime.InteropServices.Marshal.SizeOf(DataStruct)
             ReDim Data(wDataStructSize - 1)
             Dim wPtr As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal(wDataStructSize)
             Runtime.InteropServices.Marshal.StructureToPtr(DataStruct, wPtr, True)
             Runtime.InteropServices.Marshal.Copy(wPtr, Data, 0, wDataStructSize)
             Runtime.InteropServices.Marshal.FreeHGlobal(wPtr)
+            If SingleChunk Then ReDim Preserve Data(19)
         End Sub
 
 
@@ -771,6 +811,10 @@ Public Class AtomsTypes
 
         Public BlockSizeArray As UInt32()
         Public DataStruct As AtomDataStruct
+        Public Sub New(wTotalBlocks As UInt32)
+            Name = "stsz"
+            DataStruct = New AtomDataStruct(wTotalBlocks)
+        End Sub
 
         Public Overrides Sub ConvertData()
             ' A missing array throws. An empty array yields only the 12-byte header.
@@ -970,12 +1014,12 @@ Public Class AtomsTypes
         End Function
 
         Private Function Write_ilst_Tags() As Boolean
-            Dim wTotalTagsTextLength As Int32 = tagTitle.Length + tagArtist.Length + tagAlbum.Length + tagGenre.Length + tagYear.Length + tagComment.Length + tagEncodedBy.Length
+            Dim wTotalTagsTextLength As Int32 = System.Text.Encoding.UTF8.GetByteCount(tagTitle + tagArtist + tagAlbum + tagGenre + tagYear + tagComment + tagEncodedBy)
             ' Returns False only when every text tag is empty and tagTrackN is 0. A tagTotalTracks
             ' value on its own produces no tag.
             If wTotalTagsTextLength + tagTrackN = 0 Then Return False 'if no tags return False
             ' Worst-case tag overhead is 7 text tags × 24 + 32 for trkn = 200 bytes. This is well
-            ' under the 1000 spare bytes, provided one byte is written per character.
+            ' under the 1000 spare bytes; the text is counted in its UTF-8 bytes.
             ReDim Data(wTotalTagsTextLength + 1000)  'will auto increase, just plenty space
 
             ' Tags are written in this fixed order, so the byte layout of ilst follows this
@@ -985,7 +1029,7 @@ Public Class AtomsTypes
             Tag_WriteString(tagAlbum, Chr(&HA9) + "alb")
             ' Track number 0 means no trkn tag at all, even if a total is set.
             If tagTrackN <> 0 Then Tag_WriteTrackNumber(tagTrackN, tagTotalTracks)
-            Tag_WriteString(tagGenre, "gnre")
+            Tag_WriteString(tagGenre, Chr(&HA9) + "gen")
             Tag_WriteString(tagYear, Chr(&HA9) + "day")
             Tag_WriteString(tagComment, Chr(&HA9) + "cmt")
             Tag_WriteString(tagEncodedBy, Chr(&HA9) + "too")
@@ -997,16 +1041,17 @@ Public Class AtomsTypes
             ' Empty strings add no tag, so an unset field never produces an empty entry.
             If Text = "" Then Exit Sub
             ' The 24 bytes are the tag size, tag name, data-box size, "data", type and locale, at
-            ' 4 bytes each. The size counts Text.Length characters, so it matches the bytes
-            ' written only if WriteStringToByteArray emits one byte per character.
-            Dim tagLength As Int32 = Text.Length + 24
+            ' 4 bytes each. Type 1 means UTF-8 text, so the size counts the UTF-8 bytes.
+            Dim TextBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(Text)
+            Dim tagLength As Int32 = TextBytes.Length + 24
             WriteInt32ToByteArray(tagLength)
             WriteStringToByteArray(tagName)
             WriteInt32ToByteArray(tagLength - 8)
             WriteStringToByteArray("data")
             WriteInt32ToByteArray(1)
             WriteInt32ToByteArray(0)
-            WriteStringToByteArray(Text)
+            Array.Copy(TextBytes, 0, Data, Data_WritePos, TextBytes.Length)
+            Data_WritePos += TextBytes.Length
         End Sub
 
         Private Sub Tag_WriteTrackNumber(TrackN As Int32, TotalTracks As Int32)
@@ -1020,7 +1065,7 @@ Public Class AtomsTypes
             WriteInt32ToByteArray(0)
             WriteInt32ToByteArray(0)
             WriteInt32ToByteArray(TrackN)
-            WriteInt32ToByteArray(TotalTracks)
+            WriteInt32ToByteArray(TotalTracks << 16)
         End Sub
     End Class
 

@@ -64,6 +64,16 @@ Public Class MP4Encoder
     Public CancelEncoding As Boolean
 
     ''' <summary>
+    ''' The input format is the only one WaveFileReader admits: stereo, 44100 Hz.
+    ''' </summary>
+    Public Sub New()
+        CLSID_AACMFTEncoder = New Guid("93AF0C51-2275-45d2-A35B-F2BA21CAED00")
+        wAudioChannels = 2
+        wSampleRate = 44100
+        RawDataBlockSize_List = New List(Of Integer)
+    End Sub
+
+    ''' <summary>
     ''' Wraps one IMFSample holding a single memory buffer of 16-bit PCM, with duration and time in
     ''' 100-nanosecond units.
     ''' </summary>
@@ -155,7 +165,7 @@ Public Class MP4Encoder
                     ' Detaching the buffer first leaves the sample with no reference to the buffer
                     ' being released.
                     wSAMPLE.RemoveAllBuffers()
-                    Marshal.ReleaseComObject(wBuffer)
+                    If Marshal.IsComObject(wBuffer) Then Marshal.ReleaseComObject(wBuffer)
                     wBuffer = Nothing
                     wSAMPLE = Nothing
                 End If
@@ -282,6 +292,9 @@ InputSampleLoop:
             hr = mft.ProcessInput(0, Buffer1.wSAMPLE, 0)
             MFError.ThrowExceptionForHR(hr)
             Me.wCurSamplePos += Me.InputBufferSamples
+            ' After the last buffer the encoder is drained, so the output loop below also collects
+            ' the frames it still holds.
+            If Me.wCurSamplePos > lDuration Then mft.ProcessMessage(Transform.MFTMessageType.CommandDrain, Nothing)
 
             Do
                 hr = mft.GetOutputStatus(mFlags)
@@ -432,9 +445,11 @@ InputSampleLoop:
         Return True
     End Function
     ''' <summary>
-    ''' Creates the COM object for the CLSID; an unregistered CLSID throws.
+    ''' Creates the COM object for the CLSID; an unregistered CLSID throws. Where there is no COM
+    ''' (Unix), the stand-in AAC encoder transform is created.
     ''' </summary>
     Public Function CreateMFT(ByRef wGuid As Guid) As IMFTransform
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Return New AACEncoderMFT
         Dim newMFT As IMFTransform = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(wGuid)), IMFTransform)
         Return newMFT
     End Function

@@ -44,9 +44,9 @@ Public Class MP4Writer
     Dim ChunksOffset As UInteger()
 
     ''' <summary>
-    ''' Scales the largest block to bits per second as SampleRate * 8 * Channels * (maxLen / 1024).
-    ''' A 768-byte block at 44100 Hz stereo gives 44100 * 16 * 0.75 = 529200. Returns 0 when the
-    ''' list is Nothing or empty.
+    ''' Scales the largest block to bits per second as SampleRate * 8 * (maxLen / 1024); one block
+    ''' holds all channels. A 768-byte block at 44100 Hz gives 44100 * 8 * 0.75 = 264600. Returns 0
+    ''' when the list is Nothing or empty.
     ''' </summary>
     Private ReadOnly Property MaximumBitRate() As UInteger
         Get
@@ -58,16 +58,16 @@ Public Class MP4Writer
             Dim LockedBlocks As Double = maxLen / AACBlockPCMSamples
             Dim MaximumBitRateValue As UInteger
 
-            MaximumBitRateValue = Me.SampleRate * 8 * Me.Channels * LockedBlocks
+            MaximumBitRateValue = Me.SampleRate * 8 * LockedBlocks
 
             Return MaximumBitRateValue
         End Get
     End Property
     ''' <summary>
     ''' Fills ChunksOffset with byte offsets relative to the start of AACData: entry 0 is 0, and
-    ''' after every 21 blocks a new entry holds the running total. If blocks remain, a final entry
-    ''' holds the total of all blocks and LastChunkSize is their count. For example, 50 blocks give
-    ''' entries 0, blocks 0-20, blocks 0-41 and blocks 0-49, with LastChunkSize 8 and a return of 4.
+    ''' after every 21 blocks a new entry holds the running total. LastChunkSize is the count of
+    ''' blocks in the last chunk. For example, 50 blocks give entries 0, blocks 0-20 and blocks
+    ''' 0-41, with LastChunkSize 8 and a return of 3.
     ''' </summary>
     Private Function FillChunksOffsetArray(ByRef LastChunkSize As Integer) As Integer
         Dim AACBlockSizeIndex As Integer
@@ -100,7 +100,7 @@ Public Class MP4Writer
             AACBlockSizeIndex += 1
         Loop
         If Not ChunkRawBlockCount = 0 Then
-            Me.ChunksOffset(ChunksOffsetIndex) = ChunkDataSizeByte
+            ChunksOffsetIndex -= 1
             LastChunkSize = ChunkRawBlockCount
         Else
             ' Reached only with no blocks: the single zero entry remains and 1 is returned.
@@ -266,7 +266,7 @@ Public Class MP4Writer
         Dim free As New AtomsTypes.free_Atom(5000)
         free.WriteToStream(wFileStream)
         ' The 8 covers the size and type fields of the mdat header.
-        AtomWriter.util.WriteUInt32ToStream(wFileStream, CType(Me.AACDataSizeBytes - 1 + 8, UInteger)) '-1 +8
+        AtomWriter.util.WriteUInt32ToStream(wFileStream, CType(Me.AACDataSizeBytes + 8, UInteger))
         AtomWriter.util.WriteANSIStringToStream(wFileStream, "mdat")
         ' File position of the first AAC byte; chunk offsets are relative until this is known.
         Dim MDAT_WRITTEN_POS As Integer = wFileStream.Position

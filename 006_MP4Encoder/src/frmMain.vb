@@ -67,7 +67,7 @@ Partial Public Class frmMain
                 Case MP4Encoder.AAC_AvgBytesPerSecondEnum.kbps192
                     mp4File.AverageBitrate = 192000
             End Select
-            mp4File.DurationInSamples = mp4EncoderObj.CurSamplePos
+            mp4File.DurationInSamples = Math.Min(mp4EncoderObj.CurSamplePos, ReaderObj.TotalSamples)
             'Set tags
             SetWriterTags(mp4File)
             'Save file
