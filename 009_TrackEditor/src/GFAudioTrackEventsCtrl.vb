@@ -242,14 +242,14 @@ Public Class GFAudioTrackEventsCtrl
                             ev_BeatN = ev_EndBeatN - 0.03
                             ev_DifMS = (Clock.GetSample_From_BeatN(wav.BeatPos, 0) - Clock.GetSample_From_BeatN(ev_BeatN, 0)) / Clock.SampleRate
                         End If
-                        resizeMode = ResizeModeENUM.ResizeLeft
+                        resizeMode = ResizeModeENUM.Left
                         GoTo proc
                     End If
                     If ResizeRight_AddBeats <> 0 Then 'resizing right
                         ev_BeatN = wav.BeatPos
                         ev_EndBeatN = wav.GetEndBeatN(Clock, 0) + ResizeRight_AddBeats
                         If ev_EndBeatN - ev_BeatN < 0.03 Then ev_EndBeatN = ev_BeatN + 0.03
-                        resizeMode = ResizeModeENUM.ResizeRight
+                        resizeMode = ResizeModeENUM.Right
                         GoTo proc
                     End If
                 End If
@@ -596,10 +596,10 @@ proc:           If ev_BeatN < ViewEndBeatN And ev_EndBeatN > ViewBeatPos Then
     End Sub
     Private Sub RightClicked(ByVal Sender As GFWaveformCtrl, ByVal X As Integer, ByVal Y As Integer)
         Dim wev As WaveEventClass
-        ' An unselected clip becomes selected, and others are cleared unless Shift is held. If the
+        ' An unselected clip becomes selected, and others are cleared unless Shift or Ctrl is held. If the
         ' clip was already selected, wev stays Nothing and evSelectionChanged receives Nothing.
         If Sender.Selected = False Then
-            If Util.IsShiftKeyPressed = False And Util.IsShiftKeyPressed = False Then
+            If Util.IsShiftKeyPressed = False And Util.IsCtrlKeyPressed = False Then
                 RaiseEvent evClearSelection()
             End If
             Sender.Selected = True
@@ -615,9 +615,9 @@ proc:           If ev_BeatN < ViewEndBeatN And ev_EndBeatN > ViewBeatPos Then
     End Sub
     Private Sub StartResize(ByVal Sender As GFWaveformCtrl, ByVal ResizeMode As ResizeModeENUM, ByVal X As Integer, ByVal Y As Integer)
         Select Case ResizeMode
-            Case ResizeModeENUM.ResizeLeft
+            Case ResizeModeENUM.Left
                 RaiseEvent evStartResizeLeft(Me, Sender.EventID, X, Y)
-            Case ResizeModeENUM.ResizeRight
+            Case ResizeModeENUM.Right
                 RaiseEvent evStartResizeRight(Me, Sender.EventID, X, Y)
         End Select
     End Sub

@@ -1,5 +1,6 @@
 Imports AudioEngine
 Imports GlobalDefinitions
+Imports GlobalDefinitions.Util
 Imports System.Math
 
 Public Class GFAutomationEditor
@@ -266,6 +267,20 @@ Public Class GFAutomationEditor
     Public Sub New()
         Me.PointRect = New Rectangle
         Me.LinePoints = New List(Of LinePointsClass)
+    End Sub
+
+    ''' <summary>
+    ''' The editor of one lane. It is shown at once: each automation's own Visible flag decides
+    ''' what is drawn.
+    ''' </summary>
+    Public Sub New(ByVal Owner As GFTrackEventsCtrlParentClass)
+        Me.New()
+        Me.Owner = Owner
+        Me.CommonPen = New Pen(Color.Black)
+        Me.PointRect = New Rectangle(0, 0, BriteRel.DPI.ScaleX(8), BriteRel.DPI.ScaleY(8))
+        Me.wFontDefault = New Font("Arial", BriteRel.DPI.ScaleY(10), FontStyle.Regular, GraphicsUnit.Pixel)
+        Me.wFontSel = New Font("Arial", BriteRel.DPI.ScaleY(10), FontStyle.Bold, GraphicsUnit.Pixel)
+        Me.Visible = True
     End Sub
 
     ''' <summary>

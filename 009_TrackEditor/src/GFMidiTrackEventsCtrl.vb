@@ -222,8 +222,11 @@ Public Class GFMidiTrackEventsCtrl
         End If
 
 
+        ' Note rectangles are relative to the view start and to the lane top (see UpdateEvents).
+        Dim NotesRect As Rectangle = wRect
+        NotesRect.Offset(CInt(-ViewBeatPos * PixelsPerBeat), -Rect.Top)
         For Each EV As EventClass In Events
-            If wRect.IntersectsWith(EV.Rect) Then
+            If NotesRect.IntersectsWith(EV.Rect) Then
                 If ShiftMode = ConsoleModifiers.Control Then
                     EV.Selected = Not EV.Selected
                 ElseIf ShiftMode = ConsoleModifiers.Shift Then
@@ -234,6 +237,7 @@ Public Class GFMidiTrackEventsCtrl
                 MidiEvent(EV.ID).Selected = EV.Selected
             End If
         Next
+        Redraw()
 
     End Sub
     ''' <summary>
@@ -844,11 +848,22 @@ Public Class GFMidiTrackEventsCtrl
     End Sub
 
 
+    ''' <summary>
+    ''' Note borders in container coordinates: note rectangles start right of the piano panel.
+    ''' </summary>
     Public Overrides Function GetEventsBordersList() As System.Collections.Generic.List(Of GFTrackEventsCtrlParentClass.EventXClass)
-        Throw New Exception("GFMidiTrackEventsCtrl::GetEventsBordersList not implemented")
+        Dim w As New List(Of EventXClass)
+        For Each EV As EventClass In Events
+            w.Add(New EventXClass(EV.Rect.Left + PianoPanel.Rect.Right, EV.ID, EventXClass.BorderEnum.Left))
+            w.Add(New EventXClass(EV.Rect.Right + PianoPanel.Rect.Right, EV.ID, EventXClass.BorderEnum.Right))
+        Next
+        Return w
     End Function
 
     Public Overrides Function GetEventXPos(ByVal EventID As Long) As Integer
-        Throw New Exception("GFMidiTrackEventsCtrl::GetEventXPos not implemented")
+        For Each EV As EventClass In Events
+            If EV.ID = EventID Then Return EV.Rect.Left + PianoPanel.Rect.Right
+        Next
+        Return GetEventXPos_NullResult
     End Function
 End Class

@@ -209,7 +209,7 @@ Public MustInherit Class GFTrackEventsCtrlParentClass
         Me.Clock = Clock
     End Sub
 
-    Public Sub Redraw()
+    Public Overrides Sub Redraw()
         Dim Cnt As BriteRel.GFControlContainer = FindContainer()
         Dim ClearRect As System.Drawing.Rectangle = Rect
         ' One pixel taller, so the row at Rect.Bottom, where a DrawRectangle outline ends, is

@@ -122,10 +122,10 @@ Public Class frmChnAutomationSetup
         ' visibility and e.NewValue holds the new one.
         Dim Aut As AutomationClass = Project.Util.GetAutomationObj(ChannelID, CType(Item.Tag, TagClass).AutomationID)
 
-        Dim undo As New Project.UndoClass("change automation visibility", ChannelID, Project.UndoState.UndoStateTypeENUM.AutomationChange, Project.UndoClass.InternalType.Normal)
+        Dim undo As New Project.UndoClass("change automation visibility", ChannelID, BriteRel.UndoStateTypeENUM.Automation, Global.Project.UndoClass.InternalType.None)
         Dim undoState As New Project.UndoState.AutomationObjCopy
         undoState.AutomationID = Aut.ID
-        undoState.UndoType = Project.UndoState.UndoStateTypeENUM.AutomationChange
+        undoState.UndoType = BriteRel.UndoStateTypeENUM.Automation
         undoState.SaveState(Project, ChannelID)
         undo.States.Add(undoState)
         Project.Undo.AddUndo(undo)
@@ -166,10 +166,10 @@ Public Class frmChnAutomationSetup
 
         Dim Aut As AutomationClass = Project.Util.GetAutomationObj(ChannelID, CType(Item.Tag, TagClass).AutomationID)
 
-        Dim undo As New Project.UndoClass("change automation color", ChannelID, Project.UndoState.UndoStateTypeENUM.AutomationChange, Project.UndoClass.InternalType.Normal)
+        Dim undo As New Project.UndoClass("change automation color", ChannelID, BriteRel.UndoStateTypeENUM.Automation, Global.Project.UndoClass.InternalType.None)
         Dim undoState As New Project.UndoState.AutomationObjCopy
         undoState.AutomationID = Aut.ID
-        undoState.UndoType = Project.UndoState.UndoStateTypeENUM.AutomationChange
+        undoState.UndoType = BriteRel.UndoStateTypeENUM.Automation
         undoState.SaveState(Project, ChannelID)
         undo.States.Add(undoState)
         Project.Undo.AddUndo(undo)
@@ -189,10 +189,10 @@ Public Class frmChnAutomationSetup
         End If
 
         Dim Item As ListViewItem = ListView1.SelectedItems(0)
-        Dim undo As New Project.UndoClass("remove automation", ChannelID, Project.UndoState.UndoStateTypeENUM.AutomationChange, Project.UndoClass.InternalType.Normal)
+        Dim undo As New Project.UndoClass("remove automation", ChannelID, BriteRel.UndoStateTypeENUM.Automation, Global.Project.UndoClass.InternalType.None)
         ' The whole list is snapshotted because removal changes the list, not a single lane.
         Dim undoState As New Project.UndoState.AutomationListCopy
-        undoState.UndoType = Project.UndoState.UndoStateTypeENUM.AutomationChange
+        undoState.UndoType = BriteRel.UndoStateTypeENUM.Automation
         undoState.SaveState(Project, ChannelID)
         undo.States.Add(undoState)
         Project.Undo.AddUndo(undo)
@@ -286,9 +286,9 @@ Public Class frmChnAutomationSetup
         If Arr.Count >= 4 Then Extra = CInt(Arr(3))
 
         ' Snapshot taken before the add, so undo restores the list without the new lane.
-        Dim undo As New Project.UndoClass("add automation", ChannelID, Project.UndoState.UndoStateTypeENUM.AutomationChange, Project.UndoClass.InternalType.Normal)
+        Dim undo As New Project.UndoClass("add automation", ChannelID, BriteRel.UndoStateTypeENUM.Automation, Global.Project.UndoClass.InternalType.None)
         Dim undoState As New Project.UndoState.AutomationListCopy
-        undoState.UndoType = Project.UndoState.UndoStateTypeENUM.AutomationChange
+        undoState.UndoType = BriteRel.UndoStateTypeENUM.Automation
         undoState.SaveState(Project, ChannelID)
         undo.States.Add(undoState)
         Project.Undo.AddUndo(undo)

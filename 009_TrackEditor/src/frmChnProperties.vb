@@ -23,7 +23,7 @@ Public Class frmChnProperties
     Public ChannelID As Long
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
-        Dim undo = New UndoClass("change channel properties", 0, CType(102, UndoState.UndoStateTypeENUM), CType(0, UndoClass.InternalType))
+        Dim undo = New UndoClass("change channel properties", 0, CType(102, BriteRel.UndoStateTypeENUM), CType(0, UndoClass.InternalType))
         For Each state In UndoStates
             undo.States.Add(state)
         Next

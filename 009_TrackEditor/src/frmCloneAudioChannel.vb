@@ -31,26 +31,26 @@ Public Class frmCloneAudioChannel
 
         Dim srcCHannel As Project.AudioChannel = Project.AudioChannel(SrcChannelID)
         Select Case srcCHannel.Type
-            Case Global.Project.AudioChannel.AudioChannelType.Auxiliar
+            Case Global.Project.AudioChannel.AudioChannelType.Aux
                 DstChannelID = Project.Edit.Track.AddNewAuxiliar()
-            Case Global.Project.AudioChannel.AudioChannelType.Audio
+            Case Global.Project.AudioChannel.AudioChannelType.Input
                 If srcCHannel.IsMusicChannel Then
                     DstChannelID = Project.Edit.Track.AddNewMusicTrack()
                 Else
                     DstChannelID = Project.Edit.Track.AddNewAudioTrack()
                 End If
-            Case Global.Project.AudioChannel.AudioChannelType.SoundGroup
+            Case Global.Project.AudioChannel.AudioChannelType.SubGroup
                 DstChannelID = Project.Edit.Track.AddNewSubGroup()
         End Select
 
         Dim dstChannel As Project.AudioChannel = Project.AudioChannel(DstChannelID)
 
         'Añadimos undo
-        Dim Undo As New Project.UndoClass("clone channel", DstChannelID, Global.Project.UndoState.UndoStateTypeENUM.Channel_Added, Global.Project.UndoClass.InternalType.Action)
+        Dim Undo As New Project.UndoClass("clone channel", DstChannelID, BriteRel.UndoStateTypeENUM.Track, Global.Project.UndoClass.InternalType.None)
         ' the action 
         Dim TrackStateAdd = New Project.UndoState.ChannelAdded
         TrackStateAdd.ChannelID = DstChannelID
-        TrackStateAdd.UndoType = Global.Project.UndoState.UndoStateTypeENUM.Channel_Added
+        TrackStateAdd.UndoType = BriteRel.UndoStateTypeENUM.Track
         ' The undo entry is recorded as soon as the channel exists, before any content is copied
         ' into it.
         TrackStateAdd.SaveState(Project, DstChannelID)
@@ -70,6 +70,7 @@ Public Class frmCloneAudioChannel
             Dim tempPath As String = Project.Paths.GetTempPath()
             If tempPath = "" Then
                 MsgBox("Error copying inserts. Can't create temp folder", MsgBoxStyle.Exclamation)
+                Project.ResumeEngine(oldStalled)
                 Exit Sub
             End If
             tempPath += "\cloneChannel"

@@ -19,8 +19,8 @@ Partial Public Class frmTrackEditor
     ''' </summary>
     Private Class ChannelData
 
-        Public AudioChannel As AudioChannel
-        Public MidiChannel As MidiChannel
+        Public AudioChannel As Project.AudioChannel
+        Public MidiChannel As Project.MidiChannel
 
         Public TrackEventsCtrl As GFTrackEventsCtrlParentClass
         Public TrackSettingsCtrl As New GFTrackEditSettingsCtrl
@@ -200,20 +200,6 @@ Partial Public Class frmTrackEditor
         Both
     End Enum
 
-#Region "VideoBar"
-    Private Structure ChannelCtrl_VerticalResize_STRUCT
-        Public Resizing As Boolean
-        Public StartY As Integer
-        Public Sender As Object
-        Public PrevCursorY As Integer
-        Public ChannelID As Integer
-    End Structure
-    Private Structure ChannelCtrl_VerticalMove_STRUCT
-        Public ChannelID As Long
-        Public Moving As Boolean
-        Public PrevCursorY As Integer
-    End Structure
-#End Region
 
 #Region "Properties"
 
@@ -232,13 +218,13 @@ Partial Public Class frmTrackEditor
     ''' </summary>
     Private Sub wProject_VideoObjectMessage(ByVal Sender As Object, ByVal Message As Project.Project_VideoInfo.MessagesEnum, ByVal MessageData As Object) Handles wProject.VideoObjectMessage
         Select Case Message
-            Case Project_VideoInfo.MessagesEnum.StartPlayback
+            Case Project_VideoInfo.MessagesEnum.PlaybackStart
                 If Me.wfrmVideo IsNot Nothing Then Me.ifrmVideo.StartPlayback()
 
-            Case Project_VideoInfo.MessagesEnum.StopPlayback
+            Case Project_VideoInfo.MessagesEnum.PlaybackStop
                 If Me.wfrmVideo IsNot Nothing Then Me.ifrmVideo.StopPlayback()
 
-            Case Project_VideoInfo.MessagesEnum.VideoBitmapHeightChanged
+            Case Project_VideoInfo.MessagesEnum.VideoBarChanged
                 ' The bar height follows the snapshot height. The track container sits one pixel
                 ' below the bar, or below the ruler when the bar is hidden, and the resize handler
                 ' then lays out the rest.
@@ -252,14 +238,14 @@ Partial Public Class frmTrackEditor
                 End If
                 frmTrackEditor_Resize(Me, Nothing)
 
-            Case Project_VideoInfo.MessagesEnum.VideoUpdatePreviewSize
+            Case Project_VideoInfo.MessagesEnum.VideoShowWindow
                 ' Forces the bar on and reopens the preview through the VideoFileChanged path.
                 ' Clearing the cached strip makes the next paint rebuild it.
                 Me.Project.Video.ShowVideoBar = True
-                wProject_VideoObjectMessage(Nothing, Project_VideoInfo.MessagesEnum.VideoFileChanged, Nothing)
+                wProject_VideoObjectMessage(Nothing, Project_VideoInfo.MessagesEnum.VideoChanged, Nothing)
                 Me.VideoBar_CacheBitmap = Nothing
 
-            Case Project_VideoInfo.MessagesEnum.VideoFileChanged
+            Case Project_VideoInfo.MessagesEnum.VideoChanged
                 ' Any open preview is closed before a new one is made. An empty file path leaves
                 ' no preview at all.
                 If Me.wfrmVideo IsNot Nothing Then
@@ -295,18 +281,18 @@ Partial Public Class frmTrackEditor
                 ' and starts, so the picture matches the audio.
                 If Me.Project.IsPlayingOrRecording Then
                     Me.ifrmVideo.Seek(Me.Project.Cursor.PositionSECS)
-                    wProject_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.StartPlayback, Nothing)
+                    wProject_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.PlaybackStart, Nothing)
                 End If
                 ' ErrorString may hold a non-fatal warning even after a successful load.
                 If Me.ifrmVideo.ErrorString <> "" Then MsgBox(Me.ifrmVideo.ErrorString, vbExclamation, "Warning")
 
-            Case Project_VideoInfo.MessagesEnum.VideoUnloadFile
+            Case Project_VideoInfo.MessagesEnum.VideoCloseWindow
                 If Me.wfrmVideo IsNot Nothing Then
                     Me.wfrmVideo.Close()
                     Me.wfrmVideo = Nothing
                 End If
 
-            Case Project_VideoInfo.MessagesEnum.PositionChanged
+            Case Project_VideoInfo.MessagesEnum.PosChanged
                 ' Seeks only while stopped; during playback the preview runs on its own after
                 ' StartPlayback.
                 If Me.wfrmVideo IsNot Nothing AndAlso Me.wProject.IsPlayingOrRecording = False Then
@@ -426,13 +412,13 @@ Partial Public Class frmTrackEditor
         Me.Project.Video.SnapZoomIn()
         ' Zooming changes the snapshot height, so the height message is raised to resize and
         ' relayout the bar.
-        Me.Project.RaiseEvent_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.VideoBitmapHeightChanged, Nothing)
+        Me.Project.RaiseEvent_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.VideoBarChanged, Nothing)
     End Sub
 
     Private Sub btnVideoBarZoomOut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnVideoBarZoomOut.Click
         If Me.Project Is Nothing Then Return
         Me.Project.Video.SnapZoomOut()
-        Me.Project.RaiseEvent_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.VideoBitmapHeightChanged, Nothing)
+        Me.Project.RaiseEvent_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.VideoBarChanged, Nothing)
     End Sub
 
     ''' <summary>

@@ -14,8 +14,6 @@ Partial Public Class frmTrackEditor
     Public Event PlayerSeekRelative As PlayerSeekRelativeEventHandler
     Public Event ClipGainShortCut As ClipGainShortCutEventHandler
 
-    Private Property VUMeterTimer As System.Windows.Forms.Timer
-    Private Property PlaybackCursor As Project.PlaybackCursor
 #End Region
 
 #Region "Properties"
@@ -168,7 +166,7 @@ Partial Public Class frmTrackEditor
     End Sub
 
     Private Sub evTrackSettingsClicked(ByVal Sender As GFTrackEditSettingsCtrl, ByVal Button As KeyEventArgs)
-        Dim gChannel As Project.IChannel = Me.Project.Channel(Sender.ChannelID)
+        Dim gChannel As Object = Me.Project.Channel(Sender.ChannelID)
 
 
         Dim gAudioChannel = TryCast(gChannel, Project.AudioChannel)

@@ -98,7 +98,7 @@ Partial Public Class frmTrackEditor
                 wChnData.TrackEventsCtrl.SourceChannelID = wMidiChannel.ID
                 wChnData.TrackEventsCtrl.ViewBeatPos = ViewBeatPos
             End If
-            AddHandler_iGFTrackEventCtrl(CType(wChnData.TrackEventsCtrl, Project.ProjectInterfaces.iGFTrackEventCtrl))
+            AddHandler_iGFTrackEventCtrl(CType(wChnData.TrackEventsCtrl, iGFTrackEventCtrl))
             With wChnData.TrackEventsCtrl
                 .Rect.Y = wTop
                 .Rect.X = EventsStartX
@@ -128,9 +128,11 @@ Partial Public Class frmTrackEditor
             If wIsAudio = True Then
                 ' Audio channels restore their stored edit mode. MIDI channels always open in
                 ' Events mode with automation not editable.
-                wChnData.TrackSettingsCtrl.SetEditMode(wSrcCommon.EditMode)
-                wChnData.TrackEventsCtrl.AutomationEditable = True
-                wChnData.TrackEventsCtrl.EventsEditable = True
+                Dim wEditMode As GFTrackEditSettingsCtrl.EditModeENUM = wSrcCommon.EditMode
+                wChnData.TrackSettingsCtrl.SetEditMode(wEditMode)
+                ' The same mapping as evChangeEditMode.
+                wChnData.TrackEventsCtrl.AutomationEditable = (wEditMode = GFTrackEditSettingsCtrl.EditModeENUM.All OrElse wEditMode = GFTrackEditSettingsCtrl.EditModeENUM.Auto)
+                wChnData.TrackEventsCtrl.EventsEditable = (wEditMode = GFTrackEditSettingsCtrl.EditModeENUM.All OrElse wEditMode = GFTrackEditSettingsCtrl.EditModeENUM.Events)
                 wChnData.AudioController.Redraw()
             Else
                 wChnData.TrackSettingsCtrl.SetEditMode(GFTrackEditSettingsCtrl.EditModeENUM.Events)
@@ -381,9 +383,9 @@ Partial Public Class frmTrackEditor
                 Case GFTrackEditSettingsCtrl.NewSizeEnum.Huge
                     wProject.MidiChannel(wID).SetHeight(wChannelData.MidiController.HeightHuge)
                 Case GFTrackEditSettingsCtrl.NewSizeEnum.Expand
-                    wProject.MidiChannel(wID).SetHeight(wChannelData.AudioController.GetNextHeight)
+                    wProject.MidiChannel(wID).SetHeight(wChannelData.MidiController.GetNextHeight)
                 Case GFTrackEditSettingsCtrl.NewSizeEnum.Collapse
-                    wProject.MidiChannel(wID).SetHeight(wChannelData.AudioController.GetPreviousHeight)
+                    wProject.MidiChannel(wID).SetHeight(wChannelData.MidiController.GetPreviousHeight)
             End Select
 
 
@@ -503,7 +505,10 @@ Partial Public Class frmTrackEditor
         Dim wBottom As Integer = 0
         Dim wTop As Integer = 0
         Dim wChnCnt As Integer = 0
-        For Each wChnData As ChannelData In Channels
+        ' Rows are walked in the order they are shown.
+        For Each wChnID As Long In wProject.ChannelsOrder
+            Dim wChnData As ChannelData = GetChannelData(wChnID)
+            If wChnData Is Nothing Then Continue For
             wTop = wBottom
             wBottom += wChnData.Controller.Rect.Height
             Dim wFound As Boolean = False

@@ -120,7 +120,7 @@ ResizeLeftOrRight:
         Dim U As New Project.UndoClass()
         Dim UndoStates_Added As Boolean = False
         U.ChannelID = Me.pvDragDropChannelID
-        U.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChangeEventsOrAutomation
+        U.UndoType = BriteRel.UndoStateTypeENUM.Events
         U.Title = "add event(s)"
         ' This converts the drop X into a beat. For example, ViewBeatPos 8, tX 120 and 40 pixels
         ' per beat give beat 11. With AlignXValue 0.5, a beat of 11.3 rounds down to 11.0.
@@ -178,7 +178,7 @@ ResizeLeftOrRight:
             Dim PntX As Integer = PntAbs.X
             For Each CD As ChannelData In Channels
                 If Not CD.IsAudioChannel Then Continue For
-                If CD.AudioChannel.Type <> Global.Project.AudioChannel.AudioChannelType.Normal Then Continue For
+                If CD.AudioChannel.Type <> Global.Project.AudioChannel.AudioChannelType.Input Then Continue For
                 ' The Y is made relative to PanelContainer, in the same space as the control
                 ' rectangles. Only audio channels of Normal type accept a drop, and the ID found
                 ' here is the one DragDrop uses.
@@ -451,7 +451,7 @@ RestartSearch:
 #End Region
 
     Private Sub Panel3_Paint(ByVal sender As System.Windows.Forms.Panel, _
-        ByVal e As System.Windows.Forms.PaintEventArgs)
+        ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel2.Paint, Panel3.Paint
         e.Graphics.DrawLine(BottomPanel_Pen, 0, 0, sender.ClientRectangle.Width, 0)
     End Sub
 
@@ -475,7 +475,7 @@ RestartSearch:
         UpdateChannelsControls()
 
     End Sub
-    WriteOnly Property UseMultipleInput() As Boolean
+    WriteOnly Property UseMultipleInput() As Boolean Implements iTrackEditorForm.UseMultipleInput
         Set(ByVal value As Boolean)
             BriteRel.Settings.ShowInOutSettings = value
         End Set

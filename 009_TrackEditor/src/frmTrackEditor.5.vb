@@ -101,9 +101,9 @@ Partial Public Class frmTrackEditor
         If GlobalContextMenu_ClickedItem = "" Then Exit Sub
         Select Case LCase(GlobalContextMenu_ClickedItem)
             Case "cut"
-                CType(wProject.Util.ActiveEventsCtrl, GFTrackEventsCtrl).Button_Cut_Click(Nothing, Nothing)
+                ProjectClass.Clipboard.Copy(True, wMode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush)
             Case "copy"
-                CType(wProject.Util.ActiveEventsCtrl, GFTrackEventsCtrl).Button_Copy_Click(Nothing, Nothing)
+                ProjectClass.Clipboard.Copy(False, wMode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush)
             Case "delete"
                 DeleteSelectedEvents()
             Case "split"
@@ -124,7 +124,7 @@ Partial Public Class frmTrackEditor
 
                 UndoObj = New Project.UndoClass
                 UndoObj.ChannelID = 0
-                UndoObj.UndoType = Global.Project.UndoState.UndoStateTypeENUM.EventChanged
+                UndoObj.UndoType = BriteRel.UndoStateTypeENUM.Events
                 UndoObj.Title = "change event properties"
 
                 oEventsUndoState = New Project.UndoState.EventsCopy
@@ -150,7 +150,7 @@ Partial Public Class frmTrackEditor
                 pvCrossfadeSelectedEvents()
 
             Case "mute"
-                Dim l As List(Of Long) = wProject.Edit.Events.Mute_SelectedClips(Not MuteMnu.Checked)
+                Dim l As List(Of Long) = wProject.Edit.Events.Mute_SelectedClips(Not MuteMnu.Checked, True)
                 For Each id As Long In l
                     'this will update the common state of mute on the channel mute button 
                     wProject.RaiseEvent_UpdateEventsView(Nothing, id)
@@ -195,7 +195,7 @@ Partial Public Class frmTrackEditor
 
             Dim UndoObj As New Project.UndoClass
             UndoObj.ChannelID = 0
-            UndoObj.UndoType = Global.Project.UndoState.UndoStateTypeENUM.EventChanged
+            UndoObj.UndoType = BriteRel.UndoStateTypeENUM.Events
             UndoObj.Title = "mute event(s)"
 
             For Each oChannelData As ChannelData In Channels
@@ -231,7 +231,7 @@ Partial Public Class frmTrackEditor
     Private Sub pvCrossfadeSelectedEvents()
         Dim UndoObj As New Project.UndoClass
         UndoObj.ChannelID = 0
-        UndoObj.UndoType = Global.Project.UndoState.UndoStateTypeENUM.EventChanged
+        UndoObj.UndoType = BriteRel.UndoStateTypeENUM.Events
         UndoObj.Title = "Crossfade event(s)"
 
         ' Every channel with selected events is snapshotted before the crossfade. That is the
@@ -283,7 +283,7 @@ Partial Public Class frmTrackEditor
 
                 Dim UndoObj As New Project.UndoClass
                 UndoObj.ChannelID = Sender.SourceChannelID
-                UndoObj.UndoType = Global.Project.UndoState.UndoStateTypeENUM.AddAutomationPoint
+                UndoObj.UndoType = BriteRel.UndoStateTypeENUM.Automation
                 UndoObj.Title = "add automation point"
 
                 Dim oAutomationEventsUndoState As New Project.UndoState.AutomationEvents
@@ -359,11 +359,11 @@ Partial Public Class frmTrackEditor
                 UndoObj = New Project.UndoClass
                 If lChannelids.Count = 1 Then
                     UndoObj.ChannelID = ChannelID
-                    UndoObj.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelRemoved
+                    UndoObj.UndoType = BriteRel.UndoStateTypeENUM.Track
                     UndoObj.Title = "remove channel (" & wProject.Util.GetChannelName(ChannelID) & ")"
                 Else
                     UndoObj.ChannelID = 0
-                    UndoObj.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelRemoved
+                    UndoObj.UndoType = BriteRel.UndoStateTypeENUM.Track
                     UndoObj.Title = "remove channels"
                 End If
                 'Add channel order to undo
@@ -473,11 +473,11 @@ Partial Public Class frmTrackEditor
     Private Sub utilAddNewChannelUndo(ByVal NewChannelID As Long, UndoCaption As String)
         ' This is recorded after the channel exists, so the saved state is that of the new
         ' channel.
-        Dim UndoObj As New Project.UndoClass("add " & UndoCaption, NewChannelID, Global.Project.UndoState.UndoStateTypeENUM.ChannelAdded)
+        Dim UndoObj As New Project.UndoClass("add " & UndoCaption, NewChannelID, BriteRel.UndoStateTypeENUM.Track, Global.Project.UndoClass.InternalType.None)
         Dim oChannelAdded As New Project.UndoState.ChannelAdded()
 
         oChannelAdded.ChannelID = NewChannelID
-        oChannelAdded.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelAdded
+        oChannelAdded.UndoType = BriteRel.UndoStateTypeENUM.Track
         oChannelAdded.SaveState(Project, NewChannelID)
         UndoObj.States.Add(oChannelAdded)
         Project.Undo.AddUndo(UndoObj)
@@ -551,7 +551,7 @@ Partial Public Class frmTrackEditor
     ''' Calling this twice for the same control attaches every handler twice, so each event would
     ''' run twice.
     ''' </summary>
-    Public Sub AddHandler_iGFTrackEventCtrl(ByVal TrackEventsCtrl As iGFTrackEventCtrl) Implements Project.ProjectInterfaces.iTrackEditorForm.AddHandler_iGFTrackEventCtrl
+    Public Sub AddHandler_iGFTrackEventCtrl(ByVal TrackEventsCtrl As iGFTrackEventCtrl)
         AddHandler TrackEventsCtrl.evClearSelection, AddressOf evClearSelection
         AddHandler TrackEventsCtrl.evSelectionChanged, AddressOf evSelectionChanged
         AddHandler TrackEventsCtrl.evStartSelection, AddressOf evStartSelection
@@ -583,7 +583,7 @@ Partial Public Class frmTrackEditor
         ' below is the clicked spot.
         If TypeOf Sender Is GFAudioTrackEventsCtrl Then
             Dim oChannel As Project.AudioChannel = Project.AudioChannel(Sender.SourceChannelID)
-            If oChannel.Type = Global.Project.AudioChannel.AudioChannelType.genAudio Then
+            If oChannel.Type = Global.Project.AudioChannel.AudioChannelType.Input Then
                 ' Paste starts disabled on each right-click. It is enabled only when the clipboard
                 ' can paste into this channel.
                 ctBtn_Paste1.Enabled = False

@@ -2,6 +2,7 @@ Imports Project
 Imports Project.Defs
 Imports BriteRel
 Imports GlobalDefinitions
+Imports GlobalDefinitions.Util
 
 
 Partial Public Class frmTrackEditor
@@ -46,7 +47,7 @@ Partial Public Class frmTrackEditor
         Dim ChannelID As Long = SrcCtrl.SourceChannelID
 
         ' Automation points are only synced in normal edit mode.
-        If Project.AudioChannel(ChannelID).EditMode <> Definitions.EditModeENUM.EditModeNormal Then Return
+        If Project.AudioChannel(ChannelID).EditMode <> Definitions.EditModeENUM.All Then Return
 
         Dim SelectPointFlag = True
 
@@ -101,7 +102,7 @@ Partial Public Class frmTrackEditor
             Next
 
             'Selektuj clikanog
-            Dim wEvent As AudioEngine.WaveEventClass = CType(wProject.Util.FindEvent(Sender.EventID), AudioEngine.WaveEventClass)
+            Dim wEvent As AudioEngine.WaveEventClass = CType(wProject.Util.FindEvent(Sender.EventID, 0), AudioEngine.WaveEventClass)
             wEvent.Selected = True
 
             Sender.Selected = True
@@ -381,11 +382,11 @@ Partial Public Class frmTrackEditor
         End If
 
         ' A press of any button while an operation is running ends that operation through the
-        ' mouse-up path, with Nothing for sender and args, and then resets the mode.
+        ' mouse-up path, with no button at the press position, and then resets the mode.
         If MouseHandlingMode = MouseHandlingMode_Enum.None Then Exit Sub
 
         'End of moving, resizing, etc.
-        GfControlContainer1_Preview_MouseUp(Nothing, Nothing, False)
+        GfControlContainer1_Preview_MouseUp(Nothing, New MouseEventArgs(MouseButtons.None, 0, e.X, e.Y, 0), False)
         MouseHandlingMode = MouseHandlingMode_Enum.None
     End Sub
 

@@ -7,7 +7,8 @@ Imports Project.ProjectInterfaces
 
 Imports Project
 
-Imports TrackEditor.GlobalDefinitions
+Imports GlobalDefinitions
+Imports GlobalDefinitions.Util
 
 Imports TrackEditor.ChannelCtrl
 
@@ -440,7 +441,7 @@ Partial Public Class frmTrackEditor
             Dim xChan As Object = wProject.Channel(wProject.ChannelsOrder(i))
             If TypeOf xChan Is AudioChannel Then
                 Dim xteChan As AudioChannel = CType(xChan, AudioChannel)
-                If Not OnlyInputChannels OrElse xteChan.Type = AudioChannel.AudioChannelType.Normal Then
+                If Not OnlyInputChannels OrElse xteChan.Type = AudioChannel.AudioChannelType.Input Then
                     If xteChan.ID = ChannelID Then Return counter
                     counter += 1
                 End If
@@ -461,7 +462,7 @@ Partial Public Class frmTrackEditor
             Dim xChan As Object = wProject.Channel(wProject.ChannelsOrder(i))
             If TypeOf xChan Is AudioChannel Then
                 Dim xteChan As AudioChannel = CType(xChan, AudioChannel)
-                If xteChan.Type = AudioChannel.AudioChannelType.Normal Then
+                If xteChan.Type = AudioChannel.AudioChannelType.Input Then
                     If counter = TrackNumber Then Return xteChan.ID
                     counter += 1
                 End If

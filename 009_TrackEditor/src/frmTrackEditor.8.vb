@@ -28,18 +28,18 @@ Partial Public Class frmTrackEditor
         Dim SelectedEventIDs As New List(Of Long)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "delete event(s)"
 
         ' Automation points go first and add their states to the same UR, so one undo restores
         ' both.
-        If workMode = TrackEditorModeENUM.select Then
+        If workMode = TrackEditorModeENUM.Standard Then
             pvDeleteSelectedAutomationPoints(False, True, UR)
         End If
 
         For Each Channel As ChannelData In Channels
             Dim Obj As AudioEngine.iEventsCommonFunctions = wProject.Channel(Channel.ID).EventsObj
-            If workMode = TrackEditorModeENUM.select Then
+            If workMode = TrackEditorModeENUM.Standard Then
                 SelectedEventIDs = Obj.GetSelectedEventsIDs
 
                 If SelectedEventIDs.Count > 0 And Channel.TrackEventsCtrl.EventsEditable Then
@@ -56,7 +56,7 @@ Partial Public Class frmTrackEditor
                         wProject.Edit.Events.RemoveEvent(ID, Channel.ID)
                     Next
                     Obj.UnLockEventList()
-                    wProject.Edit.UpdateEventsView()
+                    wProject.Edit.UpdateEventsView(Nothing, -1)
                 End If
             Else
                 If Not Channel.TrackEventsCtrl.BrushArea.Empty Then
@@ -86,7 +86,7 @@ Partial Public Class frmTrackEditor
                                 Next
                             End If
 
-                            wProject.Edit.UpdateEventsView()
+                            wProject.Edit.UpdateEventsView(Nothing, -1)
                         End If
                     End If
 
@@ -133,7 +133,7 @@ Partial Public Class frmTrackEditor
         Dim SelectedEventIDs As New List(Of Long)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "set fade in"
         If Not FadeIn Then UR.Title = "set fade out"
 
@@ -182,7 +182,7 @@ Partial Public Class frmTrackEditor
         Dim SelectedEventIDs As New List(Of Long)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "set event(s) gain"
 
         For Each Channel As ChannelData In Channels
@@ -220,7 +220,7 @@ Partial Public Class frmTrackEditor
         Dim SelectedEventIDs As New List(Of Long)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "clear fade in"
         If Not FadeIn Then UR.Title = "clear fade out"
 
@@ -265,7 +265,7 @@ Partial Public Class frmTrackEditor
         Dim SelectedEventIDs As New List(Of Long)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "change event(s) gain"
 
         If wMode = TrackEditorModeENUM.Brush Then
@@ -322,7 +322,7 @@ Partial Public Class frmTrackEditor
         Dim SelectedEventIDs As New List(Of Long)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "split event(s)"
 
         If wMode = TrackEditorModeENUM.Brush Then
@@ -423,9 +423,9 @@ Partial Public Class frmTrackEditor
                 NewCursor = Cursors.Default
             End If
             GfControlContainer1.Cursor = NewCursor
-            GFTrackEventsCtrlParentClass.GFAudioTrackEventsCtrl.DefaultCursor = NewCursor
-            GFTrackEventsCtrlParentClass.GFMidiTrackEventsCtrl.DefaultCursor = NewCursor
-            GFTrackEventsCtrlParentClass.GFWaveformCtrl.DefaultCursor = NewCursor
+            GFAudioTrackEventsCtrl.DefaultCursor = NewCursor
+            GFMidiTrackEventsCtrl.DefaultCursor = NewCursor
+            GFWaveformCtrl.DefaultCursor = NewCursor
         End If
     End Sub
 
@@ -446,7 +446,7 @@ Partial Public Class frmTrackEditor
                 End If
                 ' With a Nothing sender, copy mode is still synced but the events view is not
                 ' redrawn.
-                If sender IsNot Nothing Then wProject.Edit.UpdateEventsView()
+                If sender IsNot Nothing Then wProject.Edit.UpdateEventsView(Nothing, -1)
             End If
         End If
     End Sub
@@ -650,7 +650,7 @@ Partial Public Class frmTrackEditor
     Public Sub MoveNexto_Events(MoveLeft As Boolean)
         Dim UR As New Project.UndoClass
         UR.ChannelID = 0
-        UR.UndoType = Global.Project.UndoState.UndoStateTypeENUM.ChannelEventsUndoType
+        UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "move event(s)"
 
         ' Walks the project's audio channels rather than this editor's Channels list. A state is
@@ -672,7 +672,7 @@ Partial Public Class frmTrackEditor
         ' The view is refreshed only when something moved.
         If UR.States.Count > 0 Then
             wProject.Undo.AddUndo(UR)
-            wProject.Edit.UpdateEventsView()
+            wProject.Edit.UpdateEventsView(Nothing, -1)
         End If
     End Sub
 

@@ -1,6 +1,7 @@
 #Region "Imports"
 
 Imports GlobalDefinitions
+Imports GlobalDefinitions.Util
 Imports AudioEngine
 Imports Project
 Imports System.Drawing.Drawing2D
@@ -294,7 +295,7 @@ Partial Public Class frmTrackEditor
                                     'Caption Text
                                     Dim pvCurrCoord As New pvRulerCaptionData(X1, LineBeat, I)
 
-                                    If wProject.TrackEditorSettings.RulerFormat = frmTrackEditorSettings.RulerFormatEnum.sec_hhmmssdd Then
+                                    If wProject.TrackEditorSettings.RulerFormat = frmTrackEditorSettings.RulerFormatEnum.MinutesSecs Then
                                         ' Seconds are the sample position divided by the sample
                                         ' rate. Example: sample 88200 at 44100 Hz gives 2 s.
                                         pvCurrCoord.Secs = wProject.AudioEngineOBJ.MidiClock.GetSample_From_BeatN(LineBeat, pvSampleFromBeatN) / AE.SampleRate
@@ -460,7 +461,7 @@ Partial Public Class frmTrackEditor
         Dim TEMP_SampleDiff As Integer = 0
         ' The video position is sent in seconds.
         Dim NewPosSecs As Double = wProject.AudioEngineOBJ.MidiClock.GetSample_From_BeatN(NewPos, TEMP_SampleDiff) / AE.SampleRate
-        wProject_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.evPosChanged, New Project.Project_VideoInfo.MessageData_PosChanged(NewPosSecs))
+        wProject_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.PosChanged, New Project.Project_VideoInfo.MessageData_PosChanged(NewPosSecs))
 
     End Sub
 
@@ -498,7 +499,7 @@ Partial Public Class frmTrackEditor
             Dim ZoomList As List(Of Double) = pv_GenerateZoomList()
             Dim ZoomIndex As Integer = Util.ListFindNearestItem.FindNearestDouble(ZoomList, ViewPixelsPerBeat)
             ' The list is ascending, so the smallest pixels per beat (index 0) maps to 100.
-            Dim RatioZoom = (1 - (ZoomIndex / ZoomList.Count))
+            Dim RatioZoom = (1 - (ZoomIndex / (ZoomList.Count - 1)))
             ' A non-Nothing Tag makes trkZoom_Scroll return early, so setting Value here does not
             ' zoom again.
             trkZoom.Tag = New Object

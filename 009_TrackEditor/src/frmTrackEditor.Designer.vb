@@ -14,7 +14,7 @@ Partial Class frmTrackEditor
         Me.VScrollBar1 = New System.Windows.Forms.VScrollBar
         Me.Panel1 = New System.Windows.Forms.Panel
         Me.Panel3 = New System.Windows.Forms.Panel
-        Me.HScrollBar1 = New Global.HScrollBarFloat
+        Me.HScrollBar1 = New Global.TrackEditor.HScrollBarFloat
         Me.Panel2 = New System.Windows.Forms.Panel
         Me.btnZoom100 = New System.Windows.Forms.Button
         Me.trkZoom = New System.Windows.Forms.TrackBar

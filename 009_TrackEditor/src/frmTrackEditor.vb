@@ -62,7 +62,7 @@ Partial Public Class frmTrackEditor
     'I need to store this value to understand when the ViewPixelsPerBeat change
     Dim ViewPixelsPerBeat As Double = DefaultPixelsPerBeat
 
-    Dim wMode As Project.GFTrackEventsCtrlParentClass.TrackEditorModeENUM
+    Dim wMode As GFTrackEventsCtrlParentClass.TrackEditorModeENUM
 
 
     Dim pvDragDropChannelID As Long
@@ -130,7 +130,7 @@ Partial Public Class frmTrackEditor
     Dim MouseDownSender_HashCode As Integer
     Dim MouseDownX As Integer
     Dim MouseDownY As Integer
-    Dim MouseDownBeatPos As Integer
+    Dim MouseDownBeatPos As Double
     Dim MouseDownAddY As Integer
     Dim MoveStarted As Boolean
     ''' <summary>

@@ -55,7 +55,7 @@ Partial Public Class frmTrackEditor
                     If (MoveAutomation_PrevValue <> 0) Or (PrevDifX <> 0) Then
                         Dim wUndo As New Project.UndoClass
                         wUndo.ChannelID = 0
-                        wUndo.UndoType = Global.Project.UndoState.UndoStateTypeENUM.Channel_Automation
+                        wUndo.UndoType = BriteRel.UndoStateTypeENUM.Automation
                         wUndo.Title = "move automation points"
                         For Each ch In Channels
                             ' Clearing the zones first makes pvMoveAutomationPoints take the
@@ -86,7 +86,7 @@ Partial Public Class frmTrackEditor
                 If PrevDifX <> 0 Then
                     Dim wUndo As New Project.UndoClass
                     wUndo.ChannelID = 0
-                    wUndo.UndoType = Global.Project.UndoState.UndoStateTypeENUM.Channel_Event
+                    wUndo.UndoType = BriteRel.UndoStateTypeENUM.Events
                     wUndo.Title = "set fade in"
                     If (MouseHandlingMode = MouseHandlingMode_Enum.SetFadeOut) Then wUndo.Title = "set fade out"
                     '
@@ -133,7 +133,7 @@ Partial Public Class frmTrackEditor
                 End If
                 ' Selection box
             Case MouseHandlingMode_Enum.SelectionBox
-                Dim difBeatPos, difAddY As Integer
+                Dim difBeatPos As Double, difAddY As Integer
                 difBeatPos = ViewBeatPos - MouseDownBeatPos
                 difAddY = MouseDownAddY - AddY
 
@@ -186,7 +186,7 @@ Partial Public Class frmTrackEditor
                 '
                 Dim wUndo As New Project.UndoClass
                 wUndo.ChannelID = 0
-                wUndo.UndoType = Global.Project.UndoState.UndoStateTypeENUM.Channel_Event
+                wUndo.UndoType = BriteRel.UndoStateTypeENUM.Events
                 wUndo.Title = "resize event(s)"
                 '
                 If (MouseHandlingMode = MouseHandlingMode_Enum.MoveEvents) Then
@@ -197,7 +197,7 @@ Partial Public Class frmTrackEditor
                     ' the target clip is not found, the dragged offset is kept.
                     If (wAlignToClips = True) AndAlso (AlignToClipsData.LastAlignToIndex <> -1) Then
                         With AlignToClipsData
-                            Dim wWaveEvent As WaveEventClass = wProject.Util.FindEvent(.ClipsBordersX(.LastAlignToIndex).ID, , True)
+                            Dim wWaveEvent As WaveEventClass = wProject.Util.FindEvent(.ClipsBordersX(.LastAlignToIndex).ID, 0, True)
                             If wWaveEvent IsNot Nothing Then
                                 Dim wNewBeatPos As Double
                                 If .ClipsBordersX(.LastAlignToIndex).Border = GFTrackEventsCtrlParentClass.EventXClass.BorderEnum.Left Then
@@ -286,7 +286,7 @@ Partial Public Class frmTrackEditor
         '   Draw the Selection Box
         '
         If (MouseHandlingMode = MouseHandlingMode_Enum.SelectionBox) Then
-            Dim difBeatPos, difAddY As Integer
+            Dim difBeatPos As Double, difAddY As Integer
             difBeatPos = ViewBeatPos - MouseDownBeatPos
             difAddY = MouseDownAddY - AddY
             e.Graphics.DrawRectangle(Pens.Black, Util_CreateSelectionRect(MouseDownX - (difBeatPos * ViewPixelsPerBeat), GfControlContainer1.MouseEventX, MouseDownY - difAddY, GfControlContainer1.MouseEventY))
@@ -453,7 +453,7 @@ Partial Public Class frmTrackEditor
     Private Sub pvFinishAudioVerticalMove(ByVal DoCopy As Boolean)
         Dim wUndo As New Project.UndoClass
         wUndo.ChannelID = 0
-        wUndo.UndoType = Global.Project.UndoState.UndoStateTypeENUM.Channel_Event
+        wUndo.UndoType = BriteRel.UndoStateTypeENUM.Events
         wUndo.Title = "move event(s)"
         For Each Chn In Channels
             If Chn.IsAudioChannel = False Then
@@ -528,7 +528,7 @@ CONTINUE_CHANNEL_LOOP:
     ''' <summary>
     ''' True only repaints each channel; False rebuilds its events first.
     ''' </summary>
-    Public Sub UpdateAllChannelsEvents(ByVal JustRedraw As Boolean)
+    Public Sub UpdateAllChannelsEvents(Optional ByVal JustRedraw As Boolean = False)
         For Each ChData In Channels
             If JustRedraw = True Then
                 RedrawChannelEvents(ChData.ID)
@@ -549,7 +549,7 @@ CONTINUE_CHANNEL_LOOP:
         If (CreateUndo = True) Then
             wUndo = New Project.UndoClass
             wUndo.ChannelID = 0
-            wUndo.UndoType = Global.Project.UndoState.UndoStateTypeENUM.Channel_Automation
+            wUndo.UndoType = BriteRel.UndoStateTypeENUM.Automation
             wUndo.Title = "delete automation point(s)"
         Else
             wUndo = UndoObj
@@ -641,8 +641,10 @@ CONTINUE_CHANNEL_LOOP:
                         If (wBeatPos >= wBrushSBeatN And wEndBeatN <= wBrushEBeatN) Then StateOK = True
                     End If
                     If (wFoundClipsID Is Nothing) Then wFoundClipsID = New List(Of Long)
-                    If (StateOK = True) Then wFoundClipsID.Add(wWaveEvent.ID)
-                    ChannelHasAudioClipsInsideBrush = True
+                    If (StateOK = True) Then
+                        wFoundClipsID.Add(wWaveEvent.ID)
+                        ChannelHasAudioClipsInsideBrush = True
+                    End If
                 Next
             End If
         End If

@@ -8,16 +8,16 @@ Public Interface iGFTrackEventCtrl
     Event evSelectionChanged(ByVal Sender, ByVal SelectedEvent)
     Event evRightClicked(ByVal Sender As GFTrackEventsCtrlParentClass, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
 
-    Event evStartBrush(ByVal Sender, ByVal X As Integer, ByVal Y As Integer)
+    Event evStartBrush(ByVal Sender As Object, ByVal X As Integer, ByVal Y As Integer)
     ''' <summary>
     ''' Unlike the other start events, this one carries no sender, so a handler cannot tell which
     ''' control raised it.
     ''' </summary>
     Event evStartSelection(ByVal X As Integer, ByVal Y As Integer)
-    Event evStartMove(ByVal Sender, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
-    Event evStartResizeLeft(ByVal Sender, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
-    Event evStartResizeRight(ByVal Sender, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
-    Event evClickPlaybackCursor(ByVal Sender, ByVal X As Integer)
+    Event evStartMove(ByVal Sender As Object, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
+    Event evStartResizeLeft(ByVal Sender As Object, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
+    Event evStartResizeRight(ByVal Sender As Object, ByVal EventID As Long, ByVal X As Integer, ByVal Y As Integer)
+    Event evClickPlaybackCursor(ByVal Sender As Object, ByVal X As Integer)
 
     Event evPaintGrid(ByVal Sender As GFTrackEventsCtrlParentClass, ByVal e As System.Windows.Forms.PaintEventArgs)
     ''' <summary>
