@@ -198,7 +198,7 @@ Public Class frmVideoExtract
             ' So the format starts at offset 20, the data tag sits at 36 and Pos becomes 36.
             Pos = Len(Header)
             Marshal.StructureToPtr(Header, p, True)
-            Marshal.StructureToPtr(WavFormatHeader, p.ToInt64 + Pos, True)
+            Marshal.StructureToPtr(WavFormatHeader, New IntPtr(p.ToInt64 + Pos), True)
             Pos = Len(Header) + Len(WavFormatHeader)
             Marshal.WriteInt32(p, Pos, &H61746164) 'DATA tag
 
@@ -406,7 +406,10 @@ Public Class frmVideoExtract
             End With
             ' File name is the folder, the prefix and the snapshot number, for example prefix snap
             ' and number 3 give snap3.jpg.
-            bmp2.Save(SavePath & "\" & FilePrefix & Number & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            ' Saved through a FileStream, whose path the runtime maps on every system.
+            Using wFile As New IO.FileStream(SavePath & "\" & FilePrefix & Number & ".jpg", IO.FileMode.Create)
+                bmp2.Save(wFile, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
             ' LastShot stays -1 until a snapshot has been saved.
             LastShot = Number
         End Sub
@@ -565,7 +568,7 @@ Public Class frmVideoExtract
                 wAudioCallback.BufferCB(timeStamp / (10000 * 1000), pSampleBuffer, Max)
                 oMediaBuffer.Unlock()
                 ' Releases each buffer right away instead of leaving it to the garbage collector.
-                Runtime.InteropServices.Marshal.ReleaseComObject(oMediaBuffer)
+                If Runtime.InteropServices.Marshal.IsComObject(oMediaBuffer) Then Runtime.InteropServices.Marshal.ReleaseComObject(oMediaBuffer)
             End If
         ElseIf sampleMajorType = clsSourceReader.MajorType.Video Then
             Dim oMediaBuffer As MediaFoundation.IMFMediaBuffer
@@ -576,7 +579,7 @@ Public Class frmVideoExtract
                 oMediaBuffer.Lock(pSampleBuffer, Nothing, Max)
                 wVideoCallback.BufferCB(timeStamp / (10000 * 1000), pSampleBuffer, Max)
                 oMediaBuffer.Unlock()
-                Runtime.InteropServices.Marshal.ReleaseComObject(oMediaBuffer)
+                If Runtime.InteropServices.Marshal.IsComObject(oMediaBuffer) Then Runtime.InteropServices.Marshal.ReleaseComObject(oMediaBuffer)
             End If
         End If
     End Sub
@@ -720,7 +723,7 @@ Public Class frmVideoExtract
         End Try
         ' Stop and release run on both success and failure.
         pControl.Stop()
-        Marshal.ReleaseComObject(filt)
+        If Marshal.IsComObject(filt) Then Marshal.ReleaseComObject(filt)
         Return Result
     End Function
     ''' <summary>
@@ -873,7 +876,7 @@ Public Class frmVideoExtract
             Result = hr
         End Try
         pControl.Stop()
-        Marshal.ReleaseComObject(filt)
+        If Marshal.IsComObject(filt) Then Marshal.ReleaseComObject(filt)
         Return Result
     End Function
     ''' <summary>

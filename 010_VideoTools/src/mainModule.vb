@@ -70,7 +70,7 @@ Module mainModule
             End If
             fm.ShowDialog()
         Else
-            Dim fm As New frmVideoMix3
+            Dim fm As New frmVideoMixWMF
             If Not AppParameters Is Nothing Then
                 fm.LoadParameters(AppParameters)
             End If
