@@ -1,7 +1,8 @@
 ' Stand-in for the Media Foundation AAC encoder transform (Windows only, not served). The 16-bit
 ' PCM it is given goes to Debian's ffmpeg, which encodes AAC-LC in ADTS framing; a reader thread
 ' strips the ADTS headers, and each ProcessOutput hands out one raw AAC frame (1024 samples per
-' channel). CommandDrain ends ffmpeg's input, so the frames it still holds come out too.
+' channel). CommandDrain (or the end of the stream) ends ffmpeg's input, so the frames it still
+' holds come out too.
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Threading
@@ -65,7 +66,7 @@ Namespace Transform
             Select Case eMessage
                 Case MFTMessageType.NotifyBeginStreaming
                     StartEncoder()
-                Case MFTMessageType.CommandDrain
+                Case MFTMessageType.CommandDrain, MFTMessageType.NotifyEndOfStream
                     If Encoder IsNot Nothing Then Encoder.StandardInput.Close() : Draining = True
             End Select
             Return HResult.S_OK
