@@ -412,7 +412,7 @@ Public Class TagReaderClass
 
     Private wStream As Integer
 
-    Public Declare Function TAGS_Read Lib "tags.dll" (ByVal handle As Integer, ByVal fmt As String) As Integer
+    Public Declare Function TAGS_Read Lib "tags.dll" (ByVal handle As Integer, ByVal fmt As String) As IntPtr
     Public Declare Function TAGS_GetLastErrorDesc Lib "tags.dll" () As Integer
     Public Declare Function TAGS_GetVersion Lib "tags.dll" () As Integer
 
@@ -472,16 +472,16 @@ Public Class TagReaderClass
     End Sub
 
     ''' <summary>
-    ''' TAGS_Read returns the string's address as an Integer, and zero yields an empty string.
+    ''' TAGS_Read returns the string's address, and zero yields an empty string.
     ''' </summary>
     Private Function GetTag(ByVal Tag As String) As String
-        Dim wStr As Integer
+        Dim wStr As IntPtr
         Dim wPtr As IntPtr
         Dim Result As String
         wStr = TAGS_Read(wStream, Tag)
-        If wStr <> 0 Then
-            wPtr = New IntPtr(wStr)
-            Result = Runtime.InteropServices.Marshal.PtrToStringAnsi(CType(wStr, IntPtr))
+        If wStr <> IntPtr.Zero Then
+            wPtr = wStr
+            Result = Runtime.InteropServices.Marshal.PtrToStringAnsi(wPtr)
             Return Result
         Else
             Return ""

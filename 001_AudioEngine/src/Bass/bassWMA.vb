@@ -54,10 +54,7 @@ Public Module bassWMA
     Public Declare Function BASS_WMA_EncodeGetClients Lib "basswma.dll" Alias "BASS_WMA_EncodeGetClients" (ByVal handle As Integer) As Integer
 
     Public Declare Function BASS_WMA_EncodeSetTag Lib "basswma.dll" Alias "BASS_WMA_EncodeSetTag" (ByVal handle As Integer, ByVal tag As String, ByVal text As String, ByVal form As Integer) As Integer
-    ''' <summary>
-    ''' The buffer address must fit in an Integer.
-    ''' </summary>
-    Public Declare Function BASS_WMA_EncodeWrite Lib "basswma.dll" Alias "BASS_WMA_EncodeWrite" (ByVal handle As Integer, ByVal buffer As Integer, ByVal length As Integer) As Integer
+    Public Declare Function BASS_WMA_EncodeWrite Lib "basswma.dll" Alias "BASS_WMA_EncodeWrite" (ByVal handle As Integer, ByVal buffer As IntPtr, ByVal length As Integer) As Integer
 
     Public Declare Function BASS_WMA_EncodeClose Lib "basswma.dll" Alias "BASS_WMA_EncodeClose" (ByVal handle As Integer) As Integer
 
