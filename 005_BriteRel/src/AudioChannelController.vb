@@ -1095,11 +1095,12 @@ Partial Public Class AudioChannelController
                 RemoveHandler Pnl.SettingsChanged, AddressOf AuxPanel_SettingsChanged
             End If
         Next
+        ClearAuxiliars()
 
         Me.AuxList.Clear()
 
         For Idx = 0 To AudioChannel.TotalAux - 1
-            tmpAux = AudioChannel.Aux(Idx)
+            tmpAux = AudioChannel.AuxData(Idx)
             AuxList.Add(tmpAux)
         Next
 
@@ -1393,7 +1394,7 @@ Partial Public Class AudioChannelController
                     Me.AudioChannel.ChangeAuxSettings(AuxID, Pnl.AuxData)
                     ' After the host applies the settings, the panel is reloaded from the
                     ' channel's stored aux data so it shows what the host kept.
-                    Pnl.AuxData = AudioChannel.Aux(AuxID).Clone
+                    Pnl.AuxData = AudioChannel.AuxData(AuxID).Clone
 
                     Pnl.Update()
                     Pnl.Redraw()

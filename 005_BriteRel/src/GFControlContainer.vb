@@ -27,6 +27,7 @@ Public Class GFControlContainer
     Public Sub RemoveControl(ByVal Ctrl As GFControlClass)
         SyncLock ThreadLock
             ChildControls.Remove(Ctrl)
+            Ctrl.ParentControl = Nothing
         End SyncLock
     End Sub
 

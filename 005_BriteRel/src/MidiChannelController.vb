@@ -564,12 +564,12 @@ Partial Public Class MidiChannelController
             e.Graphics.DrawRectangle(Pens.DimGray, AutoRect)
         End If
 
-        If AutoInfo.HasTrimAutomation Then
-            AutoRect = VolumeBar.Rect
+        If AutoInfo.HasVelocityAutomation Then
+            AutoRect = VelocityBar.Rect
             AutoRect.Offset(OffsetX, OffsetY)
             AutoRect.Width = 4
             AutoRect.Height = AutoRect.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(AutoInfo.TrimColor), AutoRect)
+            e.Graphics.FillRectangle(New SolidBrush(AutoInfo.VelocityColor), AutoRect)
             e.Graphics.DrawRectangle(Pens.DimGray, AutoRect)
         End If
 
@@ -744,6 +744,19 @@ Partial Public Class MidiChannelController
     End Sub
 
     Public Sub UpdateAutomatedProperties() Handles MidiChannel.UpdateAutomatedProperties
+        ' Only automated parameters are refreshed; the others keep their controls' values.
+        If MidiChannel.AutomationInfo.HasVolumeAutomation Then
+            VolumeBar.Value = MidiChannel.Volume
+            VolumeBar.Redraw()
+        End If
+        If MidiChannel.AutomationInfo.HasPanAutomation Then
+            PanControl.Value = MidiChannel.Pan
+            PanControl.Redraw()
+        End If
+        If MidiChannel.AutomationInfo.HasVelocityAutomation Then
+            VelocityBar.Value = MidiChannel.Velocity
+            VelocityBar.Redraw()
+        End If
     End Sub
 
     Private Sub MidiChannel_UpdateTitleBar() Handles MidiChannel.UpdateTitleBar
@@ -780,7 +793,8 @@ Partial Public Class MidiChannelController
     End Sub
 
     Private Sub MidiChannel_UpdateALL(ByVal Sender As Object) Handles MidiChannel.UpdateALL
-        Throw New Exception("TODO")
+        MidiChannel_UpdateProperties()
+        MidiChannel_UpdateInstrumentSettings(Sender)
     End Sub
 
     Public Event SelectChannel_ShiftModifier(ByVal ChnID As Long)
