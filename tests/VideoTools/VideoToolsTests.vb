@@ -63,28 +63,32 @@ Public Class VideoToolsTests
         End Using
     End Sub
 
-    ''' <summary>Runs an extract job as the program does: the form, started when shown, closes when done.</summary>
-    Private Shared Function Extract(ByVal Video As String, ByVal Folder As String, ByVal Wave As String) As vtParameters
-        CType(GetType(vtParameters).Assembly.GetType("VideoTools.mainModule").GetField("wmfObj").GetValue(Nothing), clsWMF).Initialize()
+    ''' <summary>An extract job as the main program writes it: started when loaded, closed when done.</summary>
+    Private Shared Function ExtractJob(ByVal Video As String, ByVal Folder As String, ByVal Wave As String) As vtParameters
         Dim wPars As New vtParameters With {.Mode = vtParameters.ModeEnum.Extract}
         With wPars.ExtractOptions
             .SourceVideo = Video : .SnapshotsFolder = Folder : .OutputAudioFile = Wave
             .FrameIntervalSecs = 1 : .SnapFilesPrefix = "v" : .ReadOnlyTextBoxes = True
             .StartWhenLoaded = True : .CloseWhenFinished = True
         End With
-        Using wForm As New frmVideoExtract
-            wForm.LoadParameters(wPars)
-            wForm.ShowDialog()
-        End Using
         Return wPars
     End Function
 
+    ''' <summary>The program started with the job file as the main program starts it; the result is read back from the file.</summary>
     <Fact>
-    Public Sub ExtractWritesTheWaveAndOneSnapshotPerInterval()
+    Public Sub ExtractJobFileWritesTheWaveAndOneSnapshotPerInterval()
         Dim wFolder As String = TempPath("")
         Directory.CreateDirectory(wFolder)
         Dim wWave As String = TempPath(".wav")
-        Dim wPars As vtParameters = Extract(MakeClip(True), wFolder, wWave)
+        Dim wJob As String = TempPath(".xml")
+        Assert.True(Util.SerializeOBJ_ToFile(wJob, ExtractJob(MakeClip(True), wFolder, wWave)))
+        Dim wStart As New ProcessStartInfo("mono", """" & GetType(vtParameters).Assembly.Location & """ """ & wJob & """") With {.UseShellExecute = False}
+        Using p As Process = Process.Start(wStart)
+            Assert.True(p.WaitForExit(120000), "VideoTools did not end")
+        End Using
+        Dim wRead As Object = New vtParameters
+        Assert.True(Util.DeSerializeOBJ_FromFile(wJob, wRead))
+        Dim wPars As vtParameters = wRead
 
         Assert.Equal(0, wPars.Result.ExitCode)
         ' Snapshots at 0, 1 and 2 s: TotalSnaps is the last one's number.
@@ -98,12 +102,18 @@ Public Class VideoToolsTests
         Assert.InRange(Seconds(ProbeValue(wWave, "format=duration")), 2.9, 3.1)
     End Sub
 
+    ''' <summary>The form as Main shows it, with Media Foundation started.</summary>
     <Fact>
     Public Sub ExtractFromVideoWithoutAudioReportsNoAudio()
         Dim wFolder As String = TempPath("")
         Directory.CreateDirectory(wFolder)
         Dim wWave As String = TempPath(".wav")
-        Dim wPars As vtParameters = Extract(MakeClip(False), wFolder, wWave)
+        CType(GetType(vtParameters).Assembly.GetType("VideoTools.mainModule").GetField("wmfObj").GetValue(Nothing), clsWMF).Initialize()
+        Dim wPars As vtParameters = ExtractJob(MakeClip(False), wFolder, wWave)
+        Using wForm As New frmVideoExtract
+            wForm.LoadParameters(wPars)
+            wForm.ShowDialog()
+        End Using
 
         Assert.Equal(-2, wPars.Result.ExitCode)
         Assert.False(File.Exists(wWave))
