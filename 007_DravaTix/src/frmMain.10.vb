@@ -667,17 +667,6 @@ Partial Public Class frmMain
     End Class
 
 
-    Private Class FxMenuItemInfo
-        Public wHashCode As Integer
-
-        Public Sub New(ByVal HashCode As Integer)
-            wHashCode = HashCode
-        End Sub
-    End Class
-
-    Private Class FXList_HandlerClass
-        Public Event VstBypassChanged(ByVal Sender As ctrlFXList.BypassArgs)
-    End Class
 #End Region
 
 

@@ -11,14 +11,6 @@ Partial Public Class frmMain
     Implements iMainForm
     Implements iMainFormKC
 
-    ''' <summary>
-    ''' Pairs an index with a text. FxMenuItems holds one of these per entry.
-    ''' </summary>
-    Private Class FxMenuItemInfo
-        Public m_index As Integer
-        Public m_text As String
-    End Class
-
     Private FxMenuItems As New List(Of FxMenuItemInfo)
 
     'The ID of the channel selected by fx

@@ -254,7 +254,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub GfEffectPanel1_ButtonClicked(Sender As GFEffectPanel, Index As Integer) Handles PanelOutVol.ButtonClicked, PanelSSL.ButtonClicked, PanelHyperReal.ButtonClicked, PanelDeEsser.ButtonClicked
+    Private Sub GfEffectPanel1_ButtonClicked(Sender As GFEffectPanel, Index As Integer) Handles GfEffectPanel1.ButtonClicked, GfEffectPanel2.ButtonClicked, GfEffectPanel3.ButtonClicked, GfEffectPanel4.ButtonClicked, GfEffectPanel5.ButtonClicked, GfEffectPanel6.ButtonClicked, GfEffectPanel7.ButtonClicked, GfEffectPanel8.ButtonClicked
         If ProjectOBJ Is Nothing Then Return
         Dim wChannel = ProjectOBJ.Channel(SelectedChannelID)
 

@@ -51,7 +51,7 @@ Partial Public Class frmMain
     End Sub
 
 #Region "Audio Event selected, VST list changed"
-    Private Sub ProjectChannelEvents_ChannelVSTListChanged(ChannelID As Long)
+    Private Sub ProjectChannelEvents_ChannelVSTListChanged(ChannelID As Long) Handles ProjectChannelEvents.ChannelVSTListChanged
         If ChannelID = SelectedChannelID Then
             UpdateChannelTab(ChannelID)
         End If
@@ -62,26 +62,26 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Bottom Panel visible/hide button"
-    Private Sub picBottomPanelVisibleBTN_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub picBottomPanelVisibleBTN_MouseDown(sender As Object, e As MouseEventArgs) Handles picBottomPanelVisibleBTN.MouseDown
         picBottomPanelVisibleBTN.BackColor = Color.White
     End Sub
-    Private Sub picBottomPanelVisibleBTN_MouseEnter(sender As Object, e As EventArgs)
+    Private Sub picBottomPanelVisibleBTN_MouseEnter(sender As Object, e As EventArgs) Handles picBottomPanelVisibleBTN.MouseEnter
         picBottomPanelVisibleBTN.BackColor = Color.CornflowerBlue
         picBottomPanelVisibleBTN.Tag = "drawborder"
         picBottomPanelVisibleBTN.Invalidate()
     End Sub
-    Private Sub picBottomPanelVisibleBTN_MouseLeave(sender As Object, e As EventArgs)
+    Private Sub picBottomPanelVisibleBTN_MouseLeave(sender As Object, e As EventArgs) Handles picBottomPanelVisibleBTN.MouseLeave
         picBottomPanelVisibleBTN.BackColor = SystemColors.ButtonFace
         picBottomPanelVisibleBTN.Tag = ""
         picBottomPanelVisibleBTN.Invalidate()
     End Sub
-    Private Sub picBottomPanelVisibleBTN_MouseUp(sender As Object, e As MouseEventArgs)
+    Private Sub picBottomPanelVisibleBTN_MouseUp(sender As Object, e As MouseEventArgs) Handles picBottomPanelVisibleBTN.MouseUp
         picBottomPanelVisibleBTN.BackColor = Color.CornflowerBlue
         Dim Rect As New Rectangle(0, 0, picBottomPanelVisibleBTN.Width, picBottomPanelVisibleBTN.Height)
         ' The click fires only if the button is released inside it, so dragging off cancels it.
         If Rect.Contains(e.X, e.Y) Then btnBottonPanelVisible_CLICK()
     End Sub
-    Private Sub picBottomPanelVisibleBTN_Paint(sender As Object, e As PaintEventArgs)
+    Private Sub picBottomPanelVisibleBTN_Paint(sender As Object, e As PaintEventArgs) Handles picBottomPanelVisibleBTN.Paint
 
         Dim Rect As Rectangle = picBottomPanelVisibleBTN.ClientRectangle
         ' DrawRectangle covers Width + 1 by Height + 1 pixels, so without this the right and
@@ -627,7 +627,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub btnRemoveClipFX_Click(sender As Object, e As EventArgs)
+    Private Sub btnRemoveClipFX_Click(sender As Object, e As EventArgs) Handles btnRemoveClipFX.Click
 
         ' The multi-clip path runs only when no single clip is selected.
         If SelectedClipID = 0 And ClipsMultipleSelected = True Then
@@ -680,10 +680,10 @@ Partial Public Class frmMain
         ProjectOBJ.RaiseEvent_UpdateEventsView(Me, wChn)
 
     End Sub
-    Private Sub mnuClipfxRemove_Click(sender As Object, e As EventArgs)
+    Private Sub mnuClipfxRemove_Click(sender As Object, e As EventArgs) Handles mnuClipfxRemove.Click
         btnRemoveClipFX_Click(sender, e)
     End Sub
-    Private Sub mnuClipfxShowEditor_Click(sender As Object, e As EventArgs)
+    Private Sub mnuClipfxShowEditor_Click(sender As Object, e As EventArgs) Handles mnuClipfxShowEditor.Click
         If FxCheckedListBox.SelectedItems.Count > 0 Then
             'Show editor
             Dim item As ListViewItem = FxCheckedListBox.SelectedItems(0)

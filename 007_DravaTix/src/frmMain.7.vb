@@ -38,7 +38,7 @@ Partial Public Class frmMain
 
 
 #Region "FX"
-    Private Sub mnuClipfxCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuClipfxCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClipfxCopy.Click
         ' With no fx selected the clipboard keeps its previous content.
         If FxCheckedListBox.SelectedItems.Count = 0 Then Exit Sub
         Dim fxID As Long
@@ -111,7 +111,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuClipfxPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuClipfxPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClipfxPaste.Click
 
         ' No single clip but several selected: every selected event on every channel receives the
         ' paste.
@@ -162,7 +162,7 @@ Partial Public Class frmMain
 
 #Region "Clip Panel"
 
-    Private Sub lblSelectedClip_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub lblSelectedClip_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblSelectedClip.DoubleClick
         If SelectedClipID = 0 Then Exit Sub
         Dim chnNum As Long
         Dim Me_Event = CType(ProjectOBJ.Util.FindEvent(SelectedClipID, chnNum, True), WaveEventClass)
@@ -262,7 +262,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub trkClipGain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub trkClipGain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles trkClipGain.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' A single clip goes back to 0 dB. A mixed selection has a baseline of 0, so each clip
             ' returns to its initial gain.
@@ -271,7 +271,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub trkClipGain_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub trkClipGain_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles trkClipGain.Scroll
         If SelectedClipID = 0 And ClipsMultipleSelected = False Then Exit Sub
 
         txtClipGain.Text = Util2.GetdBCaption(trkClipGain.Value / 10)
@@ -336,7 +336,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub txtClipGain_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub txtClipGain_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtClipGain.KeyPress
         If e.KeyChar = Chr(13) Then
             Dim text As String
             ' Strips "db" in any letter case. Val only takes a period as the decimal separator
@@ -359,7 +359,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub btnClipGainClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnClipGainClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClipGainClear.Click
         TrackEditor.pvSetSelectedEventsGain(0)
         UpdateClipGain()
     End Sub
@@ -367,7 +367,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Clip Mute"
-    Private Sub chkClipMute_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkClipMute_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkClipMute.CheckedChanged
         If chkClipMute.Tag = "skip" Then Exit Sub
         Beep()
         If SelectedClipID = 0 And ClipsMultipleSelected = False Then Exit Sub
@@ -430,7 +430,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub txtClipFadeINOUT_KeyDown(sender As TextBox, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub txtClipFadeINOUT_KeyDown(sender As TextBox, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtClipFadeOUT.KeyDown, txtClipFadeIN.KeyDown
         If SelectedClipID = 0 And ClipsMultipleSelected = False Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then
@@ -485,7 +485,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub txtClipFadeINOUT_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub txtClipFadeINOUT_KeyUp(sender As Object, e As KeyEventArgs) Handles txtClipFadeOUT.KeyUp, txtClipFadeIN.KeyUp
         If e.KeyCode = Keys.Enter Then e.Handled = True
     End Sub
 
@@ -567,7 +567,7 @@ Partial Public Class frmMain
         MusicEventsView1.Tag = Nothing
     End Sub
 
-    Private Sub MusicEventsView1_ItemActivate(sender As Object, e As EventArgs)
+    Private Sub MusicEventsView1_ItemActivate(sender As Object, e As EventArgs) Handles MusicEventsView1.ItemActivate
         If ProjectOBJ Is Nothing Then Exit Sub
         Dim item = CType(MusicEventsView1.SelectedItems(0).Tag, MusicTabEvent)
         If item Is Nothing Then Exit Sub

@@ -19,14 +19,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    ''' <summary>
-    ''' Passed to Manager.ScanVSTs during start-up.
-    ''' </summary>
-    Public ScanVSTEvents As New Manager.VSTManagerEventClass
-
 #Region "Properties"
-
-    Dim wFormIsClosing As Boolean = True
 
 #End Region
 

@@ -1,5 +1,0 @@
-Partial Public Class frmMain
-
-    Private Class FxCheckedListBox_DragDropInfoClass
-    End Class
-End Class

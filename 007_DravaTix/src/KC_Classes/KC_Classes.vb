@@ -1,4 +1,0 @@
-Imports DravaTix
-Namespace Global.KC_Classes
-
-End Namespace

@@ -1,6 +1,0 @@
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frmMain
-    Inherits System.Windows.Forms.Form
-    Implements TrackEditor.iMainForm, iMainFormKC
-
-End Class
