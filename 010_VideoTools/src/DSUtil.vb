@@ -20,7 +20,7 @@ Module DSUtil
     Public Sub DisplayPins(ByVal filter As IBaseFilter, ByVal title As String)
         Debug.Print(title)
         For Each pin In GetPins(filter)
-            Dim info As PinInfo
+            Dim info As New PinInfo
             If pin.QueryPinInfo(info) = 0 Then Debug.Print(info.name & " (" & info.dir.ToString & ")")
         Next
     End Sub
@@ -30,7 +30,7 @@ Module DSUtil
     ''' </summary>
     Private Function FindOutputPin(ByVal filter As IBaseFilter, ByVal majorType As Guid) As String
         For Each pin In GetPins(filter)
-            Dim info As PinInfo
+            Dim info As New PinInfo
             If pin.QueryPinInfo(info) <> 0 OrElse info.dir <> PinDirection.Output Then Continue For
             Dim typeEnum As IEnumMediaTypes = Nothing
             If pin.EnumMediaTypes(typeEnum) <> 0 Then Continue For
@@ -66,7 +66,7 @@ Module DSUtil
         If graph.EnumFilters(filterEnum) <> 0 Then Exit Sub
         Dim oneFilter(0) As IBaseFilter
         While filterEnum.Next(1, oneFilter, IntPtr.Zero) = 0
-            Dim info As FilterInfo
+            Dim info As New FilterInfo
             If oneFilter(0).QueryFilterInfo(info) = 0 Then Debug.Print(info.achName)
         End While
     End Sub
