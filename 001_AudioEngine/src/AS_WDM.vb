@@ -76,7 +76,7 @@ Public Class AE_WDM
 
         ' Counter and buffer are assigned anew so the right channel never shares them with the
         ' left.
-        L = CType(L.Clone, ASIO.DeviceID)
+        L = CType(L.Clone, DeviceID)
         L.WDM_ChannelNumber = 1
         L.DisplayName = "Output R"
         L.AsioOutputOBJ = New ASIOReferenceCounter()
@@ -122,7 +122,7 @@ Public Class AE_WDM
                     dev.WDM_BufferArrayFLOAT = New Single(22050) {}
                     AE.ASIOInputs.Add(dev)
                     If total_channels > 1 Then
-                        dev = CType(dev.Clone, ASIO.DeviceID)
+                        dev = CType(dev.Clone, DeviceID)
                         dev.WDM_RecordLatencyMS = inputLatency
                         dev.DisplayName = DeviceName & " RIGHT"
                         dev.WDM_ChannelNumber = 1
@@ -245,8 +245,9 @@ Public Class AE_WDM
         ' Example: ASIO_BufferSize 512 × WDM_BufferMul 4 = 2048 samples; at 44100 Hz that is
         ' 46 ms of BASS buffer and an update period of 46 \ 4 = 11 ms.
         bufferLenSamples = AE.ASIO_BufferSize * WDM_BufferMul
-        If bufferLenSamples < inf.minbuf Then
-            WDM_BufferMul = (bufferLenSamples \ AE.ASIO_BufferSize + 1) * AE.ASIO_BufferSize
+        ' minbuf is in milliseconds; the multiplier grows to the first whole number of blocks above it.
+        If bufferLenSamples < CLng(inf.minbuf) * WDM_SampleFreq \ 1000 Then
+            WDM_BufferMul = (CLng(inf.minbuf) * WDM_SampleFreq \ 1000) \ AE.ASIO_BufferSize + 1
             bufferLenSamples = AE.ASIO_BufferSize * WDM_BufferMul
         End If
 
@@ -523,6 +524,10 @@ Public Class AE_WDM
                     ' with interleaved stereo: RequestedSamples × 4 bytes × 2 channels, e.g.
                     ' 512 frames = 4096 bytes.
                     count = BASS_ChannelGetData(dev.WDM_RecordHandle, dev.ASIO_Buffer(0), RequestedSamples * 4 * 2)
+                    ' When the device has less than a block yet, the rest of the block is silence,
+                    ' not the previous block's samples.
+                    count = Math.Max(0, count) \ 4
+                    If count < RequestedSamples * 2 Then Array.Clear(dev.WDM_BufferArrayFLOAT, count, RequestedSamples * 2 - count)
 
                     Dim destChannel As Int32
                     If dev.WDM_ChannelNumber = 0 Then
@@ -562,8 +567,8 @@ Public Class AE_WDM
 
 
     Private Sub InterleaveOutArray(ByVal BufferIndex As Int32)
-        Dim oL As ASIO.DeviceID
-        Dim [oR] As ASIO.DeviceID
+        Dim oL As DeviceID
+        Dim [oR] As DeviceID
         Dim endP As Int32 = AE.ASIO_BufferSize * (BufferIndex + 1) - 1
 
         oL = AE.ASIOOutputs.Item(0)

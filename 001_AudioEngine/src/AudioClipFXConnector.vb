@@ -145,6 +145,22 @@ Public Class AudioClipFXConnector
             ' The first plugin reads from this connector only while EQ is active. Otherwise it
             ' reads straight from InputObj.
             Array.Copy(Me.InputObj.Buffer, Me.Buffer, Me.Buffer.Length)
+            ' Each active band runs as a biquad on both channels, low cut first.
+            For B As Integer = 0 To 5
+                If wFXSettings.BandGain(B) = 0 Then Continue For
+                For i As Integer = 0 To RequestedSamples - 1
+                    Dim X As Double = Me.Buffer(i)
+                    Dim Y As Double = b0(B) * X + b1(B) * Lxmem1(B) + b2(B) * Lxmem2(B) - a1(B) * Lymem1(B) - a2(B) * Lymem2(B)
+                    Lxmem2(B) = Lxmem1(B) : Lxmem1(B) = X
+                    Lymem2(B) = Lymem1(B) : Lymem1(B) = Y
+                    Me.Buffer(i) = CSng(Y)
+                    X = Me.Buffer(i + RequestedSamples)
+                    Y = b0(B) * X + b1(B) * Rxmem1(B) + b2(B) * Rxmem2(B) - a1(B) * Rymem1(B) - a2(B) * Rymem2(B)
+                    Rxmem2(B) = Rxmem1(B) : Rxmem1(B) = X
+                    Rymem2(B) = Rymem1(B) : Rymem1(B) = Y
+                    Me.Buffer(i + RequestedSamples) = CSng(Y)
+                Next
+            Next
         End If
 
 

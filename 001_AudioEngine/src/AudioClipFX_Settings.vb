@@ -108,7 +108,7 @@ Public Class AudioClipFX_Settings
     Default ReadOnly Property FXList(Index As Integer) As VSTFx
         Get
             Dim id As Long = pvFXList.Item(Index)
-            Return ClipFXPool.Item(id)
+            Return ClipFXPool(id)
         End Get
     End Property
     ReadOnly Property FXIDList(Index As Integer) As Long

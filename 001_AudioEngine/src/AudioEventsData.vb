@@ -444,59 +444,40 @@ Public Class AudioEventsData
         ' it.
         For Each fActiveClip In ActiveEvents
             With fActiveClip
+                Dim JustAdded_Skip As Integer = 0
+                If .JustAdded = True Then
+                    ' A block at 1000 with a clip at 1100 and 512 requested gives Skip 100 and
+                    ' ReqSamples 412, written from Buffer index 100.
+                    JustAdded_Skip = .EventSamplePos - CurSampleN
+                    .JustAdded = False
+                End If
+
+                Dim FileStartSample As Long = CurSampleN + .SubSampleN + JustAdded_Skip
+                Dim ReqSamples As Integer = RequestedSamples - JustAdded_Skip
                 Dim Sample_End As Long = CurSampleN + .SubSampleN + RequestedSamples
 
                 If Sample_End > .EndSampleN Then
-                    If Sample_End - .EndSampleN > 1 Then
-                        Dim RemovedSamples As Integer = Sample_End - .EndSampleN
-
-                        If .AudioFXOBJ.RequestData(CurSampleN + .SubSampleN, RemovedSamples) = RequestDataResult.Valid Then
-                            Dim CurSample As Long = CurSampleN + .SubSampleN
-
-                            If CurSample >= .FadeOutStartSample Then
-                                DoFadeOut(.AudioFXOBJ.Buffer, RemovedSamples, 1 - (CurSample - .FadeOutStartSample) * .FadeOutAddFactor, .FadeOutAddFactor)
-                            End If
-
-                            If .SrcEvent.Muted = False Then
-                                AddAudioDataToBuffer(.AudioFXOBJ.Buffer, RemovedSamples, Not RequestedDataOK, 0, .GainFactor)
-                                RequestedDataOK = True
-                            End If
-                        End If
-                    End If
-
+                    ' The clip ends inside this block, so only the samples up to its end play.
                     ' Removal is deferred until after the loop, because ActiveEvents cannot change
                     ' while For Each walks it.
+                    ReqSamples -= CInt(Sample_End - .EndSampleN)
                     fActiveClip.Remove = True
                     FoundRemove = True
-                Else
-                    Dim JustAdded_Skip As Integer = 0
-                    Dim JustAdded_Rem As Integer = 0
-                    If .JustAdded = True Then
-                        ' A block at 1000 with a clip at 1100 and 512 requested gives Skip 100 and
-                        ' ReqSamples 412, written from Buffer index 100.
-                        JustAdded_Skip = .EventSamplePos - CurSampleN
-                        JustAdded_Rem = RequestedSamples - JustAdded_Skip
-                        .JustAdded = False
+                End If
+
+                If ReqSamples > 0 AndAlso .AudioFXOBJ.RequestData(FileStartSample, ReqSamples) = RequestDataResult.Valid Then
+                    ''Fade-in effect
+                    If .FadeInEndSample > 0 AndAlso .FadeInEndSample > FileStartSample Then
+                        DoFadeIn(.AudioFXOBJ.Buffer, ReqSamples, (FileStartSample - .WaveStartSample) * .FadeInAddFactor, .FadeInAddFactor)
+                    End If
+                    ''Fade-out effect, also when it starts inside this block
+                    If FileStartSample + ReqSamples > .FadeOutStartSample Then
+                        DoFadeOut(.AudioFXOBJ.Buffer, ReqSamples, 1 - (FileStartSample - .FadeOutStartSample) * .FadeOutAddFactor, .FadeOutAddFactor)
                     End If
 
-                    Dim FileStartSample = CurSampleN + .SubSampleN
-                    Dim ReqSamples As Integer = RequestedSamples - JustAdded_Skip
-
-                    Dim Result As RequestDataResult = .AudioFXOBJ.RequestData(FileStartSample + JustAdded_Skip, ReqSamples)
-                    If Result = RequestDataResult.Valid Then
-                        ''Fade-in effect
-                        If .FadeInEndSample > 0 AndAlso .FadeInEndSample > FileStartSample Then
-                            DoFadeIn(.AudioFXOBJ.Buffer, ReqSamples, (FileStartSample + JustAdded_Rem - .WaveStartSample) * .FadeInAddFactor, .FadeInAddFactor)
-                        End If
-                        ''Fade-out effect
-                        If FileStartSample >= .FadeOutStartSample Then
-                            DoFadeOut(.AudioFXOBJ.Buffer, ReqSamples, 1 - (FileStartSample + JustAdded_Rem - .FadeOutStartSample) * .FadeOutAddFactor, .FadeOutAddFactor)
-                        End If
-
-                        If .SrcEvent.Muted = False Then
-                            AddAudioDataToBuffer(.AudioFXOBJ.Buffer, ReqSamples, Not RequestedDataOK, JustAdded_Skip, .GainFactor)
-                            RequestedDataOK = True
-                        End If
+                    If .SrcEvent.Muted = False Then
+                        AddAudioDataToBuffer(.AudioFXOBJ.Buffer, ReqSamples, Not RequestedDataOK, JustAdded_Skip, .GainFactor)
+                        RequestedDataOK = True
                     End If
                 End If
             End With
@@ -532,23 +513,26 @@ Public Class AudioEventsData
     End Function
     ''' <summary>
     ''' The source holds two channels of RequestedSamples each, back to back. The gain rises
-    ''' linearly by AddFactor per frame.
+    ''' linearly by AddFactor per frame and stays at 1 once the fade ends inside the block.
     ''' </summary>
     Public Sub DoFadeIn(ByRef wBuffer() As Single, ByVal RequestedSamples As Integer, ByVal CurFactor As Double, ByVal AddFactor As Double)
         For i = 0 To RequestedSamples - 1
-            wBuffer(i) = wBuffer(i) * CurFactor
-            wBuffer(i + RequestedSamples) = wBuffer(i + RequestedSamples) * CurFactor
+            Dim F As Double = Math.Min(1, CurFactor)
+            wBuffer(i) = wBuffer(i) * F
+            wBuffer(i + RequestedSamples) = wBuffer(i + RequestedSamples) * F
 
             CurFactor += AddFactor
         Next
     End Sub
     ''' <summary>
-    ''' Same layout as DoFadeIn. The gain falls linearly by AddFactor per frame.
+    ''' Same layout as DoFadeIn. The gain stays at 1 until the fade starts, then falls linearly by
+    ''' AddFactor per frame.
     ''' </summary>
     Public Sub DoFadeOut(ByRef wBuffer() As Single, ByVal RequestedSamples As Integer, ByVal CurFactor As Double, ByVal AddFactor As Double)
         For i = 0 To RequestedSamples - 1
-            wBuffer(i) = wBuffer(i) * CurFactor
-            wBuffer(i + RequestedSamples) = wBuffer(i + RequestedSamples) * CurFactor
+            Dim F As Double = Math.Max(0, Math.Min(1, CurFactor))
+            wBuffer(i) = wBuffer(i) * F
+            wBuffer(i + RequestedSamples) = wBuffer(i + RequestedSamples) * F
 
             CurFactor -= AddFactor
         Next

@@ -16,6 +16,7 @@ Public Class ChannelMiddleOutput
 
     Public Overrides Function Init(ByVal StartSampleN As Long, ByVal BufferSize_Samples As Integer, ByVal EngineSampleRate As Integer, ByVal InitNextChildObj As Boolean) As Boolean
         ReDim Buffer(BufferSize_Samples * TotalChannels)
+        Return True
     End Function
 
     ''' <summary>

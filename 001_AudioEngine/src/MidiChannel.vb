@@ -178,7 +178,7 @@ Public Class MidiChannel
         For Each X In AutomationObjs
             ' The first velocity automation found replaces VelocityFactor rather than multiplying
             ' it.
-            If X.AutomationType = AutomationClass.AutomationType_ENUM.Midi_VelocityFactor Then AutoVelocityFactor = X.GetValueAtPosition(SampleNumber) : Exit For
+            If X.AutomationType = AutomationClass.AutomationType_ENUM.Midi_VelocityFactor Then AutoVelocityFactor = X.GetValueAtPosition(X.BeatAt(SampleNumber)) : Exit For
         Next
         If AutoVelocityFactor <> 1 Then ChangeVelocityByFactor(AutoVelocityFactor)
         For Each X In AutomationObjs

@@ -54,7 +54,7 @@ Public Class MidiClock
         End SyncLock
     End Function
 
-    Public Function GetSample_From_BeatN(ByVal BeatN As Double, ByRef PrevUsedTempoMap As Integer) As Long
+    Public Function GetSample_From_BeatN(ByVal BeatN As Double, Optional ByRef PrevUsedTempoMap As Integer = 0) As Long
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             ' Samples per beat equal SampleRate * 60 / BPM. At 44100 Hz and 120 BPM that is 22050,
             ' so beat 2 maps to sample 44100.
@@ -79,7 +79,7 @@ ItsInRange:
         End If
     End Function
 
-    Public Function GetTempo_At_SampleN(ByVal SampleN As Long, ByRef PrevUsedTempoMap As Integer) As Double
+    Public Function GetTempo_At_SampleN(ByVal SampleN As Long, Optional ByRef PrevUsedTempoMap As Integer = 0) As Double
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             Return Me.BPM
         Else
@@ -96,7 +96,7 @@ ItsInRange:
             Throw New Exception("MidiClock::GetTempo_At_SampleN - Position not found")
         End If
     End Function
-    Public Function GetTempo_At_BeatN(ByVal BeatN As Double, ByRef PrevUsedTempoMap As Integer) As Double
+    Public Function GetTempo_At_BeatN(ByVal BeatN As Double, Optional ByRef PrevUsedTempoMap As Integer = 0) As Double
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             Return Me.BPM
         Else
@@ -114,7 +114,7 @@ ItsInRange:
         End If
     End Function
 
-    Public Function GetBeatN_From_Sample(ByVal SampleN As Long, ByRef PrevUsedTempoMap As Integer) As Double
+    Public Function GetBeatN_From_Sample(ByVal SampleN As Long, Optional ByRef PrevUsedTempoMap As Integer = 0) As Double
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             Return SampleN / (SampleRate / (Me.BPM / 60))
         Else

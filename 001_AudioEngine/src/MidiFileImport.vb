@@ -295,7 +295,7 @@ Public Class MidiFileImport
                     .AutomationType = AutomationClass.AutomationType_ENUM.Midi_Controller
                     .ID = GetEventID()
                     Automations(ChannelN, ControllerNum) = NewAutomation
-                    Automations(ChannelN, ControllerNum).Points.Item(1).Value = DefaultAutomationValue
+                    Automations(ChannelN, ControllerNum).Points.Item(1).Value = GetMidiAutomationFloatValue(DefaultAutomationValue, CType(ControllerNum, MidiEvent.Controllers))
                 End With
 
             End If

@@ -588,7 +588,7 @@ Public Class VSTFx
         Next
     End Sub
     Private Const VstMidiEvent_Size As Integer = 32
-    <ComponentModel.Browsable(True)> Public Info As New VST_INFO_Class
+    <System.ComponentModel.Browsable(True)> Public Info As New VST_INFO_Class
 
 
     Public Class VST_INFO_Class

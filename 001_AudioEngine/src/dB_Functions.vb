@@ -20,11 +20,11 @@ Public Class dB_Functions
     ''' </summary>
     Public Shared Sub Get_dBAttenuation_From_Pan(ByVal Pan As Double, ByRef LeftAttenuation_dB As Double, ByRef RightAttenuation_dB As Double)
         If Pan <= -1.0# Then
-            LeftAttenuation_dB -= 3.0#
+            LeftAttenuation_dB = -3.0#
             RightAttenuation_dB = MaxAttenuation_dB
         ElseIf Pan >= 1.0# Then
             LeftAttenuation_dB = MaxAttenuation_dB
-            RightAttenuation_dB -= 3.0#
+            RightAttenuation_dB = -3.0#
         ElseIf Pan = 0 Then
             LeftAttenuation_dB = 0
             RightAttenuation_dB = 0

@@ -103,13 +103,13 @@ Public Class frmAmpSim
 
             ' Index 6 is the clean channel and 5 is the boost, the reverse of the button order.
             ' Values above 0.5 count as on, and exactly 0.5 shows as off.
-            If VSTAmpSim.Item(6) > 0.5 Then
+            If VSTAmpSim(6) > 0.5 Then
                 CleanButton.SetColor(BriteRel.GFButton.GFButtonColor.BUTTON_ON)
             Else
                 CleanButton.SetColor(BriteRel.GFButton.GFButtonColor.BUTTON_OFF)
             End If
 
-            If VSTAmpSim.Item(5) > 0.5 Then
+            If VSTAmpSim(5) > 0.5 Then
                 BoostButton.SetColor(BriteRel.GFButton.GFButtonColor.BUTTON_ON)
             Else
                 BoostButton.SetColor(BriteRel.GFButton.GFButtonColor.BUTTON_OFF)
@@ -163,7 +163,7 @@ Public Class frmAmpSim
 
         ' This uses the same 0.5 threshold as the update handler and writes plain 0 or 1 with
         ' Program_SetParameter rather than a denormalized value.
-        If VSTAmpSim.Item(6) < 0.5 Then
+        If VSTAmpSim(6) < 0.5 Then
             VSTAmpSim.Program_SetParameter(6, 1)
         Else
             VSTAmpSim.Program_SetParameter(6, 0)
@@ -173,7 +173,7 @@ Public Class frmAmpSim
 
     Private Sub BoostButton_Click(ByVal Button As System.Windows.Forms.KeyEventArgs) Handles BoostButton.Click
 
-        If VSTAmpSim.Item(5) < 0.5 Then
+        If VSTAmpSim(5) < 0.5 Then
             VSTAmpSim.Program_SetParameter(5, 1)
         Else
             VSTAmpSim.Program_SetParameter(5, 0)

@@ -6,7 +6,7 @@ Imports AudioEngine.DrateRix
 Public Class frmDelay
     Inherits frmVSTHolder
 
-    Private LinePen As Pen = New Pen(System.Drawing.Color.Gray, DPI.ScaleY(2))
+    Private LinePen As Pen = New Pen(System.Drawing.Color.Gray, BriteRel.DPI.ScaleY(2))
     Private Loaded As Boolean
 
 
@@ -18,6 +18,31 @@ Public Class frmDelay
         Me.LoadBriteRel()
     End Sub
 
+    ''' <summary>
+    ''' Left pots under the "Left" caption, right pots under "Right", the link switch between them;
+    ''' the separator lines of Post_Paint frame the two captions.
+    ''' </summary>
+    Private Sub LoadBriteRel()
+        Me.GfControlContainer1.BackColor = Color.WhiteSmoke
+        Dim Pots() As BriteRel.GFPotParameter = {DelayTimeL, DelayFeedBackL, DelayMixL, DelayTimeR, DelayFeedBackR, DelayMixR}
+        For i As Integer = 0 To 5
+            Pots(i).Rect = New Rectangle(If(i < 3, 16, 280) + (i Mod 3) * 68, 30, 60, 70)
+            Pots(i).MinValue = FxDelay.MinValues(i)
+            Pots(i).MaxValue = FxDelay.MaxValues(i)
+            Pots(i).FormatString = If(i Mod 3 = 0, "#0", "#0.00")
+            Me.GfControlContainer1.AddControl(Pots(i))
+        Next
+        Dim LeftLabel As New BriteRel.GFLabel("Left", ContentAlignment.TopCenter)
+        LeftLabel.Rect = New Rectangle(80, 8, 80, 16)
+        Dim RightLabel As New BriteRel.GFLabel("Right", ContentAlignment.TopCenter)
+        RightLabel.Rect = New Rectangle(344, 8, 86, 16)
+        Me.GfControlContainer1.AddControl(LeftLabel)
+        Me.GfControlContainer1.AddControl(RightLabel)
+        LinkButton.Rect = New Rectangle(226, 54, 46, 20)
+        Me.GfControlContainer1.AddControl(LinkButton)
+        Loaded = True
+    End Sub
+
 #Region "Custom painting"
 
     ''' <summary>
@@ -26,11 +51,11 @@ Public Class frmDelay
     ''' </summary>
     Private Sub GfControlContainer1_Post_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles GfControlContainer1.Post_Paint
 
-        Dim cY As Integer = DPI.ScaleY(16)
-        e.Graphics.DrawLine(LinePen, DPI.ScaleX(16), cY, DPI.ScaleX(80), cY)
-        e.Graphics.DrawLine(LinePen, DPI.ScaleX(160), cY, DPI.ScaleX(216), cY)
-        e.Graphics.DrawLine(LinePen, DPI.ScaleX(280), cY, DPI.ScaleX(344), cY)
-        e.Graphics.DrawLine(LinePen, DPI.ScaleX(430), cY, DPI.ScaleX(480), cY)
+        Dim cY As Integer = BriteRel.DPI.ScaleY(16)
+        e.Graphics.DrawLine(LinePen, BriteRel.DPI.ScaleX(16), cY, BriteRel.DPI.ScaleX(80), cY)
+        e.Graphics.DrawLine(LinePen, BriteRel.DPI.ScaleX(160), cY, BriteRel.DPI.ScaleX(216), cY)
+        e.Graphics.DrawLine(LinePen, BriteRel.DPI.ScaleX(280), cY, BriteRel.DPI.ScaleX(344), cY)
+        e.Graphics.DrawLine(LinePen, BriteRel.DPI.ScaleX(430), cY, BriteRel.DPI.ScaleX(480), cY)
 
     End Sub
 #End Region

@@ -1,5 +1,5 @@
 Imports AudioEngine.AE
-Imports AudioEngine.AE.FxUtil
+Imports AudioEngine.FxUtil
 
 ''' <summary>
 ''' Editor for FxSaturation. The knobs work in denormalized units, while the effect stores each

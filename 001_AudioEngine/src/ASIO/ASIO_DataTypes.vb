@@ -39,4 +39,19 @@ Public Structure ASIOTime
     Dim timeCode As ASIOTimeCode
 End Structure
 
+''' <summary>Sample formats of ASIO channel buffers (values of the ASIO interface); LSB = little-endian.</summary>
+Public Enum ASIOSampleType As Integer
+    ASIOSTInt16LSB = 16
+    ASIOSTInt24LSB = 17
+    ASIOSTInt32LSB = 18
+    ASIOSTFloat32LSB = 19
+End Enum
+
+Public Structure ASIOTimeCode
+    Dim speed As Double
+    Dim timeCodeSamples As ASIOSamples
+    Dim flags As UInteger
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=64)> Dim future() As Byte
+End Structure
+
 End Namespace

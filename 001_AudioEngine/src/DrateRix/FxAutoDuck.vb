@@ -407,7 +407,7 @@ Public Class FxAutoDuck
             If Info.HasEditor Then
                 ' The ToolStrip height is added so the client area keeps the full editorHeight
                 ' below the toolbar.
-                wEditorForm.ClientSize = New Size(Info.editorWidth, Info.editorHeight + wEditorForm.ToolStrip1_Height)
+                wEditorForm.ClientSize = New Size(Info.editorWidth, Info.editorHeight + wEditorForm.ToolStrip1.Height)
             Else
                 wEditorForm.CreateGUI(Me)
             End If

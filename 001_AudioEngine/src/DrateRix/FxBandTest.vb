@@ -1,4 +1,5 @@
 Imports AudioEngine.FxUtil
+Imports AudioEngine.FxUtil.Functions
 Namespace DrateRix
     ''' <summary>
     ''' Passes audio through unchanged. For each buffer it measures the level of 61 narrow band-pass

@@ -30,7 +30,7 @@ Public Class FxChorus
 
 
         ' Set the UNIC ObjectID. Severals instances of this class can be loaded. Each instance has a diferent ObjectID
-        Me.ObjectID = IDCounter
+        Me.ObjectID = AE.IDCounter
 
         ' Set the information
         Info = New VST_INFO_Class

@@ -1,3 +1,4 @@
+Imports AudioEngine.dB_Functions
 Namespace DrateRix
 ''' <summary>
 ''' Built-in stereo compressor. Gain reduction follows the mono mix of both channels, and the same
@@ -256,7 +257,7 @@ Public Class FxCompressor
 
             If Info.HasEditor Then
                 'we have a default editor
-                wEditorForm.ClientSize = New System.Drawing.Size(Info.editorWidth, Info.editorHeight + wEditorForm.ToolStrip1_Height)
+                wEditorForm.ClientSize = New System.Drawing.Size(Info.editorWidth, Info.editorHeight + wEditorForm.ToolStrip1.Height)
             Else
                 wEditorForm.CreateGUI(Me)
             End If
@@ -375,6 +376,14 @@ Public Class FxCompressor
     ''' The order here defines parameter indexes 0..4, and it must match ParamLabels, MinValues,
     ''' MaxValues and UpdateParamsToEffectFormat.
     ''' </summary>
+    Enum ParamIndex
+        Attack
+        Release
+        Ratio
+        Threshold
+        Gain
+    End Enum
+
     Private ParamNames() As String = {"Attack", "Release", "Ratio", "Threshold", "Output Gain"}
     Private ParamLabels() As String = {"ms", "ms", ":1", "dB", "dB"}
     Private ParamValues(Me.ParamNames.Count) As Single

@@ -245,7 +245,7 @@ Public Class FxFlanger
     End Function
     Public Overrides Sub Program_EndSetProgram()
         ' Keeps the stored delay within the normalized 0 to 1 range after a program load.
-        ParamValues(1) = FixBound(ParamValues(1), 0, 1)
+        ParamValues(1) = Util.FixBound(ParamValues(1), 0, 1)
         UpdateControls()
     End Sub
     Private Sub UpdateControls()

@@ -216,7 +216,7 @@ Public Class FxNoiseGate
 
             If Info.HasEditor = True Then
                 ' The client height adds the base form's toolbar to the editor size.
-                wEditorForm.ClientSize = New System.Drawing.Size(Info.editorWidth, Info.editorHeight + wEditorForm.ToolStrip1_Height)
+                wEditorForm.ClientSize = New System.Drawing.Size(Info.editorWidth, Info.editorHeight + wEditorForm.ToolStrip1.Height)
             Else
                 wEditorForm.CreateGUI(Me)
             End If

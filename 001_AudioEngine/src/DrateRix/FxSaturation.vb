@@ -1,7 +1,7 @@
 Imports System.IO
 Imports AudioEngine.AE
 Imports System.Math
-Imports AudioEngine.AE.FxUtil
+Imports AudioEngine.FxUtil
 
 Namespace DrateRix
 Partial Public Class FxSaturation
@@ -374,14 +374,14 @@ Partial Public Class FxSaturation
     Public Sub Program_SetDeNormalizedParameter(ByVal Index As Int32, ByVal Param As Double)
         ' Converts a value in the MinValues to MaxValues range into 0 to 1 for storage. The editor
         ' and the constructor both set parameters this way.
-        Program_SetParameter(Index, FxUtil.NormalizeValue(Param, MinValues(Index), MaxValues(Index)))
+        Program_SetParameter(Index, FxUtil.Functions.NormalizeValue(Param, MinValues(Index), MaxValues(Index)))
     End Sub
 
     Public ReadOnly Property Program_GetDeNormalizedParamValue(ByVal Index As Integer) As Single
         Get
             ' Reverse of the conversion above, giving the value in its real range, such as dB for
             ' gain.
-            Return FxUtil.DeNormalizeValue(Program_GetParamValue(Index), MinValues(Index), MaxValues(Index))
+            Return FxUtil.Functions.DeNormalizeValue(Program_GetParamValue(Index), MinValues(Index), MaxValues(Index))
         End Get
     End Property
 
