@@ -74,8 +74,8 @@ Public Class GFEffectPanel
         Dim g As Graphics = e.Graphics
         g.Clear(BackColor)
         Dim Title As String = If(Text <> "", Text, CStr(Tag))
-        Using Fmt As StringFormat = GFLabel.AlignedFormat(ContentAlignment.MiddleLeft), TitleBrush As New SolidBrush(ForeColor)
-            g.DrawString(Title, New Font(Font, FontStyle.Bold), TitleBrush, New RectangleF(2, 0, ClientSize.Width - 4, DPI.ScaleY(17)), Fmt)
+        Using Fmt As StringFormat = GFLabel.AlignedFormat(ContentAlignment.MiddleLeft), TitleBrush As New SolidBrush(ForeColor), TitleFont As New Font(Font, FontStyle.Bold)
+            g.DrawString(Title, TitleFont, TitleBrush, New RectangleF(2, 0, ClientSize.Width - 4, DPI.ScaleY(17)), Fmt)
         End Using
         Using Fmt As StringFormat = GFLabel.AlignedFormat(ContentAlignment.MiddleCenter)
             For i As Integer = 0 To Captions.Length - 1

@@ -16,7 +16,7 @@ Public Class GFLedMeterCtrl
     Public Sub New()
     End Sub
 
-    Public Function LightedLeds() As Integer
+    Private Function LightedLeds() As Integer
         If MaxValue = MinValue OrElse TotalLeds < 1 Then Return 0
         Dim N As Integer = CInt(Math.Round((CurValue - MinValue) / (MaxValue - MinValue) * TotalLeds))
         Return Math.Min(TotalLeds, Math.Max(0, N))

@@ -44,7 +44,8 @@ Public Class GFPanControl
         Using Br As New SolidBrush(If(Enabled, SomePathColor, Color.Gray))
             g.FillRectangle(Br, Math.Min(CX, VX), Rect.Y + 2, Math.Max(1, Math.Abs(VX - CX)), Rect.Height - 4)
         End Using
-        g.DrawLine(Pens.Gray, CX, Rect.Y + 1, CX, Rect.Bottom - 2)
+        g.DrawLine(Pens.Gray, CX, Rect.Y + 1, CX, Rect.Y + 3)
+        g.DrawLine(Pens.Gray, CX, Rect.Bottom - 4, CX, Rect.Bottom - 2)
         Using Fmt As StringFormat = GFLabel.AlignedFormat(ContentAlignment.MiddleCenter)
             g.DrawString(Caption(Value), TextFont, TextColorBrush, Rect, Fmt)
         End Using

@@ -28,18 +28,6 @@ Public Class GFVUMeter
         End Get
     End Property
 
-    Public ReadOnly Property LeftDb() As Double
-        Get
-            Return wLeftDb
-        End Get
-    End Property
-
-    Public ReadOnly Property RightDb() As Double
-        Get
-            Return wRightDb
-        End Get
-    End Property
-
     ''' <summary>
     ''' Redraws only when a bar would change.
     ''' </summary>
