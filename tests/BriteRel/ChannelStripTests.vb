@@ -91,9 +91,9 @@ Public Class ChannelStripTests
     <Fact>
     Public Sub The_mute_button_toggles_the_channel_mute()
         Dim P As Point = TestContainer.Center(Button("M"))
-        Strip.Global_Click(C, P.X, P.Y, New KeyEventArgs(Keys.LButton))
+        C.ClickAt(P.X, P.Y)
         Assert.True(Ch.Mute)
-        Strip.Global_Click(C, P.X, P.Y, New KeyEventArgs(Keys.LButton))
+        C.ClickAt(P.X, P.Y)
         Assert.False(Ch.Mute)
     End Sub
 
@@ -111,6 +111,9 @@ Public Class ChannelStripTests
         Assert.Equal(1, Ch.Inserts(0).InsertNumber)
         Assert.Equal("EQ", Panel.InsertList(0).Name)
         Assert.Contains("Insert order change|FxList|0|100", Ch.UndoCalls)
+
+        C.DoubleClickAt(Panel.Rect.X + 40, Panel.Rect.Y + 9)
+        Assert.Equal(11L, Ch.ShownInsert)
     End Sub
 
     <Fact>

@@ -118,7 +118,9 @@ Public Class FakeAudioChannel
     Public Function ShowOutputDeviceMenu(OwnerCtrl As Control, X As Integer, Y As Integer) As Boolean Implements iAudioChannel.ShowOutputDeviceMenu
         Return False
     End Function
+    Public ShownInsert As Object
     Public Sub ShowInsertGUI(ID As Object) Implements iAudioChannel.ShowInsertGUI
+        ShownInsert = ID
     End Sub
     Public Sub ShowInsertContextMenu(ID As Object, OwnerCtrl As Control, X As Integer, Y As Integer) Implements iAudioChannel.ShowInsertContextMenu
     End Sub

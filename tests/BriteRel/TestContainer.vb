@@ -26,9 +26,20 @@ Public Class TestContainer
         OnMouseUp(New MouseEventArgs(Button, 1, X, Y, 0))
     End Sub
 
+    ''' <summary>
+    ''' Press and release; WinForms then raises Click, which the container hands to the element.
+    ''' </summary>
     Public Sub ClickAt(ByVal X As Integer, ByVal Y As Integer, Optional ByVal Button As MouseButtons = MouseButtons.Left)
         Press(X, Y, Button)
         Release(X, Y, Button)
+        OnClick(EventArgs.Empty)
+    End Sub
+
+    Public Sub DoubleClickAt(ByVal X As Integer, ByVal Y As Integer)
+        ClickAt(X, Y)
+        Press(X, Y)
+        Release(X, Y)
+        OnDoubleClick(EventArgs.Empty)
     End Sub
 
     Public Function Shot() As Bitmap
