@@ -41,7 +41,7 @@ Partial Class frmAddAudioFile
         Me.ColumnTime = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.ColumnTitle = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.TmrAnimation = New System.Windows.Forms.Timer(Me.components)
-        Me.Panel1 = New TrackEditor.DoubleBufferedPanel
+        Me.Panel1 = New GlobalDefinitions.DoubleBufferedPanel
         Me.ColumnEndTime = CType(New System.Windows.Forms.ColumnHeader, System.Windows.Forms.ColumnHeader)
         Me.SuspendLayout()
         '
@@ -263,6 +263,6 @@ Partial Class frmAddAudioFile
     Friend WithEvents ColumnTime As System.Windows.Forms.ColumnHeader
     Friend WithEvents ColumnTitle As System.Windows.Forms.ColumnHeader
     Friend WithEvents TmrAnimation As System.Windows.Forms.Timer
-    Friend WithEvents Panel1 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel1 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents ColumnEndTime As System.Windows.Forms.ColumnHeader
 End Class

@@ -31,11 +31,11 @@ Partial Class frmGainSelect
         Me.Label7 = New System.Windows.Forms.Label
         Me.Label8 = New System.Windows.Forms.Label
         Me.Label9 = New System.Windows.Forms.Label
-        Me.Panel1 = New TrackEditor.DoubleBufferedPanel
-        Me.Panel2 = New TrackEditor.DoubleBufferedPanel
-        Me.Panel3 = New TrackEditor.DoubleBufferedPanel
-        Me.Panel5 = New TrackEditor.DoubleBufferedPanel
-        Me.Panel4 = New TrackEditor.DoubleBufferedPanel
+        Me.Panel1 = New GlobalDefinitions.DoubleBufferedPanel
+        Me.Panel2 = New GlobalDefinitions.DoubleBufferedPanel
+        Me.Panel3 = New GlobalDefinitions.DoubleBufferedPanel
+        Me.Panel5 = New GlobalDefinitions.DoubleBufferedPanel
+        Me.Panel4 = New GlobalDefinitions.DoubleBufferedPanel
         Me.SuspendLayout()
         '
         'Label1
@@ -196,15 +196,15 @@ Partial Class frmGainSelect
 
     End Sub
     Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents Panel1 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel1 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents Panel2 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel2 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents Panel3 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel3 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents Label6 As System.Windows.Forms.Label
-    Friend WithEvents Panel4 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel4 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents Label5 As System.Windows.Forms.Label
-    Friend WithEvents Panel5 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel5 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents Label4 As System.Windows.Forms.Label
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label

@@ -62,7 +62,7 @@ Partial Class frmAutoTuneEditor
         Me.btnSetSelectedRange = New System.Windows.Forms.ToolStripButton
         Me.ToolStripSeparator10 = New System.Windows.Forms.ToolStripSeparator
         Me.btnBackingTrack = New System.Windows.Forms.ToolStripButton
-        Me.Panel1 = New TrackEditor.DoubleBufferedPanel
+        Me.Panel1 = New GlobalDefinitions.DoubleBufferedPanel
         Me.VScrollBar1 = New System.Windows.Forms.VScrollBar
         Me.HScrollBar1 = New System.Windows.Forms.HScrollBar
         Me.tmrPlaybackCursor = New System.Windows.Forms.Timer(Me.components)
@@ -445,7 +445,7 @@ Partial Class frmAutoTuneEditor
     Friend WithEvents btnDbgLoadAudioFile As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnVZoomIn As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnVZoomOut As System.Windows.Forms.ToolStripButton
-    Friend WithEvents Panel1 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel1 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents VScrollBar1 As System.Windows.Forms.VScrollBar
     Friend WithEvents HScrollBar1 As System.Windows.Forms.HScrollBar
     Friend WithEvents btnHZoomIn As System.Windows.Forms.ToolStripButton

@@ -42,8 +42,8 @@ Partial Class frmAutoTuner
         Me.btnZoom2 = New System.Windows.Forms.ToolStripMenuItem
         Me.btnZoom3 = New System.Windows.Forms.ToolStripMenuItem
         Me.VScrollBar1 = New System.Windows.Forms.VScrollBar
-        Me.Panel2 = New TrackEditor.DoubleBufferedPanel
-        Me.Panel1 = New DravaTix.DoubleBufferedPanel
+        Me.Panel2 = New GlobalDefinitions.DoubleBufferedPanel
+        Me.Panel1 = New GlobalDefinitions.DoubleBufferedPanel
         Me.HScrollBar1 = New System.Windows.Forms.HScrollBar
         Me.StatusStrip1.SuspendLayout()
         Me.ToolStrip1.SuspendLayout()
@@ -261,7 +261,7 @@ Partial Class frmAutoTuner
 
     End Sub
     Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
-    Friend WithEvents Panel1 As DravaTix.DoubleBufferedPanel
+    Friend WithEvents Panel1 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
     Friend WithEvents combo1 As System.Windows.Forms.ToolStripComboBox
     Friend WithEvents btnRefresh As System.Windows.Forms.ToolStripButton
@@ -274,7 +274,7 @@ Partial Class frmAutoTuner
     Friend WithEvents btnViewMode As System.Windows.Forms.ToolStripButton
     Friend WithEvents lblNoteN As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents btnDoAvg As System.Windows.Forms.ToolStripButton
-    Friend WithEvents Panel2 As TrackEditor.DoubleBufferedPanel
+    Friend WithEvents Panel2 As GlobalDefinitions.DoubleBufferedPanel
     Friend WithEvents btnPeakCheck As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnHarmLeyend As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnSwitchBuffer As System.Windows.Forms.ToolStripButton
