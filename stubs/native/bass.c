@@ -117,7 +117,7 @@ static long wav_read(decoder *d, float *out, long n)
     return n;
 }
 
-static int mp3_open(decoder *d, const char *path)
+static int mp3_open(decoder *d, const char *path, int prescan)
 {
     int err, chans, enc;
     long rate;
@@ -128,7 +128,7 @@ static int mp3_open(decoder *d, const char *path)
     mpg123_format_none(d->mh);
     mpg123_rates(&rates, &nrates);
     for (size_t i = 0; i < nrates; i++) mpg123_format(d->mh, rates[i], MPG123_MONO | MPG123_STEREO, MPG123_ENC_FLOAT_32);
-    if (mpg123_open(d->mh, path) != MPG123_OK || mpg123_scan(d->mh) != MPG123_OK ||
+    if (mpg123_open(d->mh, path) != MPG123_OK || (prescan && mpg123_scan(d->mh) != MPG123_OK) ||
         mpg123_getformat(d->mh, &rate, &chans, &enc) != MPG123_OK || mpg123_length(d->mh) <= 0) {
         mpg123_delete(d->mh);
         d->mh = NULL;
@@ -180,8 +180,9 @@ char *stub_resolve_path(const char *path)
     return NULL;
 }
 
-/* Returns 0 and fills d, or a BASS error code. */
-static int dec_open(decoder *d, const char *path)
+/* Returns 0 and fills d, or a BASS error code. With prescan an MP3 is read through once for its
+ * exact length, else its length is estimated from its headers. */
+static int dec_open(decoder *d, const char *path, int prescan)
 {
     unsigned char h[12] = {0};
     memset(d, 0, sizeof *d);
@@ -206,7 +207,7 @@ static int dec_open(decoder *d, const char *path)
     }
     if ((n >= 3 && !memcmp(h, "ID3", 3)) || (n >= 2 && h[0] == 0xFF && (h[1] & 0xE0) == 0xE0)) {
         d->type = DEC_MP3;
-        return mp3_open(d, path);
+        return mp3_open(d, path, prescan);
     }
     return BASS_ERROR_FILEFORM;
 }
@@ -545,7 +546,7 @@ BASSDEF DWORD BASS_StreamCreateFile(BOOL mem, const char *file, QWORD offset, QW
     char *path = stub_resolve_path(file);
     if (!path) FAIL(BASS_ERROR_FILEOPEN, 0);
     decoder d;
-    int e = dec_open(&d, path);
+    int e = dec_open(&d, path, (flags & BASS_STREAM_PRESCAN) != 0);
     if (e) { free(path); FAIL(e, 0); }
     if (!(flags & BASS_STREAM_DECODE) && (g_cur_dev < 0 || !g_out_init[g_cur_dev])) {
         dec_close(&d);
@@ -806,7 +807,7 @@ BASSDEF DWORD BASS_RecordStart(DWORD freq, DWORD chans, DWORD flags, void *proc,
     if (!c) FAIL(BASS_ERROR_NOCHAN, 0);
     c->ctype = BASS_CTYPE_RECORD;
     char *path = stub_resolve_path(getenv("DRAVATIX_INPUT_WAV"));
-    if (path && dec_open(&c->dec, path) == 0) {
+    if (path && dec_open(&c->dec, path, 0) == 0) {
         c->has_src = 1;
         c->step = (double)c->dec.rate / freq;
         c->blk = malloc(sizeof(float) * 4096 * c->dec.chans);

@@ -24,6 +24,7 @@ enum {
 };
 #define BASS_SAMPLE_FLOAT 0x100
 #define BASS_STREAM_DECODE 0x200000
+#define BASS_STREAM_PRESCAN 0x20000
 #define BASS_STREAMPROC_END 0x80000000u
 
 typedef struct {
