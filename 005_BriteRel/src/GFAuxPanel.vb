@@ -73,7 +73,7 @@ Public Class GFAuxPanel
             Dim CX As Integer = Pan.X + Pan.Width \ 2
             Dim VX As Integer = CX + CInt(Math.Min(1, Math.Max(-1, AuxData.Pan)) * (Pan.Width \ 2))
             g.FillRectangle(BarBack, Pan)
-            g.FillRectangle(PanBrush, Math.Min(CX, VX), Pan.Y + 2, Math.Max(1, Math.Abs(VX - CX)), Pan.Height - 4)
+            If VX <> CX Then g.FillRectangle(PanBrush, Math.Min(CX, VX), Pan.Y + 2, Math.Abs(VX - CX), Pan.Height - 4)
             g.DrawRectangle(Pens.DimGray, Pan)
             g.DrawString(GFPanControl.Caption(AuxData.Pan), TextFont, Brushes.White, Pan, Fmt)
         End Using

@@ -41,9 +41,11 @@ Public Class GFPanControl
         g.FillRectangle(BackBrush, Rect)
         Dim CX As Integer = Rect.X + Rect.Width \ 2
         Dim VX As Integer = CX + CInt(Math.Min(1, Math.Max(-1, Value)) * (Rect.Width \ 2 - 1))
-        Using Br As New SolidBrush(If(Enabled, SomePathColor, Color.Gray))
-            g.FillRectangle(Br, Math.Min(CX, VX), Rect.Y + 2, Math.Max(1, Math.Abs(VX - CX)), Rect.Height - 4)
-        End Using
+        If VX <> CX Then
+            Using Br As New SolidBrush(If(Enabled, SomePathColor, Color.Gray))
+                g.FillRectangle(Br, Math.Min(CX, VX), Rect.Y + 2, Math.Abs(VX - CX), Rect.Height - 4)
+            End Using
+        End If
         g.DrawLine(Pens.Gray, CX, Rect.Y + 1, CX, Rect.Y + 3)
         g.DrawLine(Pens.Gray, CX, Rect.Bottom - 4, CX, Rect.Bottom - 2)
         Using Fmt As StringFormat = GFLabel.AlignedFormat(ContentAlignment.MiddleCenter)
