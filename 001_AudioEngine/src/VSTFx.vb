@@ -959,14 +959,21 @@ Public Class VSTFx
             End If
             Me.CurSamplePosition = SampleNumber
             If Me.wByPass Then
-                ' Bypass outputs EmptyBuffer, which is never written and so holds zeros.
-                Array.Copy(Me.EmptyBuffer, Me.Buffer, Me.EmptyBuffer.Count)
+                ' Bypass passes the input on; an instrument has none and outputs EmptyBuffer, which
+                ' is never written and so holds zeros.
+                If Me.InputObj IsNot Nothing AndAlso Not Me.Info.isInstrument Then
+                    If Me.workMode = workMode_Enum.RequestData Then Me.InputObj.RequestData(SampleNumber, RequestedSamples)
+                    Array.Copy(Me.InputObj.Buffer, Me.Buffer, Math.Min(RequestedSamples * 2, Math.Min(Me.InputObj.Buffer.Length, Me.Buffer.Length)))
+                Else
+                    Array.Copy(Me.EmptyBuffer, Me.Buffer, Me.EmptyBuffer.Count)
+                End If
                 Me.LastRequestedSample = SampleNumber
                 Return RequestDataResult.Valid
             End If
             Dim AudioInputs(Me.Info.numInputs) As IntPtr
             Dim AudioOutputs(Me.Info.numOutputs) As IntPtr
-            If Me.SingleMidiInput IsNot Nothing Then Me.ProcessMidiEvents(SampleNumber, RequestedSamples, True)
+            ' The MIDI channels routed to this plug-in (an instrument) send their block's events.
+            If Me.MidiInputs.Count > 0 Then Me.ProcessMidiEvents(SampleNumber, RequestedSamples, True)
             ' In WorkDirectlyWithBuffers mode the input is not pulled; InputObj.Buffer is used as
             ' it stands.
             If (Me.workMode = workMode_Enum.WorkDirectlyWithBuffers) OrElse _

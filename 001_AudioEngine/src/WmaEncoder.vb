@@ -72,7 +72,7 @@ Public Class WmaEncoder
     Public Function Encode(ByRef CurPercentage As Double) As Boolean
         Dim Pos As Integer, Length As Integer
         ' Read as much required from WAV as possible
-        Dim Bytes As Integer = BASS_ChannelGetData(wavStream, CType(DataPtr.ToInt32(), IntPtr), BufferSize)
+        Dim Bytes As Integer = BASS_ChannelGetData(wavStream, DataPtr, BufferSize)
         ' Check for end of WAV file reached
         If Bytes = -1 Then
             ' Close output WMA and free stream

@@ -80,8 +80,8 @@ Public Class EngineTests
     End Function
 
     ''' <summary>Bounces as the export does: Init in FastBounce mode, Start runs it, Stop and Free close the file.</summary>
-    Friend Shared Function Bounce(ByVal Engine As AE, ByVal TotalSamples As Long, ByVal SilenceSamples As Boolean) As Short()
-        Dim wPath As String = TempPath(".wav")
+    Friend Shared Function Bounce(ByVal Engine As AE, ByVal TotalSamples As Long, ByVal SilenceSamples As Boolean, Optional ByVal KeepAs As String = Nothing) As Short()
+        Dim wPath As String = If(KeepAs, TempPath(".wav"))
         Engine.FastBounceObj.FilePath = wPath
         Engine.FastBounceObj.TotalSamples = TotalSamples
         Engine.FastBounceObj.SilenceSamples = SilenceSamples
@@ -92,7 +92,7 @@ Public Class EngineTests
         Dim Channels As Integer
         Dim Samples() As Short = ReadWave(wPath, Channels)
         Assert.Equal(2, Channels)
-        File.Delete(wPath)
+        If KeepAs Is Nothing Then File.Delete(wPath)
         Return Samples
     End Function
 
@@ -166,6 +166,32 @@ Public Class EngineTests
         Assert.InRange(Out(2 * Rate), Level(0.75) - 8, Level(0.75) + 8)
         Assert.InRange(Out(3 * Rate), Level(0.75) - 2, Level(0.75) + 2)
         File.Delete(Source)
+    End Sub
+
+    <Fact>
+    Public Sub BounceConvertsToWma()
+        Dim Source As String = MakeWave(3 * Rate, 2, Function(c, i) CShort(8000 * Math.Sin(i / 20.0)))
+        Dim Input As AudioChannel = Nothing
+        Dim Wave As String = TempPath(".wav"), Wma As String = TempPath(".wma")
+        Bounce(MakeEngine({Clip(Source, 0, 0, 3000)}, Input), 3 * Rate, False, Wave)
+        ' As the export does: open both files, then encode until done.
+        Dim Encoder As New WmaEncoder With {.SourceWAVE_File = Wave, .OutputWMA_File = Wma}
+        Assert.True(Encoder.OpenFiles(), Encoder.errorString)
+        Dim Done As Double
+        Do Until Encoder.Encode(Done)
+        Loop
+        Assert.Equal(1.0, Done)
+        Dim Probe As New Diagnostics.ProcessStartInfo("ffprobe", "-v error -show_entries format=duration:stream=codec_name -of default=nw=1 " & Wma) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim Info As String
+        Using P As Diagnostics.Process = Diagnostics.Process.Start(Probe)
+            Info = P.StandardOutput.ReadToEnd()
+            P.WaitForExit()
+        End Using
+        Assert.Contains("codec_name=wmav2", Info)
+        Dim Seconds As Double = Double.Parse(Info.Split({"duration="}, StringSplitOptions.None)(1).Split(CChar(vbLf))(0), Globalization.CultureInfo.InvariantCulture)
+        ' The bounce ends on a whole block: 3 s and at most one block more.
+        Assert.InRange(Seconds, 2.95, 3.1)
+        File.Delete(Source) : File.Delete(Wave) : File.Delete(Wma)
     End Sub
 
     <Fact>

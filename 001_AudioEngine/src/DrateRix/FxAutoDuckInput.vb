@@ -170,6 +170,7 @@ Namespace DrateRix
                 FxAutoDuck.DuckInputList.SetAvg(Me.Owner_Hashcode, Me.GetHashCode, duckChannel, tmpAVG, Me.Bypass)
             End With
 
+            Return RequestDataResult.Valid
         End Function
         Protected Overrides Function LoadVSTinternal(ByVal dllPath As String) As Boolean
             Return True

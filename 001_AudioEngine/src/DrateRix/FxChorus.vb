@@ -177,7 +177,7 @@ Public Class FxChorus
         'Sum inputs
         FxUtil.Functions.SumBuffers(Me.InputObj.Buffer, Me.Buffer, RequestedSamples * 2, Vol1, Vol2)
 
-        Return Nothing
+        Return RequestDataResult.Valid
     End Function
 
 #End Region

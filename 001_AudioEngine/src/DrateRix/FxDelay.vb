@@ -295,6 +295,7 @@ Public Class FxDelay : Inherits VSTFx
 
         End With
 
+        Return RequestDataResult.Valid
     End Function
 
     Protected Overrides Function LoadVSTinternal(ByVal dllPath As String) As Boolean

@@ -130,6 +130,7 @@ Public Class FxFlanger
         DelayObj.ProcessDataReplace(Buffer, RequestedSamples)
         ' The sample count assumes two interleaved channels per frame.
         Functions.SumBuffers(InputObj.Buffer, Buffer, RequestedSamples * 2, DryAmp, WetAmp)
+        Return RequestDataResult.Valid
     End Function
     Protected Overloads Overrides Function LoadVSTinternal(ByVal dllPath As String) As Boolean
         Return True

@@ -241,6 +241,7 @@ Public Class FxParamEq
             Next
         End With
 
+        Return RequestDataResult.Valid
     End Function
 
     Protected Overrides Function LoadVSTinternal(ByVal dllPath As String) As Boolean

@@ -211,6 +211,7 @@ Public Class FxStereoImg
             Next
         End With
 
+        Return RequestDataResult.Valid
     End Function
 
     Protected Overrides Function LoadVSTinternal(ByVal dllPath As String) As Boolean

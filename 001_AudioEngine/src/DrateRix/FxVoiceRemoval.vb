@@ -158,6 +158,7 @@ Public Class FxVoiceRemoval
             Next
         End With
 
+        Return RequestDataResult.Valid
     End Function
 
     Protected Overrides Function LoadVSTinternal(ByVal dllPath As String) As Boolean

@@ -517,6 +517,7 @@ Public Class FxReverb
         InputBuffer = Nothing
 
 
+        Return RequestDataResult.Valid
     End Function
 
 
