@@ -3,7 +3,7 @@ Imports AudioEngine.DeviceID
 Imports BriteRel
 Imports AudioEngine
 Imports GlobalDefinitions
-Imports VstInstruments
+Imports Project.VstInstruments
 Imports VSTManager
 Public Class AudioChannel
     Inherits ChannelParentClass
@@ -114,6 +114,21 @@ Public Class AudioChannel
         End Get
         Set(ByVal value As iAudioChannelDefinitions.AutomationMode_Enum)
         End Set
+    End Property
+
+    Public ReadOnly Property InsertData(ByVal Index As Integer) As BriteRel.iAudioChannelDefinitions.InsertDataClass Implements BriteRel.iAudioChannel.InsertData
+        Get
+            Dim IEnt As New BriteRel.iAudioChannelDefinitions.InsertDataClass
+            With AudioEngineChannel.FXList
+                ' Only indexes above the last insert are rejected here.
+                If Index > .Count - 1 Then Throw New Exception("Audiochannel::InsertData - Invalid Insert index")
+                IEnt.ID = CType(.Item(Index), DataFlow_ParentClass).ObjectID
+                IEnt.InsertNumber = Index
+                IEnt.Bypass = .Item(Index).Bypass
+                IEnt.Name = .Item(Index).DisplayName
+            End With
+            Return IEnt
+        End Get
     End Property
 
     ''' <summary>
@@ -949,7 +964,7 @@ Public Class AudioChannel
 
     Public Sub AddVstToChannel(vst As AudioEngine.VSTFx, vstPath As String, ShowEditor As Boolean)
         Dim Info As GlobalDefinitions.Vsts.VstInfo = VSTManager.Manager.GetVstInfo(vstPath)
-        vst.workMode = AudioEngine.VSTFx.workMode_Enum.Insert
+        vst.workMode = AudioEngine.VSTFx.workMode_Enum.WorkDirectlyWithBuffers
         ' While the engine runs, the plug-in is wired and initialised under the channel lock
         ' before it joins FXList. Otherwise it is only added, and no Init call is made here.
         If Project.AudioEngineOBJ.IsRunning Then

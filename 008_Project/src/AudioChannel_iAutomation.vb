@@ -48,7 +48,7 @@ Partial Public Class AudioChannel_iAutomation
     End Property
     Public ReadOnly Property VelocityColor() As System.Drawing.Color Implements BriteRel.iAutomation.VelocityColor
         Get
-            Return pvAutomationColor(AutomationType_ENUM.Velocity)
+            Return pvAutomationColor(AutomationType_ENUM.Midi_VelocityFactor)
         End Get
     End Property
     Public ReadOnly Property VolumeColor() As System.Drawing.Color Implements BriteRel.iAutomation.VolumeColor

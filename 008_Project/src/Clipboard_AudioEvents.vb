@@ -124,7 +124,7 @@ Public Class Clipboard_AudioEvents
             For Each ev In AudioEvents
                 ' The plugin settings are snapshotted now, because PasteAt rebuilds the plugins
                 ' from VSTDataSnapshot.
-                If ev.FXSettings.FXCount > 0 Then ev.FXSettings.DoFxSnapshot()
+                If ev.FXSettings.FXCount > 0 Then ev.FXSettings.DoFxSnapshot(0, False)
             Next
         End If
 
@@ -137,7 +137,7 @@ Public Class Clipboard_AudioEvents
         Dim OBJ As Project.AudioChannel = Project.AudioChannel(Me.ChannelID)
         Me.ChannelName = OBJ.ChannelName : Me.ChannelType = ChannelType_Enum.Audio
         Select Case OBJ.EditMode
-            Case EditModeENUM.Automation, EditModeENUM.Automation_No_Draw : Exit Function
+            Case EditModeENUM.Auto : Exit Function
         End Select
 
         ' The brush copy's own result is ignored. The count of copied events decides the return
@@ -164,7 +164,7 @@ Public Class Clipboard_AudioEvents
 
         If Me.AudioEvents.Count > 0 Then
             For Each ev In Me.AudioEvents
-                If ev.FXSettings.FXCount > 0 Then ev.FXSettings.DoFxSnapshot()
+                If ev.FXSettings.FXCount > 0 Then ev.FXSettings.DoFxSnapshot(0, False)
             Next
         End If
 
@@ -205,7 +205,7 @@ Public Class Clipboard_AudioEvents
                         Dim VSTPath As String = vi.VSTPath
                         Dim vstFX As AudioEngine.VSTFx = VSTManager.Manager.GetVSTObj(VSTPath, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
                         If VSTUtil.LoadVstEX(vstFX, VSTPath, Project.GetHashCode()) = True Then
-                            vstFX.workMode = AudioEngine.VSTFx.workMode_Enum.Realtime_or_bounce
+                            vstFX.workMode = AudioEngine.VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                             vstFX.Bypass = vi.Bypass : vstFX.DisplayName = vi.DisplayName
                             ' Init runs with the engine's current sample rate and ASIO buffer size
                             ' before the saved program is loaded.

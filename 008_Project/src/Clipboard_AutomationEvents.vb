@@ -62,7 +62,7 @@ Public Class Clipboard_AutomationEvents
 
         ' Points are not copied while the channel is in an events edit mode.
         Select Case CType(chn, iChannelCommonProperties).EditMode
-            Case EditModeENUM.Events, EditModeENUM.Events_No_Draw : Exit Function
+            Case EditModeENUM.Events : Exit Function
         End Select
 
         'copy the points

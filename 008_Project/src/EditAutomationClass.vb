@@ -46,7 +46,7 @@ Public Class EditAutomationClass
                 Else
                     Return "Center"
                 End If
-            Case AudioEngine.AutomationClass.AutomationType_ENUM.Velocity
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_VelocityFactor
                 Return Microsoft.VisualBasic.Format(MIDI_AutomationToValue(Auto.AutomationType, Value, 0), "#0.0%")
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Controller14Bit
                 ' Truncated, not rounded, so whole controller values are shown.
@@ -148,13 +148,13 @@ Public Class EditAutomationClass
         Select Case AutomationType
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Volume
                 Return Math.Round(AutomationValue * MidiValueFactor, 1)
-            Case AudioEngine.AutomationClass.AutomationType_ENUM.Velocity
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_VelocityFactor
                 Return Math.Round(AutomationValue * 300, 1)
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan
                 ' Truncated to a whole MIDI step.
                 Return Int(AutomationValue * MidiValueFactor)
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Controller14Bit
-                If Controller = AudioEngine.MidiEvent.Controllers.none Then
+                If Controller = 0 Then
                     ' Without a controller number the 14-bit scale 0..16384 is used; with one, the
                     ' 7-bit scale 0..127.
                     Return Math.Round(AutomationValue * 16384, 1)
@@ -234,7 +234,7 @@ Public Class EditAutomationClass
                     Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan
                         ' MIDI pan 0..127 becomes -1..1 here, e.g. 64 gives about 0.008.
                         NewValue = .Pan / MidiValueFactor * 2 - 1
-                    Case AudioEngine.AutomationClass.AutomationType_ENUM.Velocity
+                    Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_VelocityFactor
                         NewValue = .Velocity
                 End Select
                 Auto.Points(0).Value = NewValue

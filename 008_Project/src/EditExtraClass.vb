@@ -36,7 +36,7 @@ Public Class EditExtraClass
                             ' An effect whose plug-in fails to load is skipped, so it is missing
                             ' from the clip after the rebuild.
                             If VSTUtil.LoadVstEX(VSTobj, VstPath, Project.GetHashCode) = True Then
-                                VSTobj.workMode = VSTFx.workMode_Enum.TempoSync
+                                VSTobj.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                                 VSTobj.Bypass = VstData.Bypass
                                 VSTobj.ObjectID = AE.IDCounter
                                 VSTobj.DisplayName = VstData.DisplayName

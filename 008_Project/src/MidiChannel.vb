@@ -5,7 +5,7 @@ Imports System.Drawing
 Imports BriteRel
 Imports AudioEngine
 Imports GlobalDefinitions
-Imports VstInstruments
+Imports Project.VstInstruments
 Public Class MidiChannel
     Inherits ChannelParentClass
     Implements iMidiChannel
@@ -73,6 +73,7 @@ Public Class MidiChannel
         ' The ID is taken from the project's counter.
         ID = Project.IDCounter
         AudioEngineEvents = New MidiEventsData
+        AudioEngineEvents.MidiClock = Project.AudioEngineOBJ.MidiClock
         ' The output-channel menu is shared by all channels. Only the first channel built creates
         ' it.
         If mnuOutputMidiChannel Is Nothing Then
@@ -251,7 +252,7 @@ Public Class MidiChannel
         'Change automation value ONLY IF THERE ARE two points (one point = constant)
         Dim Auto As AutomationClass = Nothing
         For Each aa In Automation
-            If aa.AutomationType = AutomationClass.AutomationType_ENUM.MidiControl AndAlso aa.MidiControllerNumber = ControllerN Then
+            If aa.AutomationType = AutomationClass.AutomationType_ENUM.Midi_Controller AndAlso aa.MidiControllerNumber = ControllerN Then
                 Auto = aa
                 Exit For
             End If

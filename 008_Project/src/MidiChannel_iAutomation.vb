@@ -51,7 +51,7 @@ Partial Public Class MidiChannel_iAutomation
     End Property
     Public ReadOnly Property VelocityColor() As System.Drawing.Color Implements BriteRel.iAutomation.VelocityColor
         Get
-            Return pvAutomationColor(AutomationType_ENUM.Velocity)
+            Return pvAutomationColor(AutomationType_ENUM.Midi_VelocityFactor)
         End Get
     End Property
     Public ReadOnly Property VolumeColor() As System.Drawing.Color Implements BriteRel.iAutomation.VolumeColor
@@ -61,7 +61,7 @@ Partial Public Class MidiChannel_iAutomation
     End Property
     Public ReadOnly Property HasVelocityAutomation() As Boolean Implements BriteRel.iAutomation.HasVelocityAutomation
         Get
-            Return pvHasAutomation(AutomationType_ENUM.Velocity)
+            Return pvHasAutomation(AutomationType_ENUM.Midi_VelocityFactor)
         End Get
     End Property
     Public ReadOnly Property PanColor() As System.Drawing.Color Implements BriteRel.iAutomation.PanColor

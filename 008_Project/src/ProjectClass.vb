@@ -436,7 +436,7 @@ Public Class ProjectClass
         Get
             Dim N As Integer = 0
             For Each X As AudioChannel In AudioChannels
-                If X.Type = AudioChannel.AudioChannelType.Input Then
+                If X.Type = Project.AudioChannel.AudioChannelType.Input Then
                     N += 1
                 End If
             Next
@@ -707,7 +707,7 @@ Public Class ProjectClass
             ' Starting from a stop: armed input channels leave the always-on meter mode before the
             ' engine starts in Rec mode.
             For Each Chn As AudioChannel In Me.AudioChannels
-                If Chn.Type = AudioChannel.AudioChannelType.Input And Chn.Record Then
+                If Chn.Type = Project.AudioChannel.AudioChannelType.Input And Chn.Record Then
                     Chn.VU_Meter_AlwaysOutputMode = False
                 End If
             Next
@@ -727,7 +727,7 @@ Public Class ProjectClass
     Private Sub StartRecording_SaveNewEventData()
         Dim PlaybackStartBeatN As Double = Me.Cursor.Position
         For Each Chn As AudioChannel In Me.AudioChannels
-            If (Chn.Type = AudioChannel.AudioChannelType.Input And Chn.Record) And (Chn.InputDeviceID > 0) Then
+            If (Chn.Type = Project.AudioChannel.AudioChannelType.Input And Chn.Record) And (Chn.InputDeviceID > 0) Then
                 Dim E As New RecordedEventData
                 E.FilePath = Me.AudioEngineOBJ.RecorderOBJ.GetFileWriter(Chn.FileWriterID).FilePath
                 E.ChannelID = Chn.ID
@@ -772,7 +772,7 @@ Public Class ProjectClass
             For Each Chn As AudioChannel In Me.AudioChannels
                 Chn.RaiseEvent_StartPlayback()
             Next
-            For Each Chn As MidiChannel In Me.MidiChannels()
+            For Each Chn As MidiChannel In Me.MidiChannels
                 Chn.RaiseEvent_StartPlayback()
             Next
             ' The timer moves the cursor every 100 ms from a thread-pool thread, starting before
@@ -832,7 +832,7 @@ Public Class ProjectClass
                 End If
             Next
             For Each Chn As AudioChannel In Me.AudioChannels
-                If Chn.Type = AudioChannel.AudioChannelType.Input And Chn.Record And Chn.InputDeviceID > 0 Then
+                If Chn.Type = Project.AudioChannel.AudioChannelType.Input And Chn.Record And Chn.InputDeviceID > 0 Then
                     ' Writers get fresh file names, so a later punch-in during the same playback
                     ' records into a new file.
                     Me.AudioEngineOBJ.RecorderOBJ.GetFileWriter(Chn.FileWriterID).FilePath = Util_GetRecordFileName(Chn, Me.Paths.AudioPath, Me.AudioEngineOBJ.RecorderOBJ.FileWriters)
@@ -857,9 +857,9 @@ Public Class ProjectClass
 
         ' Each armed input channel with a device gets one writer, on its first mono input only.
         For Each Chn As AudioChannel In Me.AudioChannels
-            If Chn.Type = AudioChannel.AudioChannelType.Input And Chn.Record And Chn.InputDeviceID > 0 Then
+            If Chn.Type = Project.AudioChannel.AudioChannelType.Input And Chn.Record And Chn.InputDeviceID > 0 Then
                 For Each AE_Input As AudioEngine.DataFlow_ParentClass In Chn.AudioEngineChannel.Inputs
-                    If AE_Input.DataInfo.Mode = DataInfo_Struct.Channel_Mode_ENUM.Mono Then
+                    If AE_Input.DataInfo.Mode = DataInfo_Struct.Channel_Mode_ENUM.HardwareInput Then
                         Dim FW As New FileWriter
                         FW.TotalChannels = 1
                         ' The writer records two channels when InputDeviceID matches this mask,
@@ -966,7 +966,7 @@ Public Class ProjectClass
         Next
 
         For Each Chn As AudioChannel In Me.AudioChannels
-            If Chn.Type = AudioChannel.AudioChannelType.Input Then
+            If Chn.Type = Project.AudioChannel.AudioChannelType.Input Then
                 If Chn.Record And Chn.InputDeviceID > 0 Then
                     ' Event lists locked for each take above are unlocked here once per armed
                     ' channel, after all takes are in.

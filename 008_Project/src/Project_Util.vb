@@ -254,7 +254,7 @@ Public Class Project_Util
             Case AudioEngine.AutomationClass.AutomationType_ENUM.SendPan
                 Dim DestChn As AudioChannel = Project.AudioChannel(Auto.DestinationID)
                 Return "Send Pan [" & DestChn.ChannelName & "]"
-            Case AudioEngine.AutomationClass.AutomationType_ENUM.VelocityFactor
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_VelocityFactor
                 Return "Velocity factor"
             Case Else
                 Return Auto.AutomationType.ToString

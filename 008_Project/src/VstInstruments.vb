@@ -109,7 +109,7 @@ Public Class VstInstruments
                 wProject.StallEngine(tmp)
 
                 Dim wInfo As VstInfo = Manager.GetVstInfo(VstPath)
-                Vst.workMode = VSTFx.workMode_Enum.SingleEffect
+                Vst.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                 Vst.DisplayName = wInfo.DisplayName
 
                 Manager.SetupVSTPresetsPath(Vst, wInfo)

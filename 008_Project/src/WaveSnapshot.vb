@@ -57,7 +57,7 @@ Public Class WaveSnapshot
         Dim iMax, i, LastPos As Integer
         Dim BufferSamples As Integer
         Dim Seconds As Double
-        Dim Chnl As Integer = AudioEngine.Bass.BassModule.BASS_StreamCreateFileEX(0, FilePath, 0, 0, &H220000)
+        Dim Chnl As Integer = AudioEngine.Bass.BassModule.BASS_StreamCreateFileEX(0, FilePath, 0, 0, &H220100)
         Dim BassBuffer() As Single
         Dim BufferedBTs As Integer
         Dim channel_info As AudioEngine.Bass.BassModule.BASS_CHANNELINFO

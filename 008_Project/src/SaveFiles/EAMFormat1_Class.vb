@@ -263,10 +263,7 @@ Namespace SaveFiles
 					For Each tmpP In tmpAuto.Points
 						tmpP.ID = GetIDCounter()
 					Next
-					Select Case tmpAuto.AutomationType
-						Case AudioEngine.AutomationClass.AutomationType_ENUM.VirtualController, AudioEngine.AutomationClass.AutomationType_ENUM.AudioEffect
-							tmpAuto.DestinationID = utilGetNewID(orgAuto.DestinationID)
-					End Select
+					' A plug-in parameter curve keeps its effect's ID, which the load maps to the new effect.
 					tmpAuto.HTMLColor = ColorTranslator.ToHtml(orgAuto.Color)
 
 					NewChn.AutomationList.Add(tmpAuto)
@@ -514,7 +511,7 @@ LoadVerifyPaths:
 				Else
 					auto.Color = Color.Blue
 				End If
-				If auto.AutomationType = AudioEngine.AutomationClass.AutomationType_ENUM.VST_Program Then
+				If auto.AutomationType = AudioEngine.AutomationClass.AutomationType_ENUM.AudioPluginParameter Then
 					auto.DestinationID = UtilGetVstID(auto.DestinationID)
 					If auto.DestinationID <> -1 Then
 						projectChn.Automation.Add(auto)
@@ -586,7 +583,7 @@ LoadVerifyPaths:
 							Dim VstInfo As VstInfo = Manager.GetVstInfo(vstName)
 							If VstInfo IsNot Nothing Then
 								eff.DisplayName = clipFx.displayName
-								eff.workMode = VSTFx.workMode_Enum.LoadedWithouthGUI                'Initiates VST in Audio Engine
+								eff.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers                'Initiates VST in Audio Engine
 								projectEv.FXSettings.AddVST(eff)
 								eff.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
 								Manager.SetupVSTPresetsPath(eff, VstInfo)
@@ -626,7 +623,7 @@ LoadVerifyPaths:
 						Dim VstInfo As VstInfo = Manager.GetVstInfo(vstName)
 						If VstInfo IsNot Nothing Then
 							eff.DisplayName = savedFx.displayName
-							eff.workMode = VSTFx.workMode_Enum.LoadedWithouthGUI                'Initiates VST in Audio Engine
+							eff.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers                'Initiates VST in Audio Engine
 							projectChn.AudioEngineChannel.FXList.Add(eff)
 							Manager.SetupVSTPresetsPath(eff, VstInfo)
 							'Load VST status
@@ -639,7 +636,7 @@ LoadVerifyPaths:
 							If MinorVersion >= 2 Then
 								eff.EffectType = savedFx.effectType
 							Else
-								If eff.EffectType = VSTFx.VST_FX_Type.VST_Effect_Type Then
+								If eff.EffectType = VSTFx.VST_FX_Type.Misc_FX Then
 									'obsoleto
 									ChannelSidechainFX = eff
 								End If
@@ -650,7 +647,7 @@ LoadVerifyPaths:
 				End If
 			Next
 			If MinorVersion < 2 AndAlso ChannelSidechainFX IsNot Nothing Then
-				ChannelSidechainFX.EffectType = VSTFx.VST_FX_Type.Channel_SIDECHAIN_Type_Internal
+				ChannelSidechainFX.EffectType = VSTFx.VST_FX_Type.Duck
 			End If
 			If errStr <> "" Then
 				MsgBox("Error loading fx settings: " & vbCrLf & errStr, MsgBoxStyle.Exclamation, "Error")

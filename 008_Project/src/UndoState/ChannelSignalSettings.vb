@@ -1,3 +1,4 @@
+Imports BriteRel
 Imports BriteRel.iAudioChannelDefinitions
 Imports BriteRel.iCustomEventDefinitions
 

@@ -52,7 +52,7 @@ Public Class ClipFxRemoved
                     Dim fxpath As String = vstsnap.VSTPath
                     Dim VstObj = VSTManager.Manager.GetVSTObj(fxpath, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
                     If VSTUtil.LoadVstEX(VstObj, fxpath, Project.GetHashCode) Then
-                        VstObj.workMode = AudioEngine.VSTFx.workMode_Enum.SEID
+                        VstObj.workMode = AudioEngine.VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                         VstObj.Bypass = vstsnap.Bypass
                         ' The original ID must come back, so the IDs in the restored FXIDList find
                         ' this object in the pool.

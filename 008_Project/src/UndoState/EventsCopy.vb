@@ -1,3 +1,4 @@
+Imports BriteRel
 Imports BriteRel.iCustomEventDefinitions
 Imports AudioEngine.AudioEventsData
 
