@@ -39,7 +39,7 @@ Public Class CheckRegistrationClass
 
   End Function
 
-  Public Function WriteKey(ByVal Name As String, ByVal Key As String) As String
+  Public Function WriteKey(ByVal Name As String, ByVal Key As String) As Boolean
 
     Dim sTemp As String
     Try
@@ -64,6 +64,7 @@ Public Class CheckRegistrationClass
     sPathCheck = GlobalDefinitions.Util.GetAbsolutePath(InstallCheckPath, False)
 
     If Not System.IO.File.Exists(sPathCheck) Then
+      System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(sPathCheck))
       System.IO.File.WriteAllText(sPathCheck, "SettingsPath")
     End If
 

@@ -11,14 +11,23 @@ Public Class frmDialogEX
     End Sub
 
     ''' <summary>
-    ''' ShowAgain always comes back True, and the result is whatever the plain message box returns,
-    ''' which offers only an OK button.
+    ''' Shows Text in a dialog sized to fit it, with OK (and Cancel unless OKOnly), and speaks it when
+    ''' TTS is set. ShowAgain comes back False when "Don't show this again" was ticked.
     ''' </summary>
     Public Shared Function ShowDialogEX(ByVal OwnerForm As Form, ByRef ShowAgain As Boolean, ByVal Title As String, ByVal Text As String, ByVal OKOnly As Boolean, ByVal TTS As Boolean) As DialogResult
         'Launch the dialog.
-        ShowAgain = True
-        ShowDialogEX = MsgBox(Text, vbOKOnly, Title)
-
+        Using Dlg As New frmDialogEX
+            Dlg.Text = Title
+            Dlg.TextBox1.Text = Text
+            ' The buttons and the check box are anchored to the bottom, so they follow the form as
+            ' it grows around the text.
+            Dlg.TextBox1.Size = TextRenderer.MeasureText(Text, Dlg.TextBox1.Font) + New Size(8, 8)
+            Dlg.ClientSize = New Size(Math.Max(Dlg.ClientSize.Width, Dlg.TextBox1.Right + 5), Dlg.TextBox1.Bottom + 37)
+            Dlg.Cancel_Button.Visible = Not OKOnly
+            If TTS Then TTS_Class.NotifyAsync(Text)
+            ShowDialogEX = Dlg.ShowDialog(OwnerForm)
+            ShowAgain = Not Dlg.CheckBox1.Checked
+        End Using
     End Function
 
     Private Sub frmDialogEX_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown

@@ -45,9 +45,9 @@ Partial Class frmEAMExport
         Me.Label9 = New System.Windows.Forms.Label()
         Me.Label10 = New System.Windows.Forms.Label()
         Me.pnlOptions = New System.Windows.Forms.Panel()
-        Me.btnExpVideoMix = New BriteRel.ctrlFlatButton()
-        Me.btnExpVideoStill = New BriteRel.ctrlFlatButton()
-        Me.btnExpAudio = New BriteRel.ctrlFlatButton()
+        Me.btnExpVideoMix = New ctrlFlatButton()
+        Me.btnExpVideoStill = New ctrlFlatButton()
+        Me.btnExpAudio = New ctrlFlatButton()
         Me.pnlExportToVideo = New System.Windows.Forms.Panel()
         Me.chkPlayVideo = New System.Windows.Forms.CheckBox()
         Me.pnlEncSettings = New System.Windows.Forms.Panel()
@@ -551,9 +551,9 @@ Partial Class frmEAMExport
     Friend WithEvents btnBrowseImage As System.Windows.Forms.Button
     Friend WithEvents ImageDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents Label6 As System.Windows.Forms.Label
-    Friend WithEvents btnExpAudio As BriteRel.ctrlFlatButton
-    Friend WithEvents btnExpVideoStill As BriteRel.ctrlFlatButton
-    Friend WithEvents btnExpVideoMix As BriteRel.ctrlFlatButton
+    Friend WithEvents btnExpAudio As ctrlFlatButton
+    Friend WithEvents btnExpVideoStill As ctrlFlatButton
+    Friend WithEvents btnExpVideoMix As ctrlFlatButton
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents Label9 As System.Windows.Forms.Label

@@ -71,9 +71,9 @@ Public Class frmKC_JumpTo
     ''' dropped. 3725 gives "1:02:05".
     ''' </summary>
     Public Shared Function GetMinutesSecsCaption(ByVal TimeSecs As Double, AlwaysShowHour As Boolean) As String
-        Dim H As Integer = CInt(TimeSecs \ 3600)
+        Dim H As Integer = CInt(Int(TimeSecs / 3600))
         Dim Hs As String
-        Dim Mins As Integer = CInt((TimeSecs - (H * 3600)) \ 60)
+        Dim Mins As Integer = CInt(Int((TimeSecs - (H * 3600)) / 60))
         Dim Secs As Double = TimeSecs - ((Mins * 60) + (H * 3600))
         Dim DecsPart = Secs - Int(Secs)
         If H > 0 Then

@@ -7,8 +7,7 @@ Public Class frmKC_PanDialog
     Private wPan As Double
 
     ''' <summary>
-    ''' Setting Pan does not refresh TextBox1, which keeps its current text until a key changes the
-    ''' value.
+    ''' Setting Pan also shows the value in TextBox1.
     ''' </summary>
     Public Property Pan As Double
         Get
@@ -16,6 +15,7 @@ Public Class frmKC_PanDialog
         End Get
         Set(value As Double)
             wPan = value
+            ChangeTextBoxValue(0)
         End Set
     End Property
 

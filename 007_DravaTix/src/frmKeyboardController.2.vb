@@ -2,8 +2,6 @@ Imports DravaTix.Visuals
 Imports DravaTix.Util
 Imports Project
 Imports AudioEngine
-Imports AudioEngine.Util
-Imports AudioEngine.ExtensionMethods
 
 
 Partial Public Class frmKeyboardController
@@ -22,7 +20,7 @@ Partial Public Class frmKeyboardController
 
             Util_CreateEventsUndo("split", 0) 'prepare undo BEFORE SAVING STATE
 
-            Dim ChannelOBJ As AudioChannel = Project.AudioChannel(EventRef.ChannelID)
+            Dim ChannelOBJ As Project.AudioChannel = Project.AudioChannel(EventRef.ChannelID)
             ' The split runs between LockEventList and UnLockEventList. New list edits belong
             ' inside that pair, and the view refresh after it.
             ChannelOBJ.AudioEngineEvents.LockEventList()
@@ -102,7 +100,7 @@ Partial Public Class frmKeyboardController
                 ' channels.
                 Dim NewUndo As New UndoClass
                 NewUndo.ChannelID = 0
-                NewUndo.UndoType = UndoState.UndoStateTypeENUM.EventListChange
+                NewUndo.UndoType = BriteRel.UndoStateTypeENUM.Events
                 NewUndo.Title = "move clip to another channel"
 
                 Dim Eventstate As UndoState.EventsCopy
@@ -119,8 +117,8 @@ Partial Public Class frmKeyboardController
 
                 wProject.Undo.AddUndo(NewUndo) 'add undo
 
-                Dim wChannel As AudioChannel = Project.AudioChannel(SelectedChannelID)
-                Dim wTargetChannel As AudioChannel = Project.AudioChannel(ResultCH)
+                Dim wChannel As Project.AudioChannel = Project.AudioChannel(SelectedChannelID)
+                Dim wTargetChannel As Project.AudioChannel = Project.AudioChannel(ResultCH)
 
                 wChannel.AudioEngineEvents.LockEventList()
                 wTargetChannel.AudioEngineEvents.LockEventList()
@@ -156,7 +154,7 @@ Partial Public Class frmKeyboardController
         If PrepareSingleClipEdit(CursorPos, EventRef, ClipID) Then
             Util_CreateEventsUndo("delete clip", 0) 'prepare undo BEFORE SAVING STATE
 
-            Dim ChannelOBJ As AudioChannel = Project.AudioChannel(EventRef.ChannelID)
+            Dim ChannelOBJ As Project.AudioChannel = Project.AudioChannel(EventRef.ChannelID)
 
             ' The removal is bracketed by the channel's lock in the same way as the split.
             ChannelOBJ.AudioEngineEvents.LockEventList()
@@ -299,7 +297,7 @@ Partial Public Class frmKeyboardController
             ' The undo entry is created only when ShouldAddUndo allows it for this channel and
             ' type, so a run of gain presses can share one undo entry instead of adding one per
             ' click.
-            If Project.Undo.ShouldAddUndo(EventRef.ChannelID, BriteRel.UndoStateTypeENUM.EventListChange, 5) Then
+            If Project.Undo.ShouldAddUndo(EventRef.ChannelID, BriteRel.UndoStateTypeENUM.Events, 5) Then
                 Util_CreateEventsUndo("change clip gain", 5) 'prepare undo BEFORE SAVING STATE
             End If
 
@@ -517,11 +515,11 @@ Partial Public Class frmKeyboardController
 
             Dim OLDbeat As Double = EventOBJ.BeatPos
             ' Measured from beat 0, this gives the clip's absolute time, which the InputBox shows
-            ' as its default text.
+            ' in seconds as its default text.
             Dim OLDms As Double = Project.Util.ConvertBeatsToMs(0, OLDbeat)
 
             ' The -1 positions leave the InputBox at its default centred placement.
-            Dim tmp As String = InputBox("New position: ", "Set clip position", GlobalDefinitions.Util.GetMinutesSecsCaption(OLDms, False, True), -1, -1)
+            Dim tmp As String = InputBox("New position: ", "Set clip position", GlobalDefinitions.Util.GetMinutesSecsCaption(OLDms / 1000, False, True), -1, -1)
 
             Dim NewBeat As Double
             ' An empty reply, which is also what Cancel returns, leaves the clip untouched and
@@ -578,7 +576,7 @@ Partial Public Class frmKeyboardController
 
     Private Sub btnMute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMute.Click
         If SelectedChannelID <> 0 Then
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             If Not ChannelOBJ Is Nothing Then
                 ' Mute toggles on each press. Solo works the same way below.
                 ChannelOBJ.Mute = Not (ChannelOBJ.Mute)
@@ -587,7 +585,7 @@ Partial Public Class frmKeyboardController
     End Sub
     Private Sub btnSolo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSolo.Click
         If SelectedChannelID <> 0 Then
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             If Not ChannelOBJ Is Nothing Then
                 ChannelOBJ.Solo = Not (ChannelOBJ.Solo)
             End If
@@ -601,7 +599,7 @@ Partial Public Class frmKeyboardController
     End Sub
     Private Sub btnRec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRec.Click
         If SelectedChannelID <> 0 Then
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             If Not ChannelOBJ Is Nothing Then
                 ' Music channels are refused before any recording state is changed.
                 If ChannelOBJ.IsMusicChannel Then
@@ -629,14 +627,11 @@ Partial Public Class frmKeyboardController
 
     End Sub
     Private Sub btnVolume_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnVolume.Click
-        Dim ShowFX As Boolean = True
-
-
         If SelectedChannelID <> 0 Then
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             If Not ChannelOBJ Is Nothing Then
 
-                If KCSettings.ShowVolumeDialog Or ShowFX Then
+                If KCSettings.ShowVolumeDialog Then
                     frmDialogEX.ShowDialogEX(Me, KCSettings.ShowVolumeDialog, "Change volume", "Remember you can change the volume of the channel" & ControlChars.NewLine & _
                                            "directly by pressing + and - (minus) numpad keys." & ControlChars.NewLine & ControlChars.NewLine & _
                                            "For fine tuning hold the CONTROL key.", True, False _
@@ -661,7 +656,7 @@ Partial Public Class frmKeyboardController
     Private Sub btnPan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPan.Click
         If SelectedChannelID <> 0 Then
 
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             If Not ChannelOBJ Is Nothing Then
 
                 If KCSettings.ShowPanDialog Then
@@ -690,7 +685,7 @@ Partial Public Class frmKeyboardController
         Dim NewChannelID As Long
         NewChannelID = MainFormCalls.mnuAddMusicChannel_Click(Me)
 
-        SelectChannel(DirectCast(Project.Channel(NewChannelID), AudioChannel))
+        SelectChannel(DirectCast(Project.Channel(NewChannelID), Project.AudioChannel))
 
         ' The new channel is shown here first. The flag is set only around the main form's
         ' SelectChannel call, so the form can tell that the selection came from this window.
@@ -703,7 +698,7 @@ Partial Public Class frmKeyboardController
         Dim NewChannelID As Long
         NewChannelID = MainFormCalls.mnuAddRecordingChannel_Click(Me)
 
-        SelectChannel(DirectCast(Project.Channel(NewChannelID), AudioChannel))
+        SelectChannel(DirectCast(Project.Channel(NewChannelID), Project.AudioChannel))
 
         isUpdatingChannel = True 'avoid recall effect
         MainFormCalls.SelectChannel(NewChannelID)
@@ -712,7 +707,7 @@ Partial Public Class frmKeyboardController
 
     Private Sub mnuChangeChannelName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuChangeChannelName.Click
         If SelectedChannelID <> 0 Then
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             If Not ChannelOBJ Is Nothing Then
 
                 Dim tmp As String = InputBox("Please enter the channel's name:", "Change name", ChannelOBJ.Title, -1, -1)
@@ -721,7 +716,7 @@ Partial Public Class frmKeyboardController
 
                     ' The channel properties are saved before the rename so that undo restores the
                     ' old name.
-                    Dim NewUndo As New UndoClass("change channel name", SelectedChannelID, UndoState.UndoStateTypeENUM.ChannelPropertiesChange, UndoClass.InternalType.Non)
+                    Dim NewUndo As New UndoClass("change channel name", SelectedChannelID, BriteRel.UndoStateTypeENUM.ChannelSettings, UndoClass.InternalType.None)
                     Dim ChannelPropState As UndoState.ChannelPropertiesChange
 
                     ChannelPropState = New UndoState.ChannelPropertiesChange
@@ -747,7 +742,7 @@ Partial Public Class frmKeyboardController
 
         If SelectedChannelID = 0 Then Exit Sub
 
-        Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+        Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
         If ChannelOBJ Is Nothing Then Beep() : Exit Sub
 
         Dim ChannelName As String = ChannelOBJ.Title
@@ -759,7 +754,7 @@ Partial Public Class frmKeyboardController
         'create undo obj
         Dim NewUndo As New UndoClass
         NewUndo.ChannelID = wHCHAN
-        NewUndo.UndoType = UndoState.UndoStateTypeENUM.ChannelRemoved
+        NewUndo.UndoType = BriteRel.UndoStateTypeENUM.Track
         ' The name is read before RemoveChannel, while the channel still exists.
         NewUndo.Title = "delete channel (" & wProject.Util.GetChannelName(wHCHAN) & ")"
         '-- save channel removed state
@@ -786,7 +781,7 @@ Partial Public Class frmKeyboardController
     Private Sub MainFormCalls_BottomPanel_ValuesChanged(ByVal ChannelID As Long) Handles MainFormCalls.BottomPanel_ValuesChanged
         ' Only changes to the selected channel are redrawn here.
         If SelectedChannelID = ChannelID Then
-            Dim ChannelOBJ As AudioChannel = DirectCast(Project.Channel(SelectedChannelID), AudioChannel)
+            Dim ChannelOBJ As Project.AudioChannel = DirectCast(Project.Channel(SelectedChannelID), Project.AudioChannel)
             UpdateChannelView(ChannelOBJ)
         End If
     End Sub
@@ -815,8 +810,8 @@ Partial Public Class frmKeyboardController
         ' handler left attached keeps the removed channel holding a reference to this form.
         Dim wObj As Object
         wObj = Project.Channel(ChannelID)
-        If TypeOf wObj Is AudioChannel Then
-            Dim wAudioChannel As AudioChannel = DirectCast(wObj, AudioChannel)
+        If TypeOf wObj Is Project.AudioChannel Then
+            Dim wAudioChannel As Project.AudioChannel = DirectCast(wObj, Project.AudioChannel)
 
             'ACTIVATE LISTENERS
             AddHandler wAudioChannel.UpdateALL, AddressOf Handler_UpdateALL
@@ -831,8 +826,8 @@ Partial Public Class frmKeyboardController
     End Sub
     'DEACTIVATE LISTENERS ON REMOVED AUDIO CHANNELS
     Private Sub ProjectChannelEvents_ChannelRemoved(ByVal ChannelObj As Object) Handles ProjectChannelEvents.ChannelRemoved
-        If TypeOf ChannelObj Is AudioChannel Then
-            Dim wAudioChannel As AudioChannel = DirectCast(ChannelObj, AudioChannel)
+        If TypeOf ChannelObj Is Project.AudioChannel Then
+            Dim wAudioChannel As Project.AudioChannel = DirectCast(ChannelObj, Project.AudioChannel)
             ' This list must mirror the AddHandler list in ProjectChannelEvents_ChannelAdded,
             ' handler for handler.
             RemoveHandler wAudioChannel.UpdateALL, AddressOf Handler_UpdateALL
@@ -872,7 +867,7 @@ Partial Public Class frmKeyboardController
     Private Sub Handler_UpdateProperties(ByVal Sender As Object)
         ' Property changes on other channels are ignored.
         If util_SenderIsSelectedChannel(Sender) Then
-            UpdateChannelView(DirectCast(Sender, AudioChannel))
+            UpdateChannelView(DirectCast(Sender, Project.AudioChannel))
         End If
     End Sub
     Private Sub Handler_UpdateAutomatedProperties(ByVal Sender As Object)
@@ -884,7 +879,7 @@ Partial Public Class frmKeyboardController
     End Sub
     Private Sub Handler_UpdateTitleBar(ByVal Sender As Object)
         If util_SenderIsSelectedChannel(Sender) Then
-            UpdateBtn_Channel(DirectCast(Sender, AudioChannel))
+            UpdateBtn_Channel(DirectCast(Sender, Project.AudioChannel))
         End If
     End Sub
 
@@ -892,8 +887,8 @@ Partial Public Class frmKeyboardController
     ''' Senders that are not AudioChannel objects never count as the selected channel.
     ''' </summary>
     Private Function util_SenderIsSelectedChannel(ByVal Sender As Object) As Boolean
-        If TypeOf Sender Is AudioChannel Then
-            Dim wchannel As AudioChannel = DirectCast(Sender, AudioChannel)
+        If TypeOf Sender Is Project.AudioChannel Then
+            Dim wchannel As Project.AudioChannel = DirectCast(Sender, Project.AudioChannel)
             If wchannel.ID = SelectedChannelID Then Return True
         End If
         Return False
@@ -913,8 +908,8 @@ Partial Public Class frmKeyboardController
 
         ' Nothing is updated when no channel is found for the selected ID.
         If Not sender Is Nothing Then
-            If TypeOf sender Is AudioChannel Then
-                Update_SelectedEffectTemplate(DirectCast(sender, AudioChannel))
+            If TypeOf sender Is Project.AudioChannel Then
+                Update_SelectedEffectTemplate(DirectCast(sender, Project.AudioChannel))
             End If
         End If
     End Sub

@@ -116,7 +116,7 @@ Partial Public Class frmKeyboardController
 
     Private Sub AddHandlersForExistingChannels()
         For Each ch As Project.AudioChannel In wProject.AudioChannels
-            If ch.Type = Global.Project.AudioChannel.AudioChannelType.Audio Then
+            If ch.Type = Global.Project.AudioChannel.AudioChannelType.Input Then
                 ProjectChannelEvents_ChannelAdded(ch.ID)
             End If
 
@@ -136,7 +136,7 @@ Partial Public Class frmKeyboardController
                 Dim ID As Long = wProject.ChannelsOrder(i)
                 If TypeOf (wProject.Channel(ID)) Is Project.AudioChannel Then
                     Chn = wProject.AudioChannel(ID)
-                    If Chn.Type = Global.Project.AudioChannel.AudioChannelType.Audio Then
+                    If Chn.Type = Global.Project.AudioChannel.AudioChannelType.Input Then
                         SelectChannel(Chn)
                         Exit Sub
                     End If
@@ -329,7 +329,7 @@ Loop1:
             Dim wID As Long = wProject.ChannelsOrder(i)
             If TypeOf (wProject.Channel(wID)) Is Project.AudioChannel Then
                 Dim wChn As Project.AudioChannel = wProject.Channel(wID)
-                If wChn.Type = Global.Project.AudioChannel.AudioChannelType.Audio Then
+                If wChn.Type = Global.Project.AudioChannel.AudioChannelType.Input Then
                     Dim suffix As String = ""
                     ' Only the first ten audio channels get a number, matching the digit keys 1 to
                     ' 9 and then 0 for the tenth.

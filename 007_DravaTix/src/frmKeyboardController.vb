@@ -69,6 +69,7 @@ Partial Public Class frmKeyboardController
     Private WithEvents wProject As ProjectClass
     Private WithEvents PlaybackCursor As PlaybackCursor
     Private WithEvents MainFormCalls As iMainFormKC
+    Private MainForm As frmMain
 
     ' Current selections
     Private SelectedChannelID As Long
@@ -221,9 +222,9 @@ Partial Public Class frmKeyboardController
     Private Sub mnuChannelN_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim mnuSender As ToolStripMenuItem = sender
         Dim wID As Long = mnuSender.Tag
-        Dim wChannel As AudioChannel = wProject.AudioChannel(wID)
+        Dim wChannel As Project.AudioChannel = wProject.AudioChannel(wID)
         ' Only Audio-type channels can be selected. Others are ignored silently.
-        If wChannel.Type = AudioChannel.AudioChannelType.Audio Then
+        If wChannel.Type = Global.Project.AudioChannel.AudioChannelType.Input Then
             SelectChannel(wChannel)
             ' Set only while the main form is told of the selection, so a selection echoed back
             ' from it can be told apart from one made here.
@@ -269,12 +270,12 @@ Partial Public Class frmKeyboardController
 
     Private Sub TrkBarVoiceRemoval_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrkBarVoiceRemoval.Scroll
         Dim wObject As Object = Project.Channel(SelectedChannelID)
-        If TypeOf wObject Is AudioChannel Then
-            Dim wChannel As AudioChannel = wObject
+        If TypeOf wObject Is Project.AudioChannel Then
+            Dim wChannel As Project.AudioChannel = wObject
             If wChannel.IsMusicChannel Then
                 ' The undo state is saved before the value changes so it holds the old voice
                 ' removal. Non-music channels are left untouched.
-                wChannel.SaveUndoState("change voice removal", UndoStateTypeENUM.MusicTrackBar, MusicTrackBarENUM.VoiceRemoval)
+                wChannel.SaveUndoState("change voice removal", UndoStateTypeENUM.SignalSettings, UndoClass.InternalType.VoiceRemoval, 0, False)
                 ' The channel stores a fraction and the main form gets the raw percent, e.g. 40
                 ' becomes 0.4 here and 40 there.
                 wChannel.VoiceRemoval = TrkBarVoiceRemoval.Value / 100
@@ -378,10 +379,10 @@ Partial Public Class frmKeyboardController
     Private Sub Util_CreateEventsUndo(ByVal Title As String, Optional ByVal InternalType As Integer = 0)
         ' ShouldAddUndo can decline for this channel, state type and InternalType, in which case
         ' no snapshot is taken.
-        If wProject.Undo.ShouldAddUndo(SelectedChannelID, UndoStateTypeENUM.WaveEvent, InternalType) = False Then Exit Sub
+        If wProject.Undo.ShouldAddUndo(SelectedChannelID, UndoStateTypeENUM.Events, InternalType) = False Then Exit Sub
         Dim wUndo As New UndoClass
         wUndo.ChannelID = SelectedChannelID
-        wUndo.UndoType = UndoState.UndoStateTypeENUM.Events
+        wUndo.UndoType = UndoStateTypeENUM.Events
         wUndo.Title = Title
         wUndo.InternalTypeID = InternalType
         Dim wState As New UndoState.EventsCopy
@@ -393,10 +394,10 @@ Partial Public Class frmKeyboardController
 
     Private Sub Util_CreateChannelSettingsUndo(ByVal Title As String, Optional ByVal InternalType As Integer = 0)
         ' Same gating as the events undo, but for channel signal settings.
-        If wProject.Undo.ShouldAddUndo(SelectedChannelID, UndoStateTypeENUM.ChannelSetting, InternalType) = False Then Exit Sub
+        If wProject.Undo.ShouldAddUndo(SelectedChannelID, UndoStateTypeENUM.SignalSettings, InternalType) = False Then Exit Sub
         Dim wUndo As New UndoClass
         wUndo.ChannelID = SelectedChannelID
-        wUndo.UndoType = UndoState.UndoStateTypeENUM.ChannelSignalSettings
+        wUndo.UndoType = UndoStateTypeENUM.SignalSettings
         wUndo.Title = Title
         wUndo.InternalTypeID = InternalType
         Dim wState As New UndoState.ChannelSignalSettings

@@ -51,7 +51,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region " TOOL BAR EVENTS "
-    Private Sub ProjectChannelEvents_ChannelSoloMuteChanged()
+    Private Sub ProjectChannelEvents_ChannelSoloMuteChanged() Handles ProjectChannelEvents.ChannelSoloMuteChanged
         Dim SoloVisible As Boolean = (ProjectOBJ.Util.SoloedChannelsCount(True) > 0)
         Dim MuteVisible As Boolean = (ProjectOBJ.Util.MutedChannelsCount(True) > 0)
         If SoloVisible = True Then
@@ -278,7 +278,7 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Sub TrackEditor_ClipGainShortCut()
+    Private Sub TrackEditor_ClipGainShortCut() Handles TrackEditor.ClipGainShortCut
         btnClipGain_Click(Me, Nothing)
     End Sub
 
@@ -537,7 +537,7 @@ Partial Public Class frmMain
     ''' Shows a tip about the alignment of clip movement. Each user is presented with this tip on the first clip movements only,
     ''' to avoid bothering users
     ''' </summary>
-    Private Sub TrackEditor_StartClipMovement(ByVal AlignX As Double)
+    Private Sub TrackEditor_StartClipMovement(ByVal AlignX As Double) Handles TrackEditor.StartClipMovement
         Dim ShowCount As Integer = GlobalSettings.MainWindow.AlignTipShownCounter
         ' The counter is checked before it is incremented, so the tip is shown for counts 0
         ' through 15, which is 16 times in total.

@@ -14,13 +14,24 @@ Partial Public Class frmMain
   Dim WithEvents ProjectOBJ As ProjectClass
   Public WithEvents TrackEditor As TrackEditor.frmTrackEditor
   Dim WithEvents PlaybackCursor As PlaybackCursor
-  Dim WithEvents ScanVSTEvents As Manager.VSTManagerEventClass
+  Dim WithEvents ScanVSTEvents As New Manager.VSTManagerEventClass
 
   'RULER
   Public RulerMin As Double? = Nothing
   Public RulerMax As Double?
 
   Private wFormIsClosing As Boolean
+
+  'Bottom panel, clip tab and other state
+  Private SelectedClipID As Long
+  Private ClipsMultipleSelected As Boolean
+  Private FxCheckedListBox_SkipCheckHandler As Boolean
+  Private ClipPanel_UpdateCalled As Boolean
+  Private frmKeyboardControllerOBJ As frmKeyboardController
+  Private iSplash As splashInterface
+  Private PrevKeyDown As Integer
+  'Panel1 reads as hidden below this height (unscaled): above the collapsed height, below Panel1.Tag
+  Private Const Panel1_HidenHeightCheck As Integer = 40
 
 
 #End Region

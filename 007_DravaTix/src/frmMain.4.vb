@@ -213,7 +213,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub Project_AskForDefaultInput(ChannelID As Long)
+    Private Sub Project_AskForDefaultInput(ChannelID As Long) Handles ProjectOBJ.AskForDefaultInput
         CheckDefaultInput()
     End Sub
 
@@ -247,7 +247,7 @@ Partial Public Class frmMain
         GfEffectPanel8.SetButtonVisibility(2, False)
     End Sub
 
-    Private Sub ScanVSTEvents_ScanEffect(DllName As String)
+    Private Sub ScanVSTEvents_ScanEffect(DllName As String) Handles ScanVSTEvents.ScanEffect
         iSplash.ChangeStatus("Scanning: " & DllName)
     End Sub
 
@@ -263,7 +263,7 @@ Partial Public Class frmMain
 
     Dim frmSnapStatus As frmSnapshotStatus
 
-    Private Sub ProjectOBJ_GeneratingSnapshot(SenderCode As Integer, CurSample As Integer, TotalSamples As Integer)
+    Private Sub ProjectOBJ_GeneratingSnapshot(SenderCode As Integer, CurSample As Integer, TotalSamples As Integer) Handles ProjectOBJ.GeneratingSnapshot
         ' A progress report of -1/-1 means the snapshot operation has ended. Any other pair is a
         ' progress update.
         If CurSample = -1 And TotalSamples = -1 Then

@@ -36,8 +36,9 @@ Partial Public Class frmMain
     End Class
 
     ''' <summary>
-    ''' CheckedChanged is raised for the button being cleared as well as for the one being checked.
-    ''' Each call saves an undo entry and loads that button's preset.
+    ''' Joined to the buttons' Click, as NoiseGateButton_Click: setting Checked in code, as
+    ''' EAM_EQ_Setting does, loads no preset. Each click saves an undo entry and loads that button's
+    ''' preset.
     ''' </summary>
     Private Sub EQButton_CheckedChanged(sender As Object, e As EventArgs)
         If ProjectOBJ Is Nothing Then Exit Sub
@@ -57,7 +58,7 @@ Partial Public Class frmMain
             Ctrl = Nothing
         Next
         If ChannelID = SelectedChannelID Then
-            Ctrl.Checked = True
+            Ctrl.PerformClick()
         Else
             LoadNoiseGatePreset(ProjectOBJ.AudioChannel(ChannelID), Ctrl.Tag)
         End If

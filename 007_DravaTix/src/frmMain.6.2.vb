@@ -191,7 +191,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub Project_UpdateChannelPropertiesTab(sender As Object, ChannelID As Long)
+    Private Sub Project_UpdateChannelPropertiesTab(sender As Object, ChannelID As Long) Handles ProjectOBJ.UpdateChannelPropertiesTab
         If ProjectOBJ Is Nothing Then Return
 
         If SelectedChannelID = ChannelID Then
@@ -589,10 +589,10 @@ Partial Public Class frmMain
         Next
 
 
-        ' For the selected channel only the button is checked. Other channels load the preset
-        ' named by the button's Tag directly.
+        ' For the selected channel the button is clicked, which loads its preset. Other channels
+        ' load the preset named by the button's Tag directly.
         If ChannelID = SelectedChannelID Then
-            wRb.Checked = True
+            wRb.PerformClick()
         Else
             LoadEQSetting(ProjectOBJ.AudioChannel(ChannelID), CStr(wRb.Tag))
 

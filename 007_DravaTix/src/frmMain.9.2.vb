@@ -54,31 +54,31 @@ Partial Public Class frmMain
 
     End Function
 
-    Private Sub Project_evStartRecording(ByVal Cursor As Project.PlaybackCursor)
+    Private Sub Project_evStartRecording(ByVal Cursor As Project.PlaybackCursor) Handles ProjectOBJ.evStartRecording
         btnRecord.BackColor = Color.Pink
         btnRecord.ForeColor = Color.Red
     End Sub
 
-    Private Sub Project_evStopRecording(ByVal Cursor As Project.PlaybackCursor)
+    Private Sub Project_evStopRecording(ByVal Cursor As Project.PlaybackCursor) Handles ProjectOBJ.evStopRecording
         btnRecord.BackColor = Color.Transparent
         btnRecord.ForeColor = SystemColors.ControlText
     End Sub
 
-    Private Sub Project_ProjectLengthChanged(ByVal Sender As Object)
+    Private Sub Project_ProjectLengthChanged(ByVal Sender As Object) Handles ProjectOBJ.ProjectLengthChanged
         UpdateMusicTab()
         UpdateClipTab()
     End Sub
 
-    Private Sub Project_UpdateEventsView(ByVal Sender As Object, ByVal ChannelID As Long)
+    Private Sub Project_UpdateEventsView(ByVal Sender As Object, ByVal ChannelID As Long) Handles ProjectOBJ.UpdateEventsView
         UpdateMusicTab()
         UpdateClipTab()
     End Sub
 
-    Private Sub Project_ChangedProjectName(ByVal Sender As Object)
+    Private Sub Project_ChangedProjectName(ByVal Sender As Object) Handles ProjectOBJ.ChangedProjectName
         Me.Text = "Easy audio mixer - " & ProjectOBJ.DisplayName
     End Sub
 
-    Private Sub TrackEditor_Editor_SelectionChanged()
+    Private Sub TrackEditor_Editor_SelectionChanged() Handles TrackEditor.Editor_SelectionChanged
         UpdateMusicTab()
         ' The clip properties tab is brought forward only when UpdateClipTab returns True. A
         ' failure to switch tabs is ignored.
@@ -90,11 +90,11 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub Project_DoBackup()
+    Private Sub Project_DoBackup() Handles ProjectOBJ.DoBackup
         Project.SaveFileManager.SaveProject(ProjectOBJ, True)
     End Sub
 
-    Private Sub Project_UpdateUndoRedoList()
+    Private Sub Project_UpdateUndoRedoList() Handles ProjectOBJ.UpdateUndoRedoList
         'Button
         Dim str As String = ProjectOBJ.Undo.UndoCaption
         ' An empty caption means nothing to undo, so both the button and the menu item are
@@ -172,7 +172,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub Project_UpdateTracksView(ByVal Sender As Object)
+    Private Sub Project_UpdateTracksView(ByVal Sender As Object) Handles ProjectOBJ.UpdateTracksView
         UpdateChannelsMenu()
         UpdateChannelTab(SelectedChannelID)
     End Sub

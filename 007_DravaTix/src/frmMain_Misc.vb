@@ -6,16 +6,16 @@ Imports VSTManager
 
 Partial Public Class frmMain
 
-    Public Event Set_VST_Value(ID As Long, Param As Long, Value As Double, Edit As Boolean) Implements IMainform.Set_VST_Value
-    Public Event Old_Set_FX_Value(FX_ID As Integer, Param As Integer, Value As Integer, Edit As Boolean) Implements IMainform.Set_FX_Value
+    Public Event Set_VST_Value(ID As Long, Param As Long, Value As Double, Edit As Boolean)
+    Public Event Old_Set_FX_Value(FX_ID As Integer, Param As Integer, Value As Integer, Edit As Boolean)
 #Region "Variables"
 
-    Public Event NotifyChannelAverageChange(ChaId As Long, AverageL As Double, AverageR As Double) Implements IMainform.NotifyChannelAverageChange
-    Public Event NotifyStartLoading() Implements IMainform.NotifyStartLoading
-    Public Event NotifySetProgress(Value As Integer, MaxValue As Integer) Implements IMainform.NotifySetProgress
-    Public Event NotifyEndStartLoading() Implements IMainform.NotifyEndStartLoading
+    Public Event NotifyChannelAverageChange(ChaId As Long, AverageL As Double, AverageR As Double)
+    Public Event NotifyStartLoading()
+    Public Event NotifySetProgress(Value As Integer, MaxValue As Integer)
+    Public Event NotifyEndStartLoading()
 
-    Public Event NotifyMainEQChange(ChannelID As Long, Band As Integer) Implements IMainform.NotifyMainEQChange
+    Public Event NotifyMainEQChange(ChannelID As Long, Band As Integer)
 
 #End Region
 
@@ -23,7 +23,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Public Sub NotifyEventResize(Optional ByVal UpdateGridPosition As Boolean = True) Implements IMainform.NotifyEventResize
+    Public Sub NotifyEventResize(Optional ByVal UpdateGridPosition As Boolean = True)
 
     End Sub
 
@@ -155,6 +155,7 @@ Partial Public Class frmMain
         'Show Track editor
         Me.TrackEditor = New frmTrackEditor()
         Me.TrackEditor.iMainFormObj = Me
+        SaveFileManager.TrackEditor = Me.TrackEditor
         Me.TrackEditor.Project = ProjectOBJ
 
         'Misc
@@ -299,7 +300,7 @@ Partial Public Class frmMain
     End Sub
 
     'Handle playback cursor changes (sync events wave position)
-    Private Sub Cursor_PositionChanged(ByVal NewPos As Double, PlayerChange As Boolean)
+    Private Sub Cursor_PositionChanged(ByVal NewPos As Double, PlayerChange As Boolean) Handles PlaybackCursor.PositionChanged
 
         If ProjectOBJ.Settings.WorkInMusicalTime Then
             ' Only the caption is built here. The label itself is written in frmThreadTimer_Tick,
@@ -383,6 +384,8 @@ Partial Public Class frmMain
 
         CreateKeyboardHandler()
 
+        Me.InitClipFreqPanel()
+
         'Check clicked on EAM file (or double click)
         'Check Script Arg
         Dim ExecuteScript As String
@@ -396,7 +399,7 @@ Partial Public Class frmMain
                     'Project file has the highest priority
                     If LCase(System.IO.Path.GetExtension(Arg)) = ".dravatix" AndAlso System.IO.File.Exists(Arg) Then
                         ' Exit Sub also skips the first-run help, the recent-project load, the
-                        ' new-project window, DebugShowButtons and InitClipFreqPanel below.
+                        ' new-project window and DebugShowButtons below.
                         LoadProject(Arg)
                         Exit Sub
                     End If
@@ -447,8 +450,6 @@ Partial Public Class frmMain
         End If
 
         DebugShowButtons()
-
-        Me.InitClipFreqPanel()
 
     End Sub
 
@@ -585,7 +586,7 @@ Partial Public Class frmMain
     ''' </summary>
     ''' <param name="FileName">Project path</param>
     ''' <remarks>Additionally, you must show channel editor</remarks>
-    Public Sub LoadProject(ByVal FileName As String) Implements iMainForm.LoadProject
+    Public Sub LoadProject(ByVal FileName As String)
 
         ' The old project is deactivated and detached from the editor before it is dropped. The
         ' editor is then closed, and a new one is created below.

@@ -1,0 +1,99 @@
+Imports GlobalDefinitions
+
+''' <summary>
+''' The start page: makes a new project, named by the user, in its own folder under
+''' GlobalSettings.NewProjectsPath (with the audio file given at start-up, if any, on its music
+''' channel), or opens a project, or one of the recent ones.
+''' </summary>
+Public Class frmEAMStartMenu2
+
+    Public frmMainObj As frmMain
+    Private NewProjectAudioFile As String = ""
+
+    Public Sub SetNewProjectAudioFile(ByVal AudioFile As String)
+        NewProjectAudioFile = AudioFile
+        lblAudioFile.Text = "With: " & IO.Path.GetFileName(AudioFile)
+        lblAudioFile.Visible = True
+        If txtProjectName.Text = "" Then txtProjectName.Text = IO.Path.GetFileNameWithoutExtension(AudioFile)
+    End Sub
+
+    Private Sub frmEAMStartMenu2_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        lstRecent.Items.Clear()
+        For Each wFile As String In GlobalSettings.MRUList.Files
+            lstRecent.Items.Add(wFile)
+        Next
+        chkShowAtStartUp.Checked = GlobalSettings.MainWindow.ShowNewPageAtStartUp
+    End Sub
+
+    Private Sub chkShowAtStartUp_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkShowAtStartUp.CheckedChanged
+        GlobalSettings.MainWindow.ShowNewPageAtStartUp = chkShowAtStartUp.Checked
+    End Sub
+
+    Private Sub btnNewProject_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNewProject.Click
+        Dim wName As String = Trim(txtProjectName.Text)
+        If wName = "" OrElse wName.IndexOfAny(IO.Path.GetInvalidFileNameChars) >= 0 OrElse wName.Contains("\") Then
+            MsgBox("Please type a name for the project (without \ / : * ? "" < > |)", MsgBoxStyle.Exclamation, "New project")
+            Exit Sub
+        End If
+
+        Dim wFolder As String = Util.GetAvailableDirName(Util.GetAbsolutePath(GlobalSettings.NewProjectsPath, False) & "\" & wName)
+        If wFolder = "" Then
+            MsgBox("No free folder for a project named " & wName, MsgBoxStyle.Exclamation, "New project")
+            Exit Sub
+        End If
+
+        Dim wFileName As String = wFolder & "\" & IO.Path.GetFileName(wFolder) & ".dravatix"
+        If Not frmMainObj.CreateNewProject(wFileName, True) Then
+            MsgBox("Error creating the project folder " & wFolder, MsgBoxStyle.Critical, "New project")
+            Exit Sub
+        End If
+
+        If NewProjectAudioFile <> "" Then
+            Dim wFile As New AudioEngine.AudioFileInfo(NewProjectAudioFile)
+            If wFile.Valid Then
+                For Each wChn As Project.AudioChannel In frmMainObj.TrackEditor.Project.AudioChannels
+                    If wChn.IsMusicChannel Then
+                        frmMainObj.pvAddAudioFile(wFile, wChn, 0, False)
+                        Exit For
+                    End If
+                Next
+            End If
+        End If
+
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub btnOpen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOpen.Click
+        Dim Before As Project.ProjectClass = CurrentProject()
+        frmMainObj.mnuOpen_Click(Me, EventArgs.Empty)
+        If CurrentProject() IsNot Before Then
+            Me.DialogResult = DialogResult.OK
+            Me.Close()
+        End If
+    End Sub
+
+    Private Sub btnOpenRecent_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOpenRecent.Click, lstRecent.DoubleClick
+        If lstRecent.SelectedItem Is Nothing Then Exit Sub
+        Dim wFile As String = CStr(lstRecent.SelectedItem)
+        If Not IO.File.Exists(wFile) Then
+            MsgBox("File not found: " & wFile, MsgBoxStyle.Exclamation, "Open project")
+            Exit Sub
+        End If
+        If Project.SaveFileManager.ShowSaveChangesDialog(CurrentProject(), True) = MsgBoxResult.Cancel Then Exit Sub
+        frmMainObj.LoadProject(wFile)
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Function CurrentProject() As Project.ProjectClass
+        If frmMainObj.TrackEditor Is Nothing Then Return Nothing
+        Return frmMainObj.TrackEditor.Project
+    End Function
+
+    Private Sub btnClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnClose.Click
+        Me.DialogResult = DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class
