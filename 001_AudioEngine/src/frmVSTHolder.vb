@@ -23,11 +23,11 @@ Public Class frmVSTHolder
         CtrlContainer1.Controls.Clear()
         ParamBars.Clear()
         ParamValues.Clear()
-        CtrlContainer1.AutoScroll = True
+        CtrlContainer1.AutoScroll = Fx.Program_TotalParams > 16
         For i As Integer = 0 To Fx.Program_TotalParams - 1
             Dim Top As Integer = 4 + i * RowHeight
             Dim Name As New Label With {.Text = Fx.Program_GetParamName(i), .Left = 4, .Top = Top + 4, .Width = 110, .AutoEllipsis = True}
-            Dim Bar As New TrackBar With {.Minimum = 0, .Maximum = 1000, .TickStyle = TickStyle.None, .Left = 118, .Top = Top, .Width = 170, .Height = RowHeight - 2, .Tag = i}
+            Dim Bar As New TrackBar With {.AutoSize = False, .Minimum = 0, .Maximum = 1000, .TickStyle = TickStyle.None, .Left = 118, .Top = Top, .Width = 170, .Height = RowHeight - 2, .Tag = i}
             Bar.Value = CInt(Math.Max(0, Math.Min(1, Fx.Program_GetParamValue(i))) * 1000)
             Dim Value As New Label With {.Left = 292, .Top = Top + 4, .Width = 110, .AutoEllipsis = True}
             AddHandler Bar.Scroll, AddressOf ParamBar_Scroll
@@ -37,7 +37,7 @@ Public Class frmVSTHolder
             ShowParamValue(i)
         Next
         Dim Rows As Integer = Math.Max(1, Math.Min(Fx.Program_TotalParams, 16))
-        Me.ClientSize = New Size(BriteRel.DPI.ScaleX(410), ToolStrip1.Height + BriteRel.DPI.ScaleY(8 + Rows * RowHeight))
+        Me.ClientSize = New Size(BriteRel.DPI.ScaleX(410) + If(CtrlContainer1.AutoScroll, SystemInformation.VerticalScrollBarWidth, 0), ToolStrip1.Height + BriteRel.DPI.ScaleY(8 + Rows * RowHeight))
     End Sub
 
     Private Sub ParamBar_Scroll(ByVal sender As Object, ByVal e As EventArgs)
