@@ -139,9 +139,10 @@ Public Class AudioChannel
         Return MyBase.Stop()
     End Function
 
+    ''' <summary>Live inputs stay enabled: whoever plugged them frees them when the channel's input changes.</summary>
     Public Overrides Function Free(ByVal TemporaryRelease As Boolean) As Boolean
         For Each Inp In Inputs
-            If TypeOf Inp Is AudioChannel OrElse TypeOf Inp Is ChannelMiddleOutput Then Continue For
+            If TypeOf Inp Is AudioChannel OrElse TypeOf Inp Is ChannelMiddleOutput OrElse Inp.ObjectType = AudioDataFlow_ObjEnum.HardwareInput Then Continue For
             Inp.Free(TemporaryRelease)
         Next
         Return True

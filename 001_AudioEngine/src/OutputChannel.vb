@@ -22,10 +22,16 @@ Public Class OutputChannel
         TotalChannels = 2
     End Sub
 
-    ''' <summary>Claims the device outputs, so the driver opens them.</summary>
+    ''' <summary>
+    ''' Claims the device outputs, so the driver opens them. A fast connector is prepared here; a
+    ''' channel is prepared by the engine.
+    ''' </summary>
     Public Overrides Function Init(ByVal StartSampleN As Long, ByVal BufferSize_Samples As Integer, ByVal EngineSampleRate As Integer, ByVal InitNextChildObj As Boolean) As Boolean
         ReDim Buffer(BufferSize_Samples * TotalChannels - 1)
-        If InitNextChildObj AndAlso InputObj IsNot Nothing Then InputObj.Init(StartSampleN, BufferSize_Samples, EngineSampleRate, True)
+        If Not TypeOf InputObj Is AudioChannel AndAlso Not InputObj.Init(StartSampleN, BufferSize_Samples, EngineSampleRate, InitNextChildObj) Then
+            ErrorString = InputObj.ErrorString
+            Return False
+        End If
         If Not DevicesRequested Then
             For c As Integer = 0 To TotalChannels - 1
                 If DeviceIDs(c) IsNot Nothing Then DeviceIDs(c).AsioOutputOBJ.Request()

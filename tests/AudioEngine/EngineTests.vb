@@ -131,6 +131,32 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub ChannelWithoutMainFaderPlaysThroughFastConnectors()
+        ' As the project routes a channel that goes straight to the outputs: one fast connector per
+        ' output, each taking one side of the channel, each feeding a one-channel output.
+        Dim Source As String = MakeWave(Rate, 2, Function(c, i) If(c = 0, 3000S, -7000S))
+        Dim Engine As New AE
+        Dim Events As New AudioEventsData(AE.SampleRate, Engine.MidiClock)
+        Events.LockEventList()
+        Events.AddEvent(Clip(Source, 0, 0, 1000))
+        Events.UnLockEventList()
+        Dim Channel As New AudioChannel(AE.SampleRate)
+        Channel.PlugChannel(Events)
+        Engine.InputChannels.Add(Channel)
+        For Side As Integer = 0 To 1
+            Dim Connector As New FastConnector(AE.SampleRate) With {.OutputDeviceID = AE.ASIOOutputs(Side).ID}
+            Connector.PlugChannel(Channel, Side)
+            Dim Out As New OutputChannel(AE.SampleRate) With {.TotalChannels = 1, .InputObj = Connector}
+            Out.DeviceIDs(0) = AE.ASIOOutputs(Side)
+            Engine.Util_AddOutputChannel(Out)
+        Next
+        Dim S() As Short = Bounce(Engine, Rate \ 2, False)
+        Assert.Equal(CShort(Math.Round(3000 / 32768 * 32767)), S(2 * 2000))
+        Assert.Equal(CShort(Math.Round(-7000 / 32768 * 32767)), S(2 * 2000 + 1))
+        File.Delete(Source)
+    End Sub
+
+    <Fact>
     Public Sub TrialBounceSilencesHalfASecondEveryFifteenSeconds()
         Dim Source As String = MakeWave(17 * Rate, 1, Function(c, i) 16000S)
         Dim Input As AudioChannel = Nothing

@@ -38,6 +38,8 @@ Public Class InputMidiTests
             Threading.Thread.Sleep(1500)
             Engine.Stop()
             Engine.Free(True, True)
+            ' The input stays on for the next take.
+            Assert.True(Input.Enabled)
 
             Dim Channels As Integer
             Dim Rec() As Short = EngineTests.ReadWave(Writer.FilePath, Channels)
