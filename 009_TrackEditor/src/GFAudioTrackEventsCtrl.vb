@@ -302,7 +302,7 @@ proc:           If ev_BeatN < ViewEndBeatN And ev_EndBeatN > ViewBeatPos Then
             Dim ChildControls As List(Of GFControlClass) = Me.GetChildControls
             For t As Integer = 0 To ChildControls.Count - 1
                 If ChildControls(t).Name = "event" Then
-                    RemoveControl(t) : va = False : Exit For
+                    RemoveControl(ChildControls(t)) : va = False : Exit For
                 End If
             Next
         Loop Until va = True

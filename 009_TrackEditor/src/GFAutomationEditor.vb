@@ -652,8 +652,8 @@ continueFor:
                         capSize = e.Graphics.MeasureString(c, capfont)
 
                         With lp
-                            aux_X = .Point1.X + AudioEngine.DPI.ScaleX(8)
-                            aux_Y = .Point1.Y - AudioEngine.DPI.ScaleY(4)
+                            aux_X = .Point1.X + BriteRel.DPI.ScaleX(8)
+                            aux_Y = .Point1.Y - BriteRel.DPI.ScaleY(4)
                         End With
 
                         pc = New PointCaptionClass

@@ -272,7 +272,9 @@ Public Class GFWaveformCtrl
                 Dim mr As New RectangleF(r.Right - markW, r.Y, markW, th)
                 g.DrawString(marks, TitleFont, Brushes.White, mr, sf)
             End If
-            Dim tr As New RectangleF(r.X + DPI.ScaleX(3), r.Y, Max(0, r.Width - markW - DPI.ScaleX(3)), th)
+            ' The title starts right of the fade-in handle.
+            Dim tx As Integer = HandleSize \ 2 + DPI.ScaleX(3)
+            Dim tr As New RectangleF(r.X + tx, r.Y, Max(0, r.Width - markW - tx), th)
             g.DrawString(Title, TitleFont, Brushes.White, tr, sf)
         End Using
 

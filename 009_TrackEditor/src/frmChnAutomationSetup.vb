@@ -212,12 +212,12 @@ Public Class frmChnAutomationSetup
         Dim MI1, MI2 As MenuItem
 
         With Add_ContextMenu.MenuItems
-            ' Walks every enum value from Volume_dB to Category. Only volume, mute, pan (audio
+            ' Walks every enum value from Volume to Category. Only volume, mute, pan (audio
             ' only) and program change (MIDI only) pass the filter.
-            For cntr As AutomationType_ENUM = AutomationType_ENUM.Volume_dB To AutomationType_ENUM.Category
+            For cntr As AutomationType_ENUM = AutomationType_ENUM.Volume To AutomationType_ENUM.Category
                 Select Case cntr
-                    Case AutomationType_ENUM.Volume_dB, AutomationType_ENUM.MuteOnOff
-                    Case AutomationType_ENUM.PanStereoPosition
+                    Case AutomationType_ENUM.Volume, AutomationType_ENUM.MuteOnOff
+                    Case AutomationType_ENUM.Pan
                         If IsAudioChannel = False Then Continue For
                     Case AutomationType_ENUM.MidiProgramChange
                         If IsAudioChannel = True Then Continue For
@@ -259,12 +259,12 @@ Public Class frmChnAutomationSetup
     Private Function util_AutomationListContains(ByVal AutomationType As AutomationType_ENUM, Optional ByVal DestinationID As Long = -1, Optional ByVal Extradata As Integer = -1) As Boolean
         For Each aut As AutomationClass In AutoList
             Select Case aut.AutomationType
-                Case AutomationType_ENUM.Volume_dB, AutomationType_ENUM.PanStereoPosition, _
+                Case AutomationType_ENUM.Volume, AutomationType_ENUM.Pan, _
                         AutomationType_ENUM.MuteOnOff, AutomationType_ENUM.MidiProgramChange
                     If aut.AutomationType = AutomationType Then Return True
                 Case AutomationType_ENUM.Sendlevel, AutomationType_ENUM.SendPan
                     If aut.AutomationType = AutomationType AndAlso aut.DestinationID = DestinationID Then Return True
-                Case AutomationType_ENUM.MidiController
+                Case AutomationType_ENUM.Midi_Controller
                     If aut.AutomationType = AutomationType AndAlso aut.MidiControllerNumber = Extradata Then Return True
                 Case AutomationType_ENUM.AudioPluginParameter
                     If aut.AutomationType = AutomationType And aut.ParameterIndex = Extradata And aut.DestinationID = DestinationID Then Return True

@@ -1,6 +1,6 @@
 Imports GlobalDefinitions
 Imports Project.ProjectClass
-Imports GFTrackEventsCtrlParentClass
+Imports TrackEditor.GFTrackEventsCtrlParentClass
 Imports AudioEngine.ProtectedClass
 Imports AudioEngine
 Imports Project
@@ -438,7 +438,7 @@ Partial Public Class frmTrackEditor
             If MoveStarted Then
                 ' util_SetTracksCopyMode gives every track the same copy mode, so the first track
                 ' stands for all. Mode and cursor change only when the key state differs from it.
-                Dim cpKeyPressed As Boolean = Util.IsCtrlKeyPressed
+                Dim cpKeyPressed As Boolean = GlobalDefinitions.Util.IsCtrlKeyPressed
                 'check if ctrl-key state is changed
                 If util_GetFirstTrack_CopyMode() <> cpKeyPressed Then
                     'change copy mode
@@ -501,7 +501,7 @@ Partial Public Class frmTrackEditor
         If FillBrush Is Nothing Then FillBrush = New SolidBrush(Color.FromArgb(100, Color.DodgerBlue))
 
         For Each Channel As ChannelData In Channels
-            Dim textRect As System.Drawing.Rectangle = Channel.Controller.ControllerRect
+            Dim textRect As System.Drawing.Rectangle = CType(Channel.Controller, BriteRel.iChannelController).ControllerRect
             Dim rect As System.Drawing.Rectangle = textRect
             If rect.Contains(textRect.Left, ChannelCtrl_VerticalMove.PrevCursorY) Then
                 Dim Drect As Rectangle
@@ -526,7 +526,7 @@ Partial Public Class frmTrackEditor
         Dim ID As Long = ChannelCtrl_VerticalMove.ChannelID
         Dim NewID As Long = 0
         For Each Channel As ChannelData In Channels
-            Dim textRect As System.Drawing.Rectangle = Channel.Controller.ControllerRect
+            Dim textRect As System.Drawing.Rectangle = CType(Channel.Controller, BriteRel.iChannelController).ControllerRect
             Dim rect As System.Drawing.Rectangle = textRect
             ' Rectangle.Contains counts the left edge as inside, so for any row with width only
             ' the Y coordinate decides the match.
