@@ -77,6 +77,8 @@ Public Class AE
             End If
             SampleRate = CInt(AsioDriver.GetSampleRate())
             ASIO_BufferSize = AsioDriver.GetPreferredBufferSize()
+            ' BASS still decodes the files; its "no sound" device serves for that.
+            Bass.BassModule.BASS_Init(0, SampleRate, 0, hWnd, IntPtr.Zero)
             Dim NumIn, NumOut As Integer
             AsioDriver.GetChannels(NumIn, NumOut)
             For n As Integer = 0 To NumIn + NumOut - 1
@@ -113,7 +115,11 @@ Public Class AE
 
     Public Shared Sub Global_Free()
         If RunningEngine IsNot Nothing Then RunningEngine.Free(False, True)
-        If AsioDriver IsNot Nothing Then AsioDriver.DisposeBuffers()
+        If AsioDriver IsNot Nothing Then
+            AsioDriver.DisposeBuffers()
+            Bass.BassModule.BASS_SetDevice(0)
+            Bass.BassModule.BASS_Free()
+        End If
         AsioDriver = Nothing
         If WDM IsNot Nothing Then WDM.Global_Free()
         WDM = Nothing

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports AudioEngine
 
-''' <summary>Recording from the stand-in record device, and MIDI files read into the engine.</summary>
+''' <summary>The ASIO driver, recording from the stand-in record device, and MIDI files read into the engine.</summary>
 <Collection("AudioEngine")>
 Public Class InputMidiTests
     Private Const Rate As Integer = 44100
@@ -60,6 +60,33 @@ Public Class InputMidiTests
             AE.Global_Free()
             Environment.SetEnvironmentVariable("DRAVATIX_INPUT_WAV", Nothing)
             File.Delete(Source)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DefaultSettingsOpenTheAsioDriverAndPlay()
+        ' A fresh setting names the default driver, as on a first start.
+        AE.DriverMode = AE.DriverMode_Enum.ASIO
+        AE.ASIOSettings = New ASIO.ASIOSettings
+        Assert.Contains(AE.ASIOSettings.DriverName, AE.ASIODriversList)
+        Assert.True(AE.Global_Init(IntPtr.Zero), AE.Global_Init_ERRORMSG)
+        Try
+            Assert.Equal(2, AE.ASIOOutputs.Count)
+            Dim Source As String = EngineTests.MakeWave(Rate, 2, Function(c, i) 1000S)
+            Dim Input As AudioChannel = Nothing
+            Dim Engine As AE = EngineTests.MakeEngine({New WaveEventClass With {.ID = AE.IDCounter, .FilePath = Source, .EndSampleMS = 1000}}, Input)
+            Assert.True(Engine.Init(AE.EngineRunMode_ENUM.Play, 0), Engine.ErrorString)
+            Assert.True(Engine.Start())
+            Threading.Thread.Sleep(500)
+            Dim Pos As Long = Engine.PlaybackSamplePos
+            Engine.Stop()
+            Engine.Free(False, True)
+            ' The driver calls the engine at the pace of the sound card.
+            Assert.InRange(Pos, CLng(0.3 * Rate), CLng(0.7 * Rate))
+            Assert.True(Input.AverageLevel_Left > 0)
+            IO.File.Delete(Source)
+        Finally
+            AE.Global_Free()
         End Try
     End Sub
 
