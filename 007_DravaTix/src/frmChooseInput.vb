@@ -79,7 +79,7 @@ Public Class frmChooseInput
             Dim srcItemAsStringWithTag As StringWithTag_EX1(Of DeviceID)
             srcItemAsStringWithTag = src.Items(i)
 
-            Dim Text_Input As String, Text_Device As String, Text_Channel As String
+            Dim Text_Input As String, Text_Device As String = "", Text_Channel As String = ""
             GetListViewDescriptions(srcItemAsStringWithTag.Text, Text_Input, Text_Device, Text_Channel)
             '======================================================================================
             Dim ValidEntry As Boolean
@@ -94,8 +94,7 @@ Public Class frmChooseInput
                     If Text_Channel = TextChannelStereo Then ValidEntry = True
                 Else
                     Select Case .DeviceType
-                        Case AudioEngine.WDM_DeviceInfoClass.DeviceTypeEnum.Mic,
-                             AudioEngine.WDM_DeviceInfoClass.DeviceTypeEnum.Internal_ADC
+                        Case AudioEngine.WDM_DeviceInfoClass.DeviceTypeEnum.Microphone
                             If Text_Channel = TextChannelMonoLeft Then ValidEntry = True
                         Case Else
                             If Text_Channel = TextChannelStereo Then ValidEntry = True
@@ -134,24 +133,17 @@ Public Class frmChooseInput
 
     Private Function util_GetDevice_ImageIndex(DevType As WDM_DeviceInfoClass.DeviceTypeEnum)
         Select Case DevType
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.Analog_Line_in
+            Case WDM_DeviceInfoClass.DeviceTypeEnum.Line
                 Return 3013
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.Digital_Line_in,
-            WDM_DeviceInfoClass.DeviceTypeEnum.S_PDIF_in
+            Case WDM_DeviceInfoClass.DeviceTypeEnum.Digital,
+            WDM_DeviceInfoClass.DeviceTypeEnum.SPDIF
                 Return 3017
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.Speaker,
-            WDM_DeviceInfoClass.DeviceTypeEnum.Internal_ADC
+            Case WDM_DeviceInfoClass.DeviceTypeEnum.Speakers
                 Return 3015
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.Headphone
+            Case WDM_DeviceInfoClass.DeviceTypeEnum.Headphones
                 Return 3011
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.Line_Out
-                Return 3012
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.Mic
+            Case WDM_DeviceInfoClass.DeviceTypeEnum.Microphone
                 Return 3014
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.CD_player
-                Return 3004
-            Case WDM_DeviceInfoClass.DeviceTypeEnum.S_PDIF_out
-                Return 3018
             Case Else
                 Return -1
         End Select
@@ -239,6 +231,8 @@ Public Class frmChooseInput
         Select Case Message
             Case AudioEngine.AE.MessageToHostENUM.ASIODriverRequestReset
                 Return -1   'if return value different from zero then host will reload driver
+            Case AudioEngine.AE.MessageToHostENUM.CanEnableInput
+                Return -1   'the test channel's input may be enabled
             Case Else
                 Return 0
         End Select

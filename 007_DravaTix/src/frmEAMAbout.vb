@@ -20,7 +20,7 @@ Public NotInheritable Class frmEAMAbout
             Me.LabelProductName.Text = Me.LabelProductName.Text + " (64 bit)"
         End If
         ' Hex drops leading zeros, so 0x02040F00 shows as "2040F00".
-        Me.TextBoxDescription.Text = Replace(Me.TextBoxDescription.Text, "{bassver}", Hex(Bass.BASS_GetVersion()))
+        Me.TextBoxDescription.Text = Replace(Me.TextBoxDescription.Text, "{bassver}", Hex(Bass.BassModule.BASS_GetVersion()))
 
     End Sub
 

@@ -142,7 +142,7 @@ Public Class frmEAMExport
             Dim ApplyLimitations As Boolean = Not CheckRegistrationClass.IsFullVersion
             If Project.Export.ExportToAudio(Me.wProject, ExportDialog.FileName, eIndex, Me, True, frm, ApplyLimitations) = True Then
                 ' Only an m4a export marks the project as changed.
-                If eIndex = AudioFormatEnum.m4a_aac Then
+                If eIndex = AudioFormatEnum.Mp4 Then
                     wProject.FileChanged = True
                 End If
                 Close()
@@ -161,11 +161,11 @@ Public Class frmEAMExport
         Dim ext As String
         ext = LCase(arr(i))
 
-        If ext = "*.m4a" Then Return AudioFormatEnum.m4a_aac
-        If ext = "*.mp3" Then Return AudioFormatEnum.mp3
+        If ext = "*.m4a" Then Return AudioFormatEnum.Mp4
+        If ext = "*.mp3" Then Return AudioFormatEnum.Mp3
 
-        If ext = "*.wav" Then Return AudioFormatEnum.wav
-        If ext = "*.wma" Then Return AudioFormatEnum.wma
+        If ext = "*.wav" Then Return AudioFormatEnum.Wave
+        If ext = "*.wma" Then Return AudioFormatEnum.Wma
         ' Res is never assigned, so a pattern not listed above returns the enum's zero value.
         Return Res
     End Function
@@ -270,7 +270,7 @@ Public Class frmEAMExport
         GlobalSettings.MainWindow.Encode_CheckPlayVideo = Me.chkPlayVideoStill.Checked
 
         Dim Pars As New vtParameters
-            Pars.Mode = vtParameters.ModeEnum.bConvert
+            Pars.Mode = vtParameters.ModeEnum.Encode
         If UseDshow Then
             With Pars.EncodeOptions
                 .GetBitrateFromSource = False
@@ -318,7 +318,7 @@ Public Class frmEAMExport
 
     Private Sub encodeDShow()
         Dim Pars As New vtParameters
-        Pars.Mode = vtParameters.ModeEnum.bConvert
+        Pars.Mode = vtParameters.ModeEnum.Encode
         With Pars.EncodeOptions
             .GetBitrateFromSource = False
             .OutputFile = ""
@@ -342,9 +342,9 @@ Public Class frmEAMExport
         Dim tmpAudio As String = IO.Path.GetTempFileName & ".wav"
         Dim frm As New frmExport
         Dim ApplyLimitations As Boolean = Not CheckRegistrationClass.IsFullVersion
-        If Project.Export.ExportToAudio(Me.wProject, tmpAudio, AudioFormatEnum.wav, Me, False, frm, ApplyLimitations) = True Then
+        If Project.Export.ExportToAudio(Me.wProject, tmpAudio, AudioFormatEnum.Wave, Me, False, frm, ApplyLimitations) = True Then
             Dim tmpFile As String = IO.Path.GetTempFileName
-            Pars.Mode = vtParameters.ModeEnum.bConvert
+            Pars.Mode = vtParameters.ModeEnum.Encode
             Pars.EncodeOptions.SourceAudio = tmpAudio
             If Not Util.SerializeOBJ_ToFile(tmpFile, Pars) Then
                 MsgBox("Error passing parameters", MsgBoxStyle.Critical, "Create video files")
@@ -526,7 +526,7 @@ Public Class frmEAMExport
         GlobalSettings.MainWindow.Encode_CheckPlayVideo = Me.chkPlayVideo.Checked
 
         Dim Pars As New vtParameters
-        Pars.Mode = vtParameters.ModeEnum.bConvert
+        Pars.Mode = vtParameters.ModeEnum.Encode
         With Pars.EncodeOptions
             .WMF_AudioBytesPerSec = AudioBytesPerSec
             .WMF_VideoKbps = VideoKbps

@@ -22,7 +22,7 @@ Public Class frmKC_JumpTo
     Public Sub UpdateItems(SingleChannelID As Int64)
         Dim FullList As New List(Of AudioEvent)
         FilteredListBox1.ClearItems()
-        For Each AC As AudioChannel In Me.Project.AudioChannels
+        For Each AC As Project.AudioChannel In Me.Project.AudioChannels
             If AC.ID <> SingleChannelID AndAlso SingleChannelID <> 0 Then
                 Continue For
             End If

@@ -220,7 +220,7 @@ Partial Public Class frmKeyboardController
             Dim tmpval As Double
             ' The current fade length is converted to milliseconds from the clip's start position
             ' so it can be compared with the presets.
-            tmpval = EventRef.EventOBJ.FadeIN_LengthBeats()
+            tmpval = EventRef.EventOBJ.FadeIN_LengthBeats
 
             Dim FadeTimeMS As Integer
             FadeTimeMS = Project.Util.ConvertBeatsToMs(EventRef.EventOBJ.BeatPos, tmpval)
@@ -258,7 +258,7 @@ Partial Public Class frmKeyboardController
             Util_CreateEventsUndo("set quick fade out", 0) 'prepare undo BEFORE SAVING STATE
 
             Dim tmpval As Double
-            tmpval = EventRef.EventOBJ.FadeOUT_LengthBeats()
+            tmpval = EventRef.EventOBJ.FadeOUT_LengthBeats
 
             Dim FadeTimeMS As Integer
             FadeTimeMS = Project.Util.ConvertBeatsToMs(EventRef.EventOBJ.BeatPos, tmpval)

@@ -406,6 +406,28 @@ Loop1:
     End Sub
 
 
+    ''' <summary>
+    ''' Saves the selected channel's effects as a template, as the main window's Save button does.
+    ''' </summary>
+    Private Sub btnSaveFX_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveFX.Click
+        If wProject Is Nothing Then Exit Sub
+        Dim wChn As Object = wProject.Channel(SelectedChannelID)
+        If TypeOf wChn Is Project.AudioChannel Then
+            Dim wpath As String = InputBox("Save path", "Save effects settings", FXTreeviewUtil.GetSelectedEffect(FxTreeView))
+            If wpath <> "" Then
+                If FXTreeviewUtil.SaveTemplate(wChn, wpath) Then
+                    DirectCast(wChn, Project.AudioChannel).FxTemplate = wpath
+                    FXTreeviewUtil.UpdateEffectsTreeView(FxTreeView, "")
+                    Update_SelectedEffectTemplate(wChn)
+                    MainFormCalls.UpdateBottomPanel_FXTemplateList(SelectedChannelID)
+                    Notify("F.X. setting saved: " & wpath)
+                Else
+                    MsgBox("Error saving file", MsgBoxStyle.Exclamation, "Save Effects")
+                End If
+            End If
+        End If
+    End Sub
+
     Private Sub Update_SelectedEffectTemplate(ByVal wChn As Project.AudioChannel)
         FXTreeviewUtil.SelectChannelTemplateNode(FxTreeView, wProject, wChn)
     End Sub
@@ -477,7 +499,9 @@ Loop1:
                 ' A digit with no channel at that position throws inside the Try, which ignores
                 ' it, and the key still counts as handled.
                 Try
-                    Dim wID As Long = wProject.ChannelsOrder(chnIndex - 1)
+                    ' Counted as the channel menu numbers them: only audio channels of the Input type.
+                    Dim wID As Long = wProject.ChannelsOrder.FindAll(Function(ID) TypeOf wProject.Channel(ID) Is Project.AudioChannel AndAlso
+                        DirectCast(wProject.Channel(ID), Project.AudioChannel).Type = Global.Project.AudioChannel.AudioChannelType.Input)(chnIndex - 1)
                     SelectChannel(wProject.Channel(wID))
                     ' isUpdatingChannel is True only while the main form is told about this
                     ' selection.
@@ -622,6 +646,9 @@ Loop1:
                 mnu.ShortcutKeys = Combo
 
             End If
+            ' As for the Edit menu's own items, the Tag names the button that the click presses.
+            mnu.Tag = Btn.Name
+            AddHandler mnu.Click, AddressOf mnuBtnShortcut_Click
             ParentMenu.DropDownItems.Add(mnu)
         Next
 
