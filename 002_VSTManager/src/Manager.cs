@@ -33,13 +33,13 @@ namespace VSTManager
         /// </summary>
         public static VSTFx GetVSTObj(string dllVstPath, int SampleRate, MidiClock MidiClock)
         {
-            if (Strings.StrComp(Strings.Left(dllVstPath, Conversions.ToInteger(3.0)), "BRIRETO\\", CompareMethod.Text) == 0)
+            if (Strings.StrComp(Strings.Left(dllVstPath, Conversions.ToInteger(3.0)), "GF\\", CompareMethod.Text) == 0)
             {
-                return DrateRix.AudioFxListClass.GetNewFxObj(Strings.Replace(dllVstPath, "BRIRETO\\", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock);
+                return AudioEngine.DrateRix.AudioFxListClass.GetNewFxObj(Strings.Replace(dllVstPath, "GF\\", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock);
             }
-            else if (Strings.StrComp(Strings.Left(dllVstPath, Conversions.ToInteger(3.0)), "BRIRETO:", CompareMethod.Text) == 0)
+            else if (Strings.StrComp(Strings.Left(dllVstPath, Conversions.ToInteger(3.0)), "GF:", CompareMethod.Text) == 0)
             {
-                return DrateRix.AudioFxListClass.GetNewFxObj(Strings.Replace(dllVstPath, "BRIRETO:", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock);
+                return AudioEngine.DrateRix.AudioFxListClass.GetNewFxObj(Strings.Replace(dllVstPath, "GF:", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock);
             }
             else
             {
@@ -85,12 +85,12 @@ namespace VSTManager
             // The clock takes its argument by reference, so it needs a local to point at.
             NotUsed = RuntimeHelpers.GetObjectValue(new object());
             MidiClock = new MidiClock(ref NotUsed);
-            f_list = DrateRix.AudioFxListClass.FxList;
+            f_list = AudioEngine.DrateRix.AudioFxListClass.FxList;
             int FxIndex;
             for (FxIndex = 0; FxIndex < f_list.Length; FxIndex += 1)
             {
                 gf_name = f_list[FxIndex];
-                ef = DrateRix.AudioFxListClass.GetNewFxObj(gf_name, AE.SampleRate, MidiClock);
+                ef = AudioEngine.DrateRix.AudioFxListClass.GetNewFxObj(gf_name, AE.SampleRate, MidiClock);
                 GFEffect = new VstInfo();
                 {
                     var Entry = GFEffect;
@@ -99,7 +99,7 @@ namespace VSTManager
                     Entry.NonCompatible = false;
                     // The stored path carries the built-in prefix so that GetVSTObj routes it back
                     // to the built-in list.
-                    Entry.Path = "BRIRETO\\" + gf_name;
+                    Entry.Path = "GF\\" + gf_name;
                     Entry.Valid = true;
                     Entry.VstINFO = ef.Info;
                     Entry.RelativeFolderPath = "BRIRETO Software";
@@ -248,7 +248,7 @@ namespace VSTManager
                                     Entry.RelativeFolderPath = Path.GetDirectoryName(Strings.Replace(DLLpath, DLLfile.SourceFolder, "", 1, -1, CompareMethod.Text));
                                     if (Operators.CompareString(Entry.RelativeFolderPath, "", false) != 0)
                                     {
-                                        if (Operators.CompareString(Strings.Right(Entry.RelativeFolderPath, 1), "\\", false) == 0)
+                                        if (Operators.CompareString(Strings.Left(Entry.RelativeFolderPath, 1), Path.DirectorySeparatorChar.ToString(), false) == 0)
                                             Entry.RelativeFolderPath = Strings.Right(Entry.RelativeFolderPath, Entry.RelativeFolderPath.Length - 1);
                                     }
                                     Entry.SettingsPath = Path.GetFileNameWithoutExtension(DLLpath);
@@ -314,7 +314,7 @@ namespace VSTManager
                 Entry.RelativeFolderPath = Path.GetDirectoryName(Strings.Replace(DLLpath, dllfile.SourceFolder, "", 1, -1, CompareMethod.Text));
                 if (Operators.CompareString(Entry.RelativeFolderPath, "", false) != 0)
                 {
-                    if (Operators.CompareString(Strings.Right(Entry.RelativeFolderPath, 1), "\\", false) == 0)
+                    if (Operators.CompareString(Strings.Left(Entry.RelativeFolderPath, 1), Path.DirectorySeparatorChar.ToString(), false) == 0)
                         Entry.RelativeFolderPath = Strings.Right(Entry.RelativeFolderPath, Entry.RelativeFolderPath.Length - 1);
                 }
                 Entry.SettingsPath = "";
@@ -478,8 +478,8 @@ namespace VSTManager
         /// </summary>
         public static VstInfo GetVstInfo(string FilePath)
         {
-            if (Strings.StrComp(Strings.Left(FilePath, Conversions.ToInteger(3.0)), "BRIRETO:", CompareMethod.Text) == 0)
-                FilePath = Strings.Replace(FilePath, "BRIRETO:", "BRIRETO\\", 1, 1, CompareMethod.Text);
+            if (Strings.StrComp(Strings.Left(FilePath, Conversions.ToInteger(3.0)), "GF:", CompareMethod.Text) == 0)
+                FilePath = Strings.Replace(FilePath, "GF:", "GF\\", 1, 1, CompareMethod.Text);
             foreach (VstInfo i in VSTList)
             {
                 if (Strings.StrComp(i.Path, FilePath, CompareMethod.Text) == 0)

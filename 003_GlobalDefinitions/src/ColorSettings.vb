@@ -54,15 +54,15 @@ Public Class ColorSettings
                 Return Color.SlateBlue
             Case AudioEngine.AutomationClass.AutomationType_ENUM.DelayWetDryImport
                 Return Color.Teal
-            ' For MIDI controllers, the controller number picks the colour. The volume controller
-            ' reuses the Volume colour.
-            Case AudioEngine.AutomationClass.AutomationType_ENUM.MidiControl
+            ' For MIDI controllers, the controller number picks the colour. The volume and pan
+            ' controllers reuse the Volume and Pan colours.
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_Controller
                 Select Case (ControllerN)
-                    Case AudioEngine.MidiCtrlEnum.Volume
+                    Case AudioEngine.MidiEvent.Controllers.Volume_COARSE
                         Return Get_Automation_Color(AudioEngine.AutomationClass.AutomationType_ENUM.Volume, 0)
-                    Case AudioEngine.MidiCtrlEnum.PanCtrl
-                        Return Get_Automation_Color(AudioEngine.AutomationClass.AutomationType_ENUM.VU_dB, 0)
-                    Case AudioEngine.MidiCtrlEnum.ExpresionCtrl
+                    Case AudioEngine.MidiEvent.Controllers.Pan_position_COARSE
+                        Return Get_Automation_Color(AudioEngine.AutomationClass.AutomationType_ENUM.Pan, 0)
+                    Case AudioEngine.MidiEvent.Controllers.Expression_COARSE
                         Return Color.Violet
                 End Select
         End Select

@@ -240,6 +240,16 @@ Public Class GFEnvironment
     End If
     Try
       Dim wObjectEncoder As Object
+      ' Where there is no COM (Unix), creating the object would end the process. There the CLSID
+      ' stands for the AAC transform of the Media Foundation stand-in that MP4 Encoder uses, which
+      ' encodes through ffmpeg: it is present when ffmpeg encodes AAC. A missing ffmpeg throws.
+      If Environment.OSVersion.Platform = PlatformID.Unix Then
+        With Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("ffmpeg", "-v quiet -f lavfi -i anullsrc -t 0.1 -c:a aac -f null -") With {.UseShellExecute = False})
+          .WaitForExit()
+          wIsAACEncoderPresent = (.ExitCode = 0)
+        End With
+        Return CBool(wIsAACEncoderPresent)
+      End If
       ' An unregistered CLSID makes CreateInstance throw, and the catch caches False.
       wObjectEncoder = Activator.CreateInstance(Type.GetTypeFromCLSID(CLSID_AACMFTEncoder))
       If wObjectEncoder Is Nothing Then

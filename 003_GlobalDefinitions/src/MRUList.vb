@@ -40,7 +40,7 @@ LOOP1:
 
         Files.Insert(0, FilePath)
 
-        If Files.Count >= MaxFiles Then
+        If Files.Count > MaxFiles Then
             Files.RemoveAt(Files.Count - 1)
         End If
     End Sub

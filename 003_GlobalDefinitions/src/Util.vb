@@ -174,7 +174,7 @@ Public Class Util
     ''' "1:02:05.500". Without it the result is "1:02:05.50". The value is rounded to milliseconds
     ''' first, so sub-millisecond noise cannot carry into the fraction.
     ''' </summary>
-    Public Shared Function GetMinutesSecsCaption(TimeSecs As Double, AlwaysShowHour As Boolean, HighPrecision As Boolean) As String
+    Public Shared Function GetMinutesSecsCaption(TimeSecs As Double, AlwaysShowHour As Boolean, Optional HighPrecision As Boolean = False) As String
         Dim Result As String
         Dim Hours As Integer
         Dim Mins As Integer
@@ -184,8 +184,8 @@ Public Class Util
 
         TimeSecs = Math.Round(TimeSecs, 3)
 
-        Hours = TimeSecs \ 3600
-        Mins = (TimeSecs - (Hours * 3600)) \ 60
+        Hours = Int(TimeSecs / 3600)
+        Mins = Int((TimeSecs - (Hours * 3600)) / 60)
         SecsX = TimeSecs - ((Mins * 60) + (Hours * 3600))
 
         SecsX2 = SecsX - Int(SecsX)
