@@ -189,7 +189,7 @@ Public Class MainWindowSettings
   Public Const AlignTipShown_Max As Integer = 15
 
   Public ShowNewPageAtStartUp As Boolean = True
-  '0=WaveOffset, 1=cursorPosition, 2=cursorBehaviour
+  'Space while playing: 0=Pause, 1=Stop, 2=Stop when record-ready, else Pause
   Public SpaceKeyBehaviour As Integer = 2
 
   Public ShowKeyboardController As Boolean = False
