@@ -10,6 +10,7 @@ Public Class AudioClipFXConnector
 
 
     Private wBufferSize As Integer
+    Private EQBuffer() As Single
     Private Initialized As Boolean
     Private wSampleRate As Integer
     ' EQ
@@ -77,6 +78,7 @@ Public Class AudioClipFXConnector
 
         ' One slot per sample per channel. For example, 512 samples × 2 channels = 1024 Singles.
         Me.Buffer = New Single((BufferSize_Samples * TotalChannels) - 1) {}
+        Me.EQBuffer = Me.Buffer
         Me.wSampleRate = EngineSampleRate
         ' -1 rebuilds all six filters and clears all filter history.
         SetupEQ(EngineSampleRate, -1)
@@ -144,7 +146,9 @@ Public Class AudioClipFXConnector
             DoEQ = True
             ' The first plugin reads from this connector only while EQ is active. Otherwise it
             ' reads straight from InputObj.
-            Array.Copy(Me.InputObj.Buffer, Me.Buffer, Me.Buffer.Length)
+            ' The previous block may have left Buffer pointing at the last plugin's array.
+            Me.Buffer = Me.EQBuffer
+            Array.Copy(Me.InputObj.Buffer, Me.Buffer, RequestedSamples * TotalChannels)
             ' Each active band runs as a biquad on both channels, low cut first.
             For B As Integer = 0 To 5
                 If wFXSettings.BandGain(B) = 0 Then Continue For

@@ -157,6 +157,33 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub ClipEqAndClipEffectShapeTheClip()
+        ' A 500 Hz tone on the left only; the clip's 500 Hz band at +12 dB, then a stereo imager at
+        ' width 0 as the clip's effect: both sides carry half of the raised tone.
+        Dim Source As String = MakeWave(Rate, 2, Function(c, i) If(c = 0, CShort(3276.8 * Math.Sin(2 * Math.PI * 500 * i / Rate)), 0S))
+        AudioClipFX_Settings.ClipFXPool = New ClipFXPool_Class
+        Dim Ev As WaveEventClass = Clip(Source, 0, 0, 1000)
+        Ev.FXSettings.Band3Gain = 12
+        Dim Imager As Object = DrateRix.AudioFxListClass.GetNewFxObj("Stereo Imager", Rate, New MidiClock(New Object))
+        Imager.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
+        Imager.Init(0, AE.ASIO_BufferSize, Rate, False)
+        Imager.Program_SetDeNormalizedParameter(0, 0)
+        Ev.FXSettings.AddVST(Imager)
+        Ev.FXSettings.ChangeFXPathOrderFLAG = True
+        Dim Input As AudioChannel = Nothing
+        Dim Out() As Short = Bounce(MakeEngine({Ev}, Input), Rate, False)
+        Dim PeakL, PeakR As Integer
+        For Frame As Integer = Rate \ 2 To Rate - 1
+            PeakL = Math.Max(PeakL, Math.Abs(CInt(Out(Frame * 2))))
+            PeakR = Math.Max(PeakR, Math.Abs(CInt(Out(Frame * 2 + 1))))
+        Next
+        Dim Expected As Double = 0.1 * 10 ^ (12 / 20) / 2 * 32767
+        Assert.InRange(PeakL, Expected * 0.97, Expected * 1.03)
+        Assert.InRange(PeakR, Expected * 0.97, Expected * 1.03)
+        File.Delete(Source)
+    End Sub
+
+    <Fact>
     Public Sub TrialBounceSilencesHalfASecondEveryFifteenSeconds()
         Dim Source As String = MakeWave(17 * Rate, 1, Function(c, i) 16000S)
         Dim Input As AudioChannel = Nothing
