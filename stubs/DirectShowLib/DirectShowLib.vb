@@ -32,6 +32,10 @@ End Structure
 Public Interface IPin
     Function QueryPinInfo(ByRef pInfo As PinInfo) As Integer
     Function EnumMediaTypes(ByRef ppEnum As IEnumMediaTypes) As Integer
+    Function ConnectedTo(ByRef ppPin As IPin) As Integer
+    Function ConnectionMediaType(ByVal pmt As AMMediaType) As Integer
+    Function Disconnect() As Integer
+    Function Connect(ByVal pReceivePin As IPin, ByVal pmt As AMMediaType) As Integer
 End Interface
 
 Public Interface IEnumPins
@@ -61,11 +65,31 @@ End Interface
 
 Public Interface IFilterGraph2
     Inherits IGraphBuilder
+    Function RenderFile(ByVal lpcwstrFile As String, ByVal lpcwstrPlayList As String) As Integer
+    Function FindFilterByName(ByVal pName As String, ByRef ppFilter As IBaseFilter) As Integer
+    Function RemoveFilter(ByVal pFilter As IBaseFilter) As Integer
 End Interface
 
 Public Interface IMediaControl
     Function Run() As Integer
     Function [Stop]() As Integer
+    Function Pause() As Integer
+End Interface
+
+Public Enum WindowStyle
+    Child = &H40000000
+End Enum
+
+Public Interface IVideoWindow
+    Function put_Caption(ByVal caption As String) As Integer
+    Function get_Width(ByRef pWidth As Integer) As Integer
+    Function get_Height(ByRef pHeight As Integer) As Integer
+    Function put_Width(ByVal Width As Integer) As Integer
+    Function put_Height(ByVal Height As Integer) As Integer
+    Function put_Left(ByVal Left As Integer) As Integer
+    Function put_Top(ByVal Top As Integer) As Integer
+    Function put_Owner(ByVal Owner As IntPtr) As Integer
+    Function put_WindowStyle(ByVal WindowStyle As WindowStyle) As Integer
 End Interface
 
 Public Enum EventCode
@@ -91,14 +115,21 @@ End Interface
     CanGetDuration = 32
 End Enum
 
+<Flags()> Public Enum AMSeekingSeekingFlags
+    NoPositioning = 0
+    AbsolutePositioning = 1
+End Enum
+
 Public Interface IMediaSeeking
     Function GetCapabilities(ByRef pCapabilities As AMSeekingSeekingCapabilities) As Integer
     Function GetDuration(ByRef pDuration As Long) As Integer
+    Function SetPositions(ByVal pCurrent As Long, ByVal dwCurrentFlags As AMSeekingSeekingFlags, ByVal pStop As Long, ByVal dwStopFlags As AMSeekingSeekingFlags) As Integer
 End Interface
 
 <StructLayout(LayoutKind.Sequential)> Public Class AMMediaType
     Public majorType As Guid
     Public subType As Guid
+    Public formatType As Guid
     Public formatPtr As IntPtr
 End Class
 
@@ -149,6 +180,18 @@ End Structure
 Public Class MediaType
     Public Shared ReadOnly Video As New Guid("73646976-0000-0010-8000-00aa00389b71")
     Public Shared ReadOnly Audio As New Guid("73647561-0000-0010-8000-00aa00389b71")
+End Class
+
+Public Class FormatType
+    Public Shared ReadOnly VideoInfo As New Guid("05589f80-c356-11ce-bf01-00aa0055595a")
+    Public Shared ReadOnly WaveEx As New Guid("05589f81-c356-11ce-bf01-00aa0055595a")
+End Class
+
+''' <summary>Finds a filter's pin: the stand-in filters have none.</summary>
+Public Class DsFindPin
+    Public Shared Function ByDirection(ByVal vSource As IBaseFilter, ByVal vDir As PinDirection, ByVal iIndex As Integer) As IPin
+        Return Nothing
+    End Function
 End Class
 
 Public Class MediaSubType
@@ -202,8 +245,52 @@ End Class
 
 ''' <summary>The filter graph manager: it can build no graph here.</summary>
 Public Class FilterGraph
-    Implements IFilterGraph2, IMediaControl, IMediaEvent, IMediaFilter, IMediaSeeking
+    Implements IFilterGraph2, IMediaControl, IMediaEvent, IMediaFilter, IMediaSeeking, IVideoWindow
     Private Const E_NOTIMPL As Integer = &H80004001
+
+    Public Function RenderFile(ByVal lpcwstrFile As String, ByVal lpcwstrPlayList As String) As Integer Implements IFilterGraph2.RenderFile
+        Return E_NOTIMPL
+    End Function
+    Public Function FindFilterByName(ByVal pName As String, ByRef ppFilter As IBaseFilter) As Integer Implements IFilterGraph2.FindFilterByName
+        Return E_NOTIMPL
+    End Function
+    Public Function RemoveFilter(ByVal pFilter As IBaseFilter) As Integer Implements IFilterGraph2.RemoveFilter
+        Return E_NOTIMPL
+    End Function
+    Public Function Pause() As Integer Implements IMediaControl.Pause
+        Return E_NOTIMPL
+    End Function
+    Public Function SetPositions(ByVal pCurrent As Long, ByVal dwCurrentFlags As AMSeekingSeekingFlags, ByVal pStop As Long, ByVal dwStopFlags As AMSeekingSeekingFlags) As Integer Implements IMediaSeeking.SetPositions
+        Return E_NOTIMPL
+    End Function
+    ' No graph, so no video window: every call is refused.
+    Public Function put_Caption(ByVal caption As String) As Integer Implements IVideoWindow.put_Caption
+        Return E_NOTIMPL
+    End Function
+    Public Function get_Width(ByRef pWidth As Integer) As Integer Implements IVideoWindow.get_Width
+        Return E_NOTIMPL
+    End Function
+    Public Function get_Height(ByRef pHeight As Integer) As Integer Implements IVideoWindow.get_Height
+        Return E_NOTIMPL
+    End Function
+    Public Function put_Width(ByVal Width As Integer) As Integer Implements IVideoWindow.put_Width
+        Return E_NOTIMPL
+    End Function
+    Public Function put_Height(ByVal Height As Integer) As Integer Implements IVideoWindow.put_Height
+        Return E_NOTIMPL
+    End Function
+    Public Function put_Left(ByVal Left As Integer) As Integer Implements IVideoWindow.put_Left
+        Return E_NOTIMPL
+    End Function
+    Public Function put_Top(ByVal Top As Integer) As Integer Implements IVideoWindow.put_Top
+        Return E_NOTIMPL
+    End Function
+    Public Function put_Owner(ByVal Owner As IntPtr) As Integer Implements IVideoWindow.put_Owner
+        Return E_NOTIMPL
+    End Function
+    Public Function put_WindowStyle(ByVal WindowStyle As WindowStyle) As Integer Implements IVideoWindow.put_WindowStyle
+        Return E_NOTIMPL
+    End Function
 
     Public Function AddFilter(ByVal pFilter As IBaseFilter, ByVal pName As String) As Integer Implements IGraphBuilder.AddFilter
         Return E_NOTIMPL
@@ -239,3 +326,38 @@ Public Class FilterGraph
         Return E_NOTIMPL
     End Function
 End Class
+
+Namespace DES
+    Public Interface IMediaDet
+        Function put_Filename(ByVal newVal As String) As Integer
+        Function get_OutputStreams(ByRef pVal As Integer) As Integer
+        Function put_CurrentStream(ByVal newVal As Integer) As Integer
+        Function get_StreamLength(ByRef pVal As Double) As Integer
+        Function get_StreamType(ByRef pVal As Guid) As Integer
+        Function get_StreamMediaType(ByVal pVal As AMMediaType) As Integer
+    End Interface
+
+    ''' <summary>The media detector: it reads no file here.</summary>
+    Public Class MediaDet
+        Implements IMediaDet
+        Private Const E_NOTIMPL As Integer = &H80004001
+        Public Function put_Filename(ByVal newVal As String) As Integer Implements IMediaDet.put_Filename
+            Return E_NOTIMPL
+        End Function
+        Public Function get_OutputStreams(ByRef pVal As Integer) As Integer Implements IMediaDet.get_OutputStreams
+            Return E_NOTIMPL
+        End Function
+        Public Function put_CurrentStream(ByVal newVal As Integer) As Integer Implements IMediaDet.put_CurrentStream
+            Return E_NOTIMPL
+        End Function
+        Public Function get_StreamLength(ByRef pVal As Double) As Integer Implements IMediaDet.get_StreamLength
+            Return E_NOTIMPL
+        End Function
+        Public Function get_StreamType(ByRef pVal As Guid) As Integer Implements IMediaDet.get_StreamType
+            Return E_NOTIMPL
+        End Function
+        Public Function get_StreamMediaType(ByVal pVal As AMMediaType) As Integer Implements IMediaDet.get_StreamMediaType
+            Return E_NOTIMPL
+        End Function
+    End Class
+End Namespace
