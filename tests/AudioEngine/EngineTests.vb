@@ -184,6 +184,27 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub PreFaderSendReachesTheAuxWithItsTrimAndPan()
+        ' The input channel is muted; its block before the fader goes through a send at -6 dB trim,
+        ' panned hard left, to an aux channel, which the main channel mixes.
+        Dim Source As String = MakeWave(Rate, 2, Function(c, i) 8000S)
+        Dim Input As AudioChannel = Nothing
+        Dim Engine As AE = MakeEngine({Clip(Source, 0, 0, 1000)}, Input)
+        Input.Muted = True
+        Dim Aux As New AudioChannel(AE.SampleRate)
+        Dim Send As New InternalConnector(AE.SampleRate, Input.Out_PreFader) With {.Trim = -6, .Pan = -1}
+        Aux.PlugChannel(Send)
+        Engine.AuxiliarChannels.Add(Aux)
+        Engine.MainChannels(0).PlugChannel(Aux)
+        Dim Out() As Short = Bounce(Engine, Rate \ 2, False)
+        ' Hard left is the pan law's +3 dB on the left and nothing on the right.
+        Dim Left As Double = Math.Round(8000 / 32768 * 0.5 * 2 ^ (3 / 6) * 32767)
+        Assert.InRange(Out(2 * 3000), Left - 1, Left + 1)
+        Assert.Equal(0S, Out(2 * 3000 + 1))
+        File.Delete(Source)
+    End Sub
+
+    <Fact>
     Public Sub TrialBounceSilencesHalfASecondEveryFifteenSeconds()
         Dim Source As String = MakeWave(17 * Rate, 1, Function(c, i) 16000S)
         Dim Input As AudioChannel = Nothing
