@@ -2,7 +2,7 @@ Imports AudioEngine
 Imports AudioEngine.DrateRix
 
 ''' <summary>
-''' The built-in effects, made by name as the plug-in manager makes them, each run as a channel runs
+''' The built-in effects, made from their "gf:" paths by the plug-in manager as the program makes them, each run as a channel runs
 ''' its inserts (on the block before it) on a signal whose result their parameters explain.
 ''' </summary>
 <Collection("AudioEngine")>
@@ -26,9 +26,9 @@ Public Class EffectTests
     End Class
 
     Friend Shared Function MakeFx(ByVal Name As String) As VSTFx
-        Dim Fx As VSTFx = AudioFxListClass.GetNewFxObj(Name, Rate, New MidiClock(New Object))
+        Dim Fx As VSTFx = VSTManager.Manager.GetVSTObj("gf:" & Name, Rate, New MidiClock(New Object))
         Assert.NotNull(Fx)
-        Assert.True(Fx.LoadVST(Fx.Info.dllPath, 77))
+        Assert.True(Fx.LoadVST("gf:" & Name, 77))
         Fx.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
         Fx.InputObj = New BlockSource
         Return Fx
