@@ -183,7 +183,7 @@ Public Class FXTreeviewUtil
         'create undo - must be done with effect editor (not imply project have easy effect editor)
         'the state is saved explicitely here because order is more interresting to have channel settings first to load effects
         'and effects last to undo effects
-        Dim wUndoChn As New Global.Project.UndoClass("Change effect settings", ChannelID, Global.Project.UndoState.UndoStateTypeENUM.GlobalEffects, Global.Project.UndoClass.InternalType.Normal)
+        Dim wUndoChn As New Global.Project.UndoClass("Change effect settings", ChannelID, BriteRel.UndoStateTypeENUM.FxList, Global.Project.UndoClass.InternalType.None)
 
 
         ' The undo entry is added before loading, so it remains even when loading fails.
@@ -191,7 +191,7 @@ Public Class FXTreeviewUtil
         With wUndoFX
             .ChannelID = ChannelID
             .UndoFolder = Project.Paths.UndoPath
-            .UndoType = Global.Project.UndoState.UndoStateTypeENUM.GlobalEffects
+            .UndoType = BriteRel.UndoStateTypeENUM.FxList
             .SaveState(Project, ChannelID)
 
             Dim wUndoTemplate As New Global.Project.UndoState.ChannelFxTemplate

@@ -13,7 +13,7 @@ Partial Public Class frmMain
 
     Private Sub mnuCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The second argument is True only in wave editor mode.
-        Project.ProjectClass.Clipboard.Copy(False, (Me.TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Wave_Editor))
+        Project.ProjectClass.Clipboard.Copy(False, (Me.TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush))
     End Sub
 
     Private Sub mnuPaste_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -76,10 +76,10 @@ Partial Public Class frmMain
 #Region " add channel "
 
     Private Sub utilAddNewChannelUndo(ByVal NewChannelID As Long, ByVal UndoCaption As String)
-        Dim newUndo As UndoClass = New UndoClass("add " + UndoCaption, NewChannelID, UndoState.UndoStateTypeENUM.ChannelAdded, UndoClass.InternalType.ProjectState)
+        Dim newUndo As UndoClass = New UndoClass("add " + UndoCaption, NewChannelID, BriteRel.UndoStateTypeENUM.Track, UndoClass.InternalType.None)
         Dim newState As UndoState.ChannelAdded = New UndoState.ChannelAdded
         newState.ChannelID = NewChannelID
-        newState.UndoType = UndoState.UndoStateTypeENUM.ChannelAdded
+        newState.UndoType = BriteRel.UndoStateTypeENUM.Track
         ' The state is captured right after the channel is created and before PutMainsAtLast
         ' reorders the channels.
         newState.SaveState(ProjectOBJ, NewChannelID)
@@ -152,14 +152,14 @@ Partial Public Class frmMain
 
     Private Sub btnCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If ProjectOBJ Is Nothing Then Exit Sub
-        Project.ProjectClass.Clipboard.Copy(False, (Me.TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Wave_Editor))
+        Project.ProjectClass.Clipboard.Copy(False, (Me.TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush))
     End Sub
 
     Private Sub ibtnRewind_Click(ByVal sender As Object, ByVal e As EventArgs)
         btnRewind_Click(sender, e)
     End Sub
 
-    Public Sub btnRewind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Implements iMainFormKC.btnRewind_Click
+    Public Sub btnRewind_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Implements iMainFormKC.btnRewind_Click, Global.TrackEditor.iMainForm.btnRewind_Click
         If ProjectOBJ Is Nothing Then Exit Sub
         ProjectOBJ.Seek(0)
     End Sub
@@ -292,7 +292,7 @@ Partial Public Class frmMain
         Dim ShowAtCursorPos As Integer
         Dim tmpNewClip As AudioEngine.WaveEventClass
 
-        If TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.EventsMixing AndAlso ProjectOBJ.Util.ProjectHasSelectedAudioEvents Then
+        If TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Standard AndAlso ProjectOBJ.Util.ProjectHasSelectedAudioEvents Then
             OKToProcedeSelected = True
         Else
             OKToProcedeSelected = False
@@ -301,7 +301,7 @@ Partial Public Class frmMain
         ' In wave editor mode SelectedClips is filled here from the brush area. In mixing mode it
         ' is filled further down, and the count check after that relies on one of the two having
         ' run.
-        If TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Wave_Editor AndAlso TrackEditor.ProjectHasAudioClipsInsideBrush(True, SelectedClips) = True Then
+        If TrackEditor.Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush AndAlso TrackEditor.ProjectHasAudioClipsInsideBrush(True, SelectedClips) = True Then
             OKToProcedeBrush = True
         Else
             OKToProcedeBrush = False
@@ -409,7 +409,7 @@ Partial Public Class frmMain
         mnuSelectNone_Click(sender, e)
     End Sub
 
-    Sub mnuSelectNone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Implements iMainFormKC.mnuSelectNone_Click
+    Sub mnuSelectNone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Implements iMainFormKC.mnuSelectNone_Click, Global.TrackEditor.iMainForm.mnuSelectNone_Click
         If ProjectOBJ Is Nothing Then Exit Sub
         TrackEditor.ClearBrushSelection()
 
@@ -465,7 +465,7 @@ Partial Public Class frmMain
             mnuPunchInToolStrip.Checked = False
             mnuPunchInwithMute.Checked = False
             Select Case ProjectOBJ.Settings.RecordMode
-                Case Project_Settings.RecordModeENUM.Blend
+                Case Project_Settings.RecordModeENUM.Overlap
                     mnuBlendRecMode.Checked = True
                 Case Project_Settings.RecordModeENUM.PunchIn
                     mnuPunchInToolStrip.Checked = True

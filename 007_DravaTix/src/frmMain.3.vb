@@ -6,6 +6,8 @@ Imports TrackEditor
 Imports VSTManager
 Imports System.IO
 
+Imports AudioChannel = Project.AudioChannel
+Imports MidiChannel = Project.MidiChannel
 Partial Public Class frmMain
     Inherits Form
     Implements TrackEditor.iMainForm

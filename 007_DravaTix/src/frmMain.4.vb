@@ -71,7 +71,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        Dim wUndo As New UndoClass("remove video", 0, UndoState.UndoStateTypeENUM.VideoChangeStateEN, UndoClass.InternalType.Normal)
+        Dim wUndo As New UndoClass("remove video", 0, BriteRel.UndoStateTypeENUM.Video, UndoClass.InternalType.None)
         Dim wVideoChange As New UndoState.VideoChange
         Dim wChannelOrder As New UndoState.ChannelOrder
         ' The channel order is captured before any channel is removed, so undo can put the video's
@@ -130,9 +130,9 @@ Partial Public Class frmMain
         ' Visibility is changed by sending a message through the project rather than by acting on
         ' the editor directly.
         If TrackEditor.IsVideoVisible Then
-            ProjectOBJ.RaiseEvent_VideoObjectMessage(Me, Project.Project_VideoInfo.MessagesEnum.HideVideoEN, Nothing)
+            ProjectOBJ.RaiseEvent_VideoObjectMessage(Me, Project.Project_VideoInfo.MessagesEnum.VideoCloseWindow, Nothing)
         Else
-            ProjectOBJ.RaiseEvent_VideoObjectMessage(Me, Project.Project_VideoInfo.MessagesEnum.ShowVideoEN, Nothing)
+            ProjectOBJ.RaiseEvent_VideoObjectMessage(Me, Project.Project_VideoInfo.MessagesEnum.VideoShowWindow, Nothing)
         End If
     End Sub
 
@@ -403,7 +403,7 @@ Partial Public Class frmMain
             ToolTip1.SetToolTip(lblVoiceRemoval, "")
             btnRecReady.Enabled = False
         Else
-            btnRecReady.Enabled = (wChn.Type = Project.AudioChannel.AudioChannelType.Normal)
+            btnRecReady.Enabled = (wChn.Type = Project.AudioChannel.AudioChannelType.Input)
             TrkBarVoiceRemoval.Enabled = False
             ToolTip1.SetToolTip(lblVoiceRemoval, "Only available for music channels")
 

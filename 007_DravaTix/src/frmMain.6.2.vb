@@ -6,6 +6,9 @@ Imports System.IO
 Imports BriteRel
 Imports GlobalDefinitions
 
+Imports AudioChannel = Project.AudioChannel
+
+Imports GlobalDefinitions.GlobalSettings
 Partial Public Class frmMain
     Inherits Form
     Implements TrackEditor.iMainForm
@@ -103,7 +106,7 @@ Partial Public Class frmMain
             Dim wObj = ProjectOBJ.Channel(SelectedChannelID)
             If TypeOf (wObj) Is AudioChannel Then
                 Dim wChn As AudioChannel = CType(wObj, AudioChannel)
-                wChn.SaveUndoState("Volume change", BriteRel.UndoStateTypeENUM.InitialSongSettings, 1, 0, False)
+                wChn.SaveUndoState("Volume change", BriteRel.UndoStateTypeENUM.SignalSettings, 1, 0, False)
 
                 wChn.Volume = 0.0
             End If
@@ -116,7 +119,7 @@ Partial Public Class frmMain
         Dim wObj = ProjectOBJ.Channel(SelectedChannelID)
         If TypeOf (wObj) Is AudioChannel Then
             Dim wChn As AudioChannel = CType(wObj, AudioChannel)
-            wChn.SaveUndoState("Volume change", BriteRel.UndoStateTypeENUM.InitialSongSettings, 1, 0, False)
+            wChn.SaveUndoState("Volume change", BriteRel.UndoStateTypeENUM.SignalSettings, 1, 0, False)
 
             ' AllowVolumeChange is False only while the channel takes the new volume.
             AllowVolumeChange = False
@@ -132,7 +135,7 @@ Partial Public Class frmMain
             Dim wObj = ProjectOBJ.Channel(SelectedChannelID)
             If TypeOf (wObj) Is AudioChannel Then
                 Dim wChn As AudioChannel = CType(wObj, AudioChannel)
-                wChn.SaveUndoState("Pan change", BriteRel.UndoStateTypeENUM.InitialSongSettings, 2, 0, False)
+                wChn.SaveUndoState("Pan change", BriteRel.UndoStateTypeENUM.SignalSettings, 2, 0, False)
 
                 wChn.Pan = 0.0
             End If
@@ -146,7 +149,7 @@ Partial Public Class frmMain
         Dim wObj = ProjectOBJ.Channel(SelectedChannelID)
         If TypeOf (wObj) Is AudioChannel Then
             Dim wChn As AudioChannel = CType(wObj, AudioChannel)
-            wChn.SaveUndoState("Pan change", BriteRel.UndoStateTypeENUM.InitialSongSettings, 2, 0, False)
+            wChn.SaveUndoState("Pan change", BriteRel.UndoStateTypeENUM.SignalSettings, 2, 0, False)
 
             ' AllowPanChange is False only while the channel takes the new pan value.
             AllowPanChange = False
@@ -208,7 +211,7 @@ Partial Public Class frmMain
             Dim wChn As AudioChannel = CType(wObj, AudioChannel)
 
             If wChn.IsMusicChannel Then
-                wChn.SaveUndoState("change voice removal", BriteRel.UndoStateTypeENUM.InitialSongSettings, 4, 0, False)
+                wChn.SaveUndoState("change voice removal", BriteRel.UndoStateTypeENUM.SignalSettings, 4, 0, False)
                 ' For example, a bar value of 50 gives 0.5. Only music channels change, and only
                 ' they raise BottomPanel_ValuesChanged.
                 wChn.VoiceRemoval = TrkBarVoiceRemoval.Value / 100
@@ -265,12 +268,12 @@ Partial Public Class frmMain
             Dim wBypass As Boolean
 
             'UNDO
-            u = New UndoClass("Change effect settings", SelectedChannelID, UndoState.UndoStateTypeENUM.FxList, UndoClass.InternalType.Normal)
+            u = New UndoClass("Change effect settings", SelectedChannelID, BriteRel.UndoStateTypeENUM.FxList, UndoClass.InternalType.None)
             wUndoVST = New UndoState.FxListPlusVSTData
             With wUndoVST
                 .ChannelID = SelectedChannelID
                 .UndoFolder = ProjectOBJ.Paths.UndoPath
-                .UndoType = UndoState.UndoStateTypeENUM.FxList
+                .UndoType = BriteRel.UndoStateTypeENUM.FxList
                 .SaveState(ProjectOBJ, SelectedChannelID)
             End With
             u.States.Add(wUndoVST)
@@ -288,7 +291,7 @@ Partial Public Class frmMain
                 wDir = Util.GetAbsolutePath(EAM_QuickEffectPresetsPATH, False)
                 wDir += "\g.f. " + Sender.Tag + "\" + CStr(Index + 1) + ".preset"
 
-                If Not EffectTemplateClass.EAM_LoadSingleEffect(ProjectOBJ, SelectedChannelID, "gf\" + Sender.Tag, wDir, wBypass, Me, VSTFx.VST_FX_Type.Unknown) Then
+                If Not EffectTemplateClass.EAM_LoadSingleEffect(ProjectOBJ, SelectedChannelID, "gf\" + Sender.Tag, wDir, wBypass, Me, VSTFx.VST_FX_Type.Misc_FX) Then
                     MsgBox("Error loading effect", MsgBoxStyle.OkOnly, "Easy audio mixer")
                 End If
             End If
@@ -608,12 +611,12 @@ Partial Public Class frmMain
             Dim wBypass As Boolean
 
             ' The undo state is saved before the EQ changes, as in the quick-effect panels.
-            u = New UndoClass("Change EQ settings", wChannelID, UndoState.UndoStateTypeENUM.FxList, UndoClass.InternalType.Normal)
+            u = New UndoClass("Change EQ settings", wChannelID, BriteRel.UndoStateTypeENUM.FxList, UndoClass.InternalType.None)
             wUndoVST = New UndoState.FxListPlusVSTData
             With wUndoVST
                 .ChannelID = wChannelID
                 .UndoFolder = ProjectOBJ.Paths.UndoPath
-                .UndoType = UndoState.UndoStateTypeENUM.FxList
+                .UndoType = BriteRel.UndoStateTypeENUM.FxList
                 .SaveState(ProjectOBJ, wChannelID)
             End With
             u.States.Add(wUndoVST)

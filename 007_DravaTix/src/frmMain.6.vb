@@ -7,6 +7,8 @@ Imports VSTManager
 Imports BriteRel
 
 
+Imports AudioChannel = Project.AudioChannel
+
 Partial Public Class frmMain
     Inherits Form
     Implements TrackEditor.iMainForm
@@ -22,11 +24,11 @@ Partial Public Class frmMain
 
         ' Undo is recorded before any change, so it is recorded even when the preset is empty or
         ' fails to load.
-        Dim Undo As New UndoClass("Change Noise gate settings", ChannelID, UndoState.UndoStateTypeENUM.channel, UndoClass.InternalType.none)
+        Dim Undo As New UndoClass("Change Noise gate settings", ChannelID, BriteRel.UndoStateTypeENUM.FxList, UndoClass.InternalType.None)
         Dim State As New Project.UndoState.FxListPlusVSTData
         State.ChannelID = ChannelID
         State.UndoFolder = ProjectOBJ.Paths.UndoPath
-        State.UndoType = UndoState.UndoStateTypeENUM.Undo
+        State.UndoType = BriteRel.UndoStateTypeENUM.FxList
         State.SaveState(ProjectOBJ, ChannelID)
         Undo.States.Add(State)
         ProjectOBJ.Undo.AddUndo(Undo)
@@ -45,7 +47,7 @@ Partial Public Class frmMain
         Dim PresetsFolder As String = GlobalDefinitions.Util.GetAbsolutePath(GlobalDefinitions.GlobalSettings.EAM_QuickEffectPresetsPATH, False)
         PresetsFolder = PresetsFolder & "\g.f. Noise Gate\" & PresetName
 
-        Dim LoadSuccess As Boolean = EffectTemplateClass.EAM_LoadSingleEffect(ProjectOBJ, ChannelID, "gf\Noise Gate", PresetsFolder, IsCustomPresetFlag, Me, VSTFx.VST_FX_Type.Unknown)
+        Dim LoadSuccess As Boolean = EffectTemplateClass.EAM_LoadSingleEffect(ProjectOBJ, ChannelID, "gf\Noise Gate", PresetsFolder, IsCustomPresetFlag, Me, VSTFx.VST_FX_Type.Misc_FX)
         If LoadSuccess = False Then MsgBox("Error loading effect", vbOKOnly, "Easy audio mixer")
 
     End Sub
@@ -327,7 +329,7 @@ Partial Public Class frmMain
         Dim wChn As Project.AudioChannel = ProjectOBJ.Channel(ChnID)
 
         'Add undo
-        Dim Undo As New Project.UndoClass("add clip fx", ChnID, UndoState.UndoStateTypeENUM.clipfx, UndoClass.InternalType.none)
+        Dim Undo As New Project.UndoClass("add clip fx", ChnID, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
         ' Undo is recorded before loading, so it exists even if the effect fails to load.
         Dim State As New Project.UndoState.ClipFxAdded
         State.EventID = SelectedClipID
@@ -348,7 +350,7 @@ Partial Public Class frmMain
 
         If Loaded Then
             wEvent.FXSettings.AddVST(CreatedVST)
-            CreatedVST.workMode = VSTFx.workMode_Enum.AudioFX
+            CreatedVST.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
             CreatedVST.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
 
             If RuntimeSettings.VSTOwnerForm Is Nothing Then
@@ -436,7 +438,7 @@ Partial Public Class frmMain
             Dim wChn As Long = 0
             Dim wAudioEvent As AudioEngine.WaveEventClass = ProjectOBJ.Util.FindEvent(SelectedClipID, wChn, True)
 
-            Dim Undo As New Project.UndoClass("change clip fx order", wChn, UndoState.UndoStateTypeENUM.clipfx, UndoClass.InternalType.none)
+            Dim Undo As New Project.UndoClass("change clip fx order", wChn, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
             Dim State As New Project.UndoState.ClipFxShallowCopy
             State.EventID = SelectedClipID
             ' The state is captured before the move, but the undo is only recorded if the move
@@ -598,7 +600,7 @@ Partial Public Class frmMain
 
         ' Channel 0 is used because this undo can span several channels, with one state per clip
         ' that has effects.
-        Dim Undo As New UndoClass("remove clip fx", 0, UndoState.UndoStateTypeENUM.clipfx, UndoClass.InternalType.none)
+        Dim Undo As New UndoClass("remove clip fx", 0, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
 
         Dim IsRunning As Boolean = ProjectOBJ.AudioEngineOBJ.IsRunning
 
@@ -642,7 +644,7 @@ Partial Public Class frmMain
         Dim wChannel As Project.AudioChannel = ProjectOBJ.Channel(wChn)
 
         'Add undo
-        Dim Undo As New UndoClass("remove clip fx", wChn, UndoState.UndoStateTypeENUM.clipfx, UndoClass.InternalType.none)
+        Dim Undo As New UndoClass("remove clip fx", wChn, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
         Dim State As New UndoState.ClipFxRemoved
         State.EventID = SelectedClipID
         State.SaveState(ProjectOBJ, wChn)

@@ -32,6 +32,10 @@ Imports System.Runtime.CompilerServices
 
 #End Region
 
+Imports AudioChannel = Project.AudioChannel
+
+Imports MidiChannel = Project.MidiChannel
+Imports GlobalDefinitions
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
     Implements TrackEditor.iMainForm, iMainFormKC
@@ -62,7 +66,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub pvClipFX_PasteMultiple()
-        Dim undo As New UndoClass("paste clip fx", 0, UndoState.UndoStateTypeENUM.ClipFX)
+        Dim undo As New UndoClass("paste clip fx", 0, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
         Dim IsRunning = ProjectOBJ.AudioEngineOBJ.IsRunning
 
         For Each Chn In ProjectOBJ.AudioChannels
@@ -82,14 +86,14 @@ Partial Public Class frmMain
 
                 For Each FxItem In ProjectClass.Clipboard.ClipFXCopy.VSTDataSnapshot.Items
                     Dim filename = FxItem.VSTPath
-                    Dim VSTObj = TryCast(VSTManager.Manager.GetVSTObj(filename, AudioEngine.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock), VSTFx)
+                    Dim VSTObj = TryCast(VSTManager.Manager.GetVSTObj(filename, AE.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock), VSTFx)
                     ' Plugins that fail to load are skipped without notice. The others get the
                     ' copied bypass, display name and program data.
-                    If LoadVstEX(VSTObj, filename, ProjectOBJ.GetHashCode) Then
-                        VSTObj.workMode = VSTFx.workMode_Enum.modeNORMAL
+                    If VSTUtil.LoadVstEX(VSTObj, filename, ProjectOBJ.GetHashCode) Then
+                        VSTObj.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                         VSTObj.Bypass = FxItem.Bypass
                         VSTObj.DisplayName = FxItem.DisplayName
-                        VSTObj.Init(0, ASIO_BufferSize, SampleRate, False)
+                        VSTObj.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
                         VSTObj.Program_LoadFromArray(FxItem.ChunkData)
 
                         AudioEvent.FXSettings.AddVST(VSTObj)
@@ -123,7 +127,7 @@ Partial Public Class frmMain
         Dim Num As Long
         Dim Me_Event = CType(ProjectOBJ.Util.FindEvent(SelectedClipID, Num, True), WaveEventClass)
 
-        Dim Undo As New UndoClass("paste clip fx", Num, UndoState.UndoStateTypeENUM.ClipFX)
+        Dim Undo As New UndoClass("paste clip fx", Num, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
         Dim newUndoState As New UndoState.ClipFxAdded()
         newUndoState.EventID = SelectedClipID
         ' Saved before any plugin is added, so undo restores the chain as it was.
@@ -139,12 +143,12 @@ Partial Public Class frmMain
         For Each FxItem In ProjectClass.Clipboard.ClipFXCopy.VSTDataSnapshot.Items
 
             Dim filename = FxItem.VSTPath
-            Dim VSTObj = TryCast(VSTManager.Manager.GetVSTObj(filename, AudioEngine.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock), VSTFx)
-            If LoadVstEX(VSTObj, filename, ProjectOBJ.GetHashCode) Then
-                VSTObj.workMode = VSTFx.workMode_Enum.modeNORMAL
+            Dim VSTObj = TryCast(VSTManager.Manager.GetVSTObj(filename, AE.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock), VSTFx)
+            If VSTUtil.LoadVstEX(VSTObj, filename, ProjectOBJ.GetHashCode) Then
+                VSTObj.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                 VSTObj.Bypass = FxItem.Bypass
                 VSTObj.DisplayName = FxItem.DisplayName
-                VSTObj.Init(0, ASIO_BufferSize, SampleRate, False)
+                VSTObj.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
                 VSTObj.Program_LoadFromArray(FxItem.ChunkData)
 
                 Me_Event.FXSettings.AddVST(VSTObj)
@@ -166,7 +170,7 @@ Partial Public Class frmMain
         If SelectedClipID = 0 Then Exit Sub
         Dim chnNum As Long
         Dim Me_Event = CType(ProjectOBJ.Util.FindEvent(SelectedClipID, chnNum, True), WaveEventClass)
-        Dim newUndo As New UndoClass("Change Clip name", chnNum, UndoState.UndoStateTypeENUM.Clip_Settings_Change)
+        Dim newUndo As New UndoClass("Change Clip name", chnNum, BriteRel.UndoStateTypeENUM.Events, UndoClass.InternalType.None)
 
         Dim newUndoState As New UndoState.SingleAudioEventCopy
         newUndoState.EventID = SelectedClipID
@@ -291,8 +295,8 @@ Partial Public Class frmMain
         Dim DoUndo As UndoClass
         ' A new undo entry starts only when ShouldAddUndo allows it or ClipPanelGain_DoUndo is
         ' set. Otherwise this call adds none. The flag is consumed here.
-        If ProjectOBJ.Undo.ShouldAddUndo(0, UndoStateTypeENUM.ChannelEventsChanged, UndoClass.InternalType.ClipGain) Or ClipPanelGain_DoUndo Then
-            DoUndo = New UndoClass("Change clip gain", 0, UndoState.UndoStateTypeENUM.Clip_Settings_Change, UndoClass.InternalType.ClipGain)
+        If ProjectOBJ.Undo.ShouldAddUndo(0, UndoStateTypeENUM.Events, UndoClass.InternalType.ClipGain) Or ClipPanelGain_DoUndo Then
+            DoUndo = New UndoClass("Change clip gain", 0, BriteRel.UndoStateTypeENUM.Events, UndoClass.InternalType.ClipGain)
             ClipPanelGain_DoUndo = False
         End If
 
@@ -451,7 +455,7 @@ Partial Public Class frmMain
                 MsgBox("Invalid value", vbOKOnly, "Fade " & fadeString)
             Else
 
-                Dim DoUndo = New UndoClass("set fade " & fadeString, 0, UndoState.UndoStateTypeENUM.Clip_Settings_Change)
+                Dim DoUndo = New UndoClass("set fade " & fadeString, 0, BriteRel.UndoStateTypeENUM.Events, UndoClass.InternalType.None)
                 Dim ChIDs As New List(Of Long)
                 Dim SelectedIDs As List(Of Long)
                 TrackEditor.ProjectHasSelectedAudioClips(SelectedIDs)
@@ -689,7 +693,7 @@ andnow:
                               ByVal MoveEvents As Boolean)
         Dim newUndo As New UndoClass
         newUndo.ChannelID = musicChannel.ID
-        newUndo.UndoType = UndoState.UndoStateTypeENUM.ChannelEventsChanged
+        newUndo.UndoType = BriteRel.UndoStateTypeENUM.Events
         newUndo.Title = "add audio file"
 
         Dim newUndoState_Copy As New UndoState.EventsCopy
@@ -705,7 +709,7 @@ andnow:
             ' Length of the new file in beats, measured from wBeatPos through sample positions so
             ' the tempo at that spot is taken into account. For example, at a constant 120 BPM and
             ' 44100 Hz a 10 s file spans 441000 samples, which is 20 beats, so FirstEndBeat is 20.
-            Dim FirstEndSample As Long = mclock.GetSample_From_BeatN(wBeatPos, 0) + File.FileLengthSecs * SampleRate
+            Dim FirstEndSample As Long = mclock.GetSample_From_BeatN(wBeatPos, 0) + File.FileLengthSecs * AE.SampleRate
             Dim FirstEndBeat As Double = mclock.GetBeatN_From_Sample(FirstEndSample, 0) - wBeatPos
 
             mclock = Nothing
@@ -729,7 +733,7 @@ andnow:
                     If util_MoveAutomationPoints(Auto, wBeatPos, FirstEndBeat) Then
                         newUndo.States.Add(newUndoState_Auto)
                         newUndo.ChannelID = Nothing
-                        newUndo.UndoType = UndoState.UndoStateTypeENUM.MultiChannelEventsChanged
+                        newUndo.UndoType = BriteRel.UndoStateTypeENUM.MultipleChannels
                     End If
                 Next
                 ' For the music channel the events copy taken at the start is reused.

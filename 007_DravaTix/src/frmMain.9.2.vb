@@ -1,3 +1,5 @@
+Imports CommonForms
+
 Partial Public Class frmMain
     Implements Global.TrackEditor.iMainForm
     Implements iMainFormKC
@@ -204,7 +206,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Public Sub btnStart_Click(ByVal sender As Object, ByVal e As EventArgs) Implements iMainFormKC.btnStart_Click
+    Public Sub btnStart_Click(ByVal sender As Object, ByVal e As EventArgs) Implements iMainFormKC.btnStart_Click, Global.TrackEditor.iMainForm.btnStart_Click
         If ProjectOBJ Is Nothing Then Exit Sub
 
         If ProjectOBJ.IsPlayingOrRecording Then 'Pause
@@ -326,7 +328,7 @@ Partial Public Class frmMain
     Private Sub btnCut_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If ProjectOBJ Is Nothing Then Exit Sub
         ' Second argument is True only while the editor is in automation mode.
-        Project.ProjectClass.Clipboard.Copy(True, TrackEditor.Mode = Global.TrackEditor.GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Automation)
+        Project.ProjectClass.Clipboard.Copy(True, TrackEditor.Mode = Global.TrackEditor.GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush)
     End Sub
     Private Sub SetTimeSignatureMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim str As String = InputBox("New time signature", , "4")
@@ -357,7 +359,7 @@ Partial Public Class frmMain
         Chn.Record = True
         ProjectOBJ.ChannelEventsHandler.handlerChannelSelected(Chn.ID)
     End Sub
-    Public Sub btnRecord_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Implements iMainFormKC.btnRecord_ButtonClick
+    Public Sub btnRecord_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Implements iMainFormKC.btnRecord_ButtonClick, Global.TrackEditor.iMainForm.btnRecord_ButtonClick
         If ProjectOBJ Is Nothing Then Exit Sub
 
         ' A second press while recording stops.
@@ -392,7 +394,7 @@ Partial Public Class frmMain
         If Not ProjectOBJ.Settings.MultipleInputs And Not FoundRecordingChn Then
             Dim HasSingleInputChn As Boolean = False
             For Each achn As Project.AudioChannel In ProjectOBJ.AudioChannels
-                If Not achn.IsMusicChannel AndAlso achn.Type = Project.AudioChannel.AudioChannelType.Audio Then
+                If Not achn.IsMusicChannel AndAlso achn.Type = Project.AudioChannel.AudioChannelType.Input Then
                     HasSingleInputChn = True
                     Exit For
                 End If
@@ -434,7 +436,7 @@ Partial Public Class frmMain
             Case Project.Project_Settings.RecordModeENUM.PunchIn
                 btnRecord.ToolTipText = "Record (Replace)"
 
-            Case Project.Project_Settings.RecordModeENUM.PunchinOutWithMute
+            Case Project.Project_Settings.RecordModeENUM.PunchInWithMute
                 btnRecord.ToolTipText = "Record (Replace with mute)"
         End Select
 
@@ -457,7 +459,7 @@ Partial Public Class frmMain
     Private Sub PunchInwithMuteToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If ProjectOBJ Is Nothing Then Exit Sub
 
-        If Not ProjectOBJ.IsRecording Then ProjectOBJ.Settings.RecordMode = CType(Project.Project_Settings.RecordModeENUM.PunchinOutWithMute, Project.Project_Settings.RecordModeENUM)
+        If Not ProjectOBJ.IsRecording Then ProjectOBJ.Settings.RecordMode = CType(Project.Project_Settings.RecordModeENUM.PunchInWithMute, Project.Project_Settings.RecordModeENUM)
         UpdateRecordButtonToolTip()
     End Sub
 
@@ -501,7 +503,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuCut_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Project.ProjectClass.Clipboard.Copy(True, TrackEditor.Mode = Global.TrackEditor.GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Automation)
+        Project.ProjectClass.Clipboard.Copy(True, TrackEditor.Mode = Global.TrackEditor.GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Brush)
     End Sub
 
 End Class

@@ -1414,6 +1414,17 @@ Partial Class frmMain
     Friend WithEvents ColumnHeaderTitle As System.Windows.Forms.ColumnHeader
     Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents frmThreadTimer As System.Windows.Forms.Timer
+    Friend WithEvents btnChnTAB_VST1 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST2 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST3 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST4 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST5 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST6 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST7 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST8 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST9 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST10 As System.Windows.Forms.Button
+    Friend WithEvents btnChnTAB_VST11 As System.Windows.Forms.Button
 #End Region
 
 

@@ -4,6 +4,8 @@ Imports AudioEngine
 Imports TrackEditor
 Imports VSTManager
 
+Imports BriteRel
+Imports AudioChannel = Project.AudioChannel
 Partial Public Class frmMain
 
     Public Event Set_VST_Value(ID As Long, Param As Long, Value As Double, Edit As Boolean)
@@ -245,7 +247,7 @@ Partial Public Class frmMain
         sel = ProjectOBJ.AudioChannel(ChannelID)
 
         Dim wAuto As New AutomationClass(ProjectOBJ.IDCounter, ProjectOBJ.IDCounter)
-        wAuto.AutomationType = AudioEngine.AutomationClass.AutomationType_ENUM.VolumeAutomation
+        wAuto.AutomationType = AudioEngine.AutomationClass.AutomationType_ENUM.Volume
         wAuto.DestinationID = ProjectOBJ.ChannelsOrder(1)
         Dim Norm As Single
 
@@ -685,7 +687,7 @@ Partial Public Class frmMain
             Me.TrackEditor.UpdateAllChannelsEvents(False)
 
             'Update video
-            ProjectOBJ.RaiseEvent_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.VideoLoaded, Nothing)
+            ProjectOBJ.RaiseEvent_VideoObjectMessage(Me, Project_VideoInfo.MessagesEnum.VideoChanged, Nothing)
 
             'Add file to MRU list
             GlobalSettings.MRUList.AddFileToMRU(FileName)
