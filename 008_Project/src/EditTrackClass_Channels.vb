@@ -49,6 +49,7 @@ Partial Public Class EditTrackClass
             Case AudioChannel.AudioChannelType.SubGroup : Chn.ChannelName = "SubGroup " & Chn.ChannelNumber
             Case AudioChannel.AudioChannelType.Main : Chn.ChannelName = "Main " & Chn.ChannelNumber
         End Select
+        Chn.EventsColorRGB = Project.Util.GetNextAudioChannelColor
         Chn.AudioEngineChannel = Project.Audio.Create_AE_AudioChannel(Chn)
         Project.AudioChannels.Add(Chn)
         Project.ChannelsOrder.Add(Chn.ID)

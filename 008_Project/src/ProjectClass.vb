@@ -667,8 +667,9 @@ Public Class ProjectClass
         Dim NeedIdle As Boolean = False
         If GlobalSettings.Engine.AlwaysOn Then NeedIdle = True
         For Each Chn As AudioChannel In Me.AudioChannels
-            ' A non-zero result of And with this mask counts as True in the If.
-            If Chn.InputDeviceID And 4503599627370496L Then
+            ' A VST instrument input needs the engine running. -1, no input, carries every bit of
+            ' the mask, so it is left out.
+            If Chn.InputDeviceID <> -1 AndAlso (Chn.InputDeviceID And 4503599627370496L) <> 0 Then
                 NeedIdle = True
                 Exit For
             End If

@@ -599,7 +599,7 @@ Public Class Project_Util
         Dim UsedFiles As New List(Of String)
         For Each AudioChn As AudioChannel In Project.AudioChannels
             For Each wEvent As AudioEngine.WaveEventClass In AudioChn.AudioEngineEvents.EventsList
-                UsedFiles.Add(LCase(wEvent.FilePath))
+                UsedFiles.Add(LCase(wEvent.FilePath).Replace("\", "/"))
             Next
         Next
         Return UsedFiles
@@ -620,9 +620,10 @@ Public Class Project_Util
 
         If FileList Is Nothing Then Exit Sub
         For CK = 0 To FileList.Count - 1
-            ' Both lists are lower-cased. If an event path differs from the directory listing in
-            ' anything other than case, the file looks unused and is sent to the recycle bin.
-            Dim wFile As String = LCase(FileList(CK))
+            ' Both lists are lower-cased, with "\" read as "/" (the listing may mix the two). If an
+            ' event path differs from the listing in anything else, the file looks unused and is
+            ' sent to the recycle bin.
+            Dim wFile As String = LCase(FileList(CK)).Replace("\", "/")
             Dim wFileInUse As Boolean = False
             For CK2 = 0 To UsedFiles.Count - 1
                 Dim wUsedFile As String = UsedFiles(CK2)
@@ -632,7 +633,7 @@ Public Class Project_Util
                 End If
             Next
             If wFileInUse = False Then
-                DelList.Add(wFile)
+                DelList.Add(FileList(CK))
             End If
         Next
 
@@ -652,7 +653,12 @@ Public Class Project_Util
             Try
                 ' Deletion errors are ignored. Deleted becomes True after the first successful
                 ' delete.
-                My.Computer.FileSystem.DeleteFile(wFile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                ' Where there is no recycle bin the file is deleted outright.
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    IO.File.Delete(wFile)
+                Else
+                    My.Computer.FileSystem.DeleteFile(wFile, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                End If
                 Deleted = True
             Catch ex As Exception
             End Try
