@@ -178,6 +178,9 @@ namespace VSTManager
                         if (EventObj != null)
                             EventObj.RaiseEvent_ScanEffect(Path.GetFileName(DLLfile.FilePath));
                         bool RunOk = false;
+                        // A changed file's old entry goes, so the new one is the only one found.
+                        if (VST != null)
+                            VSTList.Remove(VST);
                         // A disabled, non-compatible placeholder is saved before the tester runs.
                         // If the tester crashes or hangs the host, the next scan finds a matching
                         // size and skips the file instead of retrying it forever.

@@ -43,6 +43,22 @@ Public Class VSTManagerTests
     End Sub
 
     <Fact>
+    Public Sub RescanOfAChangedPluginKeepsOneEntry()
+        ' The same plug-in file, one byte longer, scanned again.
+        Dim wPlugin As String = ScanStandInPlugin()
+        Directory.CreateDirectory(Path.GetDirectoryName(wPlugin))
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(Manager).Assembly.Location), "VSTPlugins", "StandInGain.dll"), wPlugin)
+        Using f As New FileStream(wPlugin, FileMode.Append)
+            f.WriteByte(0)
+        End Using
+        Manager.ScanVSTs(New Manager.VSTManagerEventClass)
+        Dim wEntry As Vsts.VstInfo = Assert.Single(Manager.VSTList.Where(Function(v) v.Path = wPlugin))
+        Assert.Equal(New FileInfo(wPlugin).Length, wEntry.FileSize)
+        Assert.Equal("StandInGain", wEntry.SettingsPath)
+        Directory.Delete(Path.GetDirectoryName(wPlugin), True)
+    End Sub
+
+    <Fact>
     Public Sub ScanListsThePluginAndTheBuiltInEffects()
         Dim wPlugin As String = ScanStandInPlugin()
         Dim wInfo As Vsts.VstInfo = Manager.GetVstInfo(wPlugin)
