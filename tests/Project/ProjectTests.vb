@@ -130,6 +130,7 @@ Public Class ProjectTests
         Assert.Equal({AudioChannel.AudioChannelType.Input, AudioChannel.AudioChannelType.Input, AudioChannel.AudioChannelType.Main}, Types)
         Assert.Equal({"Channel 1", "Music 1", "Main 1"}, p.ChannelsOrder.Select(Function(id) p.AudioChannel(id).ChannelName).ToArray())
         Assert.True(p.AudioChannels(1).IsMusicChannel)
+        Assert.Equal("-", p.AudioChannels(0).InputName)
         ' Both input channels feed the main fader, which alone goes to the first stereo output.
         Dim Main As AudioChannel = p.AudioChannels(2)
         Assert.Equal(AE.ASIOOutputs(0).ID + Project_Audio.StereoFlag, Main.OutputDeviceID)
@@ -180,7 +181,28 @@ Public Class ProjectTests
         Assert.Equal(77, Back.HeightPixels)
         Assert.Equal(2, Clips(p, ChnID).Single().BeatPos, 6)
         Assert.True(p.FileChanged)
+
+        ' A MIDI channel comes back with its ID, name, instrument settings and notes.
+        Dim MidiID As Long = p.Edit.Track.AddNewMidiTrack()
+        Dim Midi As Global.Project.MidiChannel = p.MidiChannel(MidiID)
+        Midi.ChannelName = "Keys"
+        Midi.Transpose = 5
+        Midi.AudioEngineEvents.MidiEvents.Add(New MidiEvent With {.ID = p.IDCounter, .BeatN = 1})
+        Dim MidiRemoved As New UndoState.ChannelRemoved
+        MidiRemoved.SaveState(p, MidiID)
+        Dim MidiUndo As New UndoClass("remove midi", MidiID, BriteRel.UndoStateTypeENUM.Track, UndoClass.InternalType.None)
+        MidiUndo.States.Add(MidiRemoved)
+        p.Undo.AddUndo(MidiUndo)
+        Assert.True(p.Edit.Track.RemoveChannel(MidiID))
+        Assert.Null(p.MidiChannel(MidiID))
+        p.Undo.DoUndo()
+        Dim MidiBack As Global.Project.MidiChannel = p.MidiChannel(MidiID)
+        Assert.Equal("Keys", MidiBack.ChannelName)
+        Assert.Equal(5, MidiBack.Transpose)
+        Assert.Equal(1, MidiBack.AudioEngineEvents.MidiEvents.Single().BeatN, 6)
+        Assert.Equal(MidiID, p.ChannelsOrder.Last())
     End Sub
+
     <Fact>
     Public Sub ClipIsAddedSplitMovedFadedAndGainedWithUndoAndRedo()
         Dim p As ProjectClass = NewProject("clips")
@@ -210,8 +232,11 @@ Public Class ProjectTests
         Assert.Equal(0.25, Ev.FadeIN_LengthBeats, 6)
         Assert.Equal(-12, Ev.Gain, 6)
 
-        ' Each undo puts back the clips as they were before that step; redo does it again.
+        ' Each undo puts back the clips as they were before that step, and leaves the project to
+        ' be saved again; redo does it again.
+        p.FileChanged = False
         p.Undo.DoUndo()
+        Assert.True(p.FileChanged)
         Assert.Equal(0, Clips(p, ChnID).Single(Function(c) c.ID = Ev.ID).Gain, 6)
         p.Undo.DoUndo()
         Assert.Equal(2, Clips(p, ChnID).Single(Function(c) c.ID = SecondID).BeatPos, 6)
@@ -375,6 +400,7 @@ Public Class ProjectTests
         Assert.Equal(3, DestChn.Automation.Single().Points.Count)
         Assert.Contains(DestChn.AudioEngineChannel, Active.AudioChannels.Single(Function(c) c.Type = AudioChannel.AudioChannelType.Main).AudioEngineChannel.Inputs)
     End Sub
+
     <Fact>
     Public Sub PlaybackRunsTheEngineUntilStopped()
         Dim p As ProjectClass = NewProject("play")
@@ -432,11 +458,13 @@ Public Class ProjectTests
         Public Property AudioEngineOBJ As AE Implements Export.iExportForm.AudioEngineOBJ
         Public Property FastBounceObj As AE_FastBounce Implements Export.iExportForm.FastBounceObj
         Public Property workMode As Export.formMode Implements Export.iExportForm.workMode
+        Public Cancel As Boolean
         Public Function ShowDialog(Owner As Form) As DialogResult Implements Export.iExportForm.ShowDialog
+            If Cancel Then Return DialogResult.Cancel
             Return If(AudioEngineOBJ.Start(), DialogResult.OK, DialogResult.Cancel)
         End Function
         Public Function Create() As Export.iExportForm Implements Export.iExportForm.Create
-            Return New BounceDialog
+            Return New BounceDialog With {.Cancel = Cancel}
         End Function
     End Class
 
@@ -455,7 +483,10 @@ Public Class ProjectTests
         Next
         Assert.Equal(0, Silent(0))
         Assert.InRange(Silent(1), Rate \ 2 - 1024, Rate \ 2 + 1024)
-        Assert.False(p.AudioEngineOBJ.IsRunning)
+        ' A cancelled export releases the engine as a finished one does.
+        Assert.False(Export.ExportToAudio(p, Path.Combine(Folder, "cancelled.mp3"), Export.AudioFormatEnum.Mp3, Nothing, False, New BounceDialog With {.Cancel = True}, False))
+        Assert.False(p.AudioEngineOBJ.Initialized)
+        Assert.False(File.Exists(p.AudioEngineOBJ.FastBounceObj.FilePath))
     End Sub
 
     <Fact>
@@ -472,6 +503,7 @@ Public Class ProjectTests
         Assert.False(File.Exists(Unused))
         Assert.Equal(0, p.Undo.UndoCount)
     End Sub
+
     <Fact>
     Public Sub ChannelMessagesReachTheProjectUntilTheChannelIsRemoved()
         Dim p As ProjectClass = NewProject("messages")
