@@ -519,6 +519,33 @@ Public Class ProjectTests
         Chn.Mute = False
         Assert.Equal(1, SoloMute)
     End Sub
+    <Fact>
+    Public Sub LoadAsksForAMissingClipFileAndRemovesTheClip()
+        Dim p As ProjectClass = NewProject("missing")
+        Dim Wave As String = MakeWave(1, 1000)
+        AddClip(p, p.AudioChannels(0).ID, 0, Wave)
+        Assert.True(SaveFileManager.SaveProject(p, False))
+        Dim FilePath As String = p.MainPath & "\" & p.FileName
+        p.Close()
+        Opened.Remove(p)
+        File.Delete(Wave)
+
+        ' The dialog names the missing file; "Remove audio" closes it with Cancel.
+        Dim Asked As String = Nothing
+        Dim Answer As New Timer With {.Interval = 200}
+        AddHandler Answer.Tick, Sub()
+                                    For Each Dlg In Application.OpenForms.OfType(Of dlgFileNotFound)().ToList()
+                                        Asked = Dlg.MissingFile
+                                        Dlg.DialogResult = DialogResult.Cancel
+                                    Next
+                                End Sub
+        Answer.Start()
+        Dim q As ProjectClass = SaveFileManager.LoadProject(FilePath, Nothing)
+        Answer.Stop()
+        Opened.Add(q)
+        Assert.Equal(Wave, Asked)
+        Assert.Empty(q.AudioChannel(q.ChannelsOrder(0)).AudioEngineEvents.EventsList)
+    End Sub
 End Class
 
 <CollectionDefinition("Project", DisableParallelization:=True)>
