@@ -18,9 +18,10 @@ Public Class ProjectTests
     Private Const Rate As Integer = 44100
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "dravatix-project-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Opened As New List(Of ProjectClass)
+    Private ReadOnly Settings As String
 
     Public Sub New()
-        GlobalDefinitionsTests.UseTempSettingsFolder()
+        Settings = GlobalDefinitionsTests.UseTempSettingsFolder()
         GlobalSettings.Engine = New GlobalSettings.EngineSettings
         StartEngine()
         Vsts.VSTList = New List(Of Vsts.VstInfo)
@@ -42,7 +43,9 @@ Public Class ProjectTests
             p.Close()
         Next
         AE.Global_Free()
-        Try : Directory.Delete(Folder, True) : Catch ex As IOException : End Try
+        For Each wFolder In {Folder, Settings}
+            Try : Directory.Delete(wFolder, True) : Catch ex As IOException : End Try
+        Next
     End Sub
 
     ''' <summary>The track editor's settings that a save reads and a load writes.</summary>
