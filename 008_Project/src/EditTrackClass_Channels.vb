@@ -84,7 +84,8 @@ Partial Public Class EditTrackClass
 
     ''' <summary>
     ''' Takes the channel out of the routing, the engine and the project, and frees its inputs
-    ''' and effects. Channels routed into a removed main fader go back to the hardware output.
+    ''' and effects. Its sends leave their aux channels, and the sends of other channels to a removed
+    ''' aux go too. Channels routed into a removed main fader go back to the hardware output.
     ''' </summary>
     Public Function RemoveChannel(ByVal ChannelID As Long) As Boolean
         Dim ChnObj As Object = Project.Channel(ChannelID)
@@ -95,6 +96,12 @@ Partial Public Class EditTrackClass
             Dim Chn As AudioChannel = CType(ChnObj, AudioChannel)
             Project.Audio.RemoveChannelFromOutput(Chn)
             Project.Audio.ClearChannelInput(ChannelID)
+            For Each Send As SendClass In Chn.Sends
+                If Project.AudioChannel(Send.AuxID) IsNot Nothing Then Project.Audio.RemoveAuxiliarConnector(Project.AudioChannel(Send.AuxID), Chn)
+            Next
+            For Each Other As AudioChannel In Project.AudioChannels
+                If Other.Sends.RemoveAll(Function(S) S.AuxID = ChannelID) > 0 Then Other.RaiseEvent_UpdateAllAux()
+            Next
             With Project.AudioEngineOBJ
                 .InputChannels.Remove(Chn.AudioEngineChannel)
                 .SubGroupsChannels.Remove(Chn.AudioEngineChannel)

@@ -549,6 +549,23 @@ Public Class ProjectTests
         Assert.Equal(Wave, Asked)
         Assert.Empty(q.AudioChannel(q.ChannelsOrder(0)).AudioEngineEvents.EventsList)
     End Sub
+    <Fact>
+    Public Sub RemovedChannelsTakeTheirSendsAlong()
+        Dim p As ProjectClass = NewProject("sends")
+        Dim AuxID As Long = p.Edit.Track.AddNewAuxiliar()
+        Dim Aux As AudioChannel = p.AudioChannel(AuxID)
+        Dim A As AudioChannel = p.AudioChannels(0), B As AudioChannel = p.AudioChannels(1)
+        ' Sends as the aux menu adds them: the send, then its connector on the aux channel.
+        For Each Chn In {A, B}
+            Chn.Sends.Add(New SendClass(p) With {.AuxID = AuxID})
+            p.Audio.GetAuxiliarConnector(Chn, AuxID, True)
+        Next
+        Assert.True(p.Edit.Track.RemoveChannel(A.ID))
+        Assert.DoesNotContain(Aux.AudioEngineChannel.Inputs, Function(i) TypeOf i Is InternalConnector AndAlso CType(i, InternalConnector).InputObj Is A.AudioEngineChannel)
+        Assert.Contains(Aux.AudioEngineChannel.Inputs, Function(i) TypeOf i Is InternalConnector AndAlso CType(i, InternalConnector).InputObj Is B.AudioEngineChannel)
+        Assert.True(p.Edit.Track.RemoveChannel(AuxID))
+        Assert.Empty(B.Sends)
+    End Sub
 End Class
 
 <CollectionDefinition("Project", DisableParallelization:=True)>
