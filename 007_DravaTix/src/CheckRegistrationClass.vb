@@ -4,9 +4,9 @@ Public Class CheckRegistrationClass
   Private Const GOTDKEY As String = "EAM-0000-GOTD-PLACEHOLDER"
   Public Const LITE_Version As Boolean = False
 
-  Public Shared KeyPath As String = "{CommonApplicationData}\Easy Audio mixer 2\reg.dat"
-  Public Shared InstallCheckPath As String = "{CommonApplicationData}\Easy Audio mixer 2\pathcheck2.dat"
-  Public Shared RegCheckPath As String = "{CommonApplicationData}\Easy Audio mixer 2\regchk.dat"
+  Public Shared KeyPath As String = "{CommonApplicationData}\Easy audio mixer 2\reg.dat"
+  Public Shared InstallCheckPath As String = "{CommonApplicationData}\Easy audio mixer 2\pathcheck2.dat"
+  Public Shared RegCheckPath As String = "{CommonApplicationData}\Easy audio mixer 2\regchk.dat"
   Public Shared RegLink As String = "http://www.vendor.example/registerEAM"
 
   ''' <summary>

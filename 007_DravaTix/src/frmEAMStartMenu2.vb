@@ -43,8 +43,12 @@ Public Class frmEAMStartMenu2
         End If
 
         Dim wFileName As String = wFolder & "\" & IO.Path.GetFileName(wFolder) & ".dravatix"
+        RunAfterClose(Sub() CreateProject(wFileName))
+    End Sub
+
+    Private Sub CreateProject(ByVal wFileName As String)
         If Not frmMainObj.CreateNewProject(wFileName, True) Then
-            MsgBox("Error creating the project folder " & wFolder, MsgBoxStyle.Critical, "New project")
+            MsgBox("Error creating the project folder " & IO.Path.GetDirectoryName(wFileName), MsgBoxStyle.Critical, "New project")
             Exit Sub
         End If
 
@@ -59,18 +63,10 @@ Public Class frmEAMStartMenu2
                 Next
             End If
         End If
-
-        Me.DialogResult = DialogResult.OK
-        Me.Close()
     End Sub
 
     Private Sub btnOpen_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOpen.Click
-        Dim Before As Project.ProjectClass = CurrentProject()
-        frmMainObj.mnuOpen_Click(Me, EventArgs.Empty)
-        If CurrentProject() IsNot Before Then
-            Me.DialogResult = DialogResult.OK
-            Me.Close()
-        End If
+        RunAfterClose(Sub() frmMainObj.mnuOpen_Click(frmMainObj, EventArgs.Empty))
     End Sub
 
     Private Sub btnOpenRecent_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOpenRecent.Click, lstRecent.DoubleClick
@@ -80,16 +76,19 @@ Public Class frmEAMStartMenu2
             MsgBox("File not found: " & wFile, MsgBoxStyle.Exclamation, "Open project")
             Exit Sub
         End If
-        If Project.SaveFileManager.ShowSaveChangesDialog(CurrentProject(), True) = MsgBoxResult.Cancel Then Exit Sub
-        frmMainObj.LoadProject(wFile)
-        Me.DialogResult = DialogResult.OK
-        Me.Close()
+        If frmMainObj.TrackEditor IsNot Nothing AndAlso Project.SaveFileManager.ShowSaveChangesDialog(frmMainObj.TrackEditor.Project, True) = MsgBoxResult.Cancel Then Exit Sub
+        RunAfterClose(Sub() frmMainObj.LoadProject(wFile))
     End Sub
 
-    Private Function CurrentProject() As Project.ProjectClass
-        If frmMainObj.TrackEditor Is Nothing Then Return Nothing
-        Return frmMainObj.TrackEditor.Project
-    End Function
+    ''' <summary>
+    ''' The page closes first and the main window then makes or opens the project: under Mono a
+    ''' track editor that the main window closes while this dialog is still open stays open.
+    ''' </summary>
+    Private Sub RunAfterClose(ByVal Action As MethodInvoker)
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+        frmMainObj.BeginInvoke(Action)
+    End Sub
 
     Private Sub btnClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnClose.Click
         Me.DialogResult = DialogResult.Cancel

@@ -49,6 +49,8 @@ Partial Public Class frmMain
 
         DebugMenuItem.Visible = False
 
+        TabBottomPanel.TabPages.Remove(tabDebugPage)
+
         ' Renderer and DPI scaling failures are ignored so the form still loads.
         Try
             Me.mainBar.Renderer = New ToolBarRenderer
