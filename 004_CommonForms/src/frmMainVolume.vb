@@ -7,12 +7,16 @@ Partial Public Class frmMainVolume
     Private Sub frmMainVolume_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ClosedTime = System.Environment.TickCount
     End Sub
+    ''' <summary>
+    ''' Closing destroys the slider, which then loses the focus: that second close is skipped, as
+    ''' under Mono it would close the form again inside its own disposal, without end.
+    ''' </summary>
     Private Sub frmMainVolume_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
-        Me.Close()
+        If Not Me.Disposing Then Me.Close()
     End Sub
 
     Private Sub TrackBar1_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.LostFocus
-        Me.Close()
+        If Not Me.Disposing Then Me.Close()
     End Sub
 
     Private Sub TrackBar1_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll

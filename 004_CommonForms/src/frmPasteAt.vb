@@ -71,17 +71,17 @@ Public Class frmPasteAt
 
         For I = 0 To Project.ChannelsOrder.Count - 1
             Dim ChannelRef = Project.Channel(Project.ChannelsOrder.Item(I))
-            If TypeOf ChannelRef Is AudioChannel Then
-                Dim Channel As AudioChannel = CType(ChannelRef, AudioChannel)
+            If TypeOf ChannelRef Is Project.AudioChannel Then
+                Dim Channel As Project.AudioChannel = CType(ChannelRef, Project.AudioChannel)
                 ' Of the audio channels, only those of type Audio are offered as a first channel,
                 ' while every MIDI channel is offered.
-                If Channel.Type = AudioChannel.AudioChannelType.Audio Then ComboBox1.Items.Add(New ComboBoxItem(Channel.ChannelName, Channel.ID))
+                If Channel.Type = Global.Project.AudioChannel.AudioChannelType.Input Then ComboBox1.Items.Add(New ComboBoxItem(Channel.ChannelName, Channel.ID))
                 If Channel.ID = StartChannelID Then
                     StartChannelIDFound = True
                     ComboBox1.Text = Channel.ChannelName
                 End If
-            ElseIf TypeOf ChannelRef Is MidiChannel Then
-                Dim Channel As MidiChannel = CType(ChannelRef, MidiChannel)
+            ElseIf TypeOf ChannelRef Is Project.MidiChannel Then
+                Dim Channel As Project.MidiChannel = CType(ChannelRef, Project.MidiChannel)
                 ComboBox1.Items.Add(New ComboBoxItem(Channel.ChannelName, Channel.ID))
                 If Channel.ID = StartChannelID Then
                     StartChannelIDFound = True
@@ -124,8 +124,8 @@ Public Class frmPasteAt
                 GroupCheck = False
             End If
             For Each ClipItem In ClipGroup.Data
-                If ClipItem.Type = ClipboardStorage_ParentClass.ClipboardType_Enum.Audio Or _
-                ClipItem.Type = ClipboardStorage_ParentClass.ClipboardType_Enum.Midi Then
+                If ClipItem.Type = ClipboardStorage_ParentClass.ClipboardType_Enum.AudioEvents Or _
+                ClipItem.Type = ClipboardStorage_ParentClass.ClipboardType_Enum.MidiEvents Then
                     ' Only the first audio or MIDI item gets an Events node, because of the Exit
                     ' For below.
                     Dim EventNode As TreeNode = GroupNode.Nodes.Add("Events")
@@ -240,7 +240,7 @@ Public Class frmPasteAt
         Dim Item As Object = ListItem.Tag
         ' The tag type decides how the selected tree node's Tag is cast. This relies on the list
         ' having been filled for that same node.
-        If TypeOf Item Is AudioChannel OrElse TypeOf Item Is MidiChannel Then
+        If TypeOf Item Is Project.AudioChannel OrElse TypeOf Item Is Project.MidiChannel Then
             ChangeGroupDestChannel(CType(TreeView1.SelectedNode.Tag, ClipboardManager.ClipGroup), Item)
             UpdateView()
         ElseIf TypeOf Item Is AutomationClass Then
@@ -272,12 +272,12 @@ Public Class frmPasteAt
     ''' group is then unmapped. Group.Paste itself is left unchanged here.
     ''' </summary>
     Private Sub ChangeGroupDestChannel(ByVal Group As ClipboardManager.ClipGroup, ByVal DestChannel As Object)
-        Dim Channel_Audio As AudioChannel = Nothing
-        Dim Channel_Midi As MidiChannel = Nothing
+        Dim Channel_Audio As Project.AudioChannel = Nothing
+        Dim Channel_Midi As Project.MidiChannel = Nothing
         Dim DestID As Long
 
-        If TypeOf DestChannel Is AudioChannel Then
-            Channel_Audio = CType(DestChannel, AudioChannel)
+        If TypeOf DestChannel Is Project.AudioChannel Then
+            Channel_Audio = CType(DestChannel, Project.AudioChannel)
             If util_DestChannelIsAlreadyMapped(Channel_Audio.ID) Then
                 If MsgBox("Channel already mapped. Change current settings ?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Easy audio mixer") = MsgBoxResult.No Then
                     Exit Sub
@@ -286,7 +286,7 @@ Public Class frmPasteAt
             End If
             DestID = Channel_Audio.ID
         Else
-            Channel_Midi = CType(DestChannel, MidiChannel)
+            Channel_Midi = CType(DestChannel, Project.MidiChannel)
             If util_DestChannelIsAlreadyMapped(Channel_Midi.ID) Then
                 If MsgBox("Channel already mapped. Change current settings ?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Easy audio mixer") = MsgBoxResult.No Then
                     Exit Sub
@@ -377,10 +377,10 @@ Public Class frmPasteAt
         Dim TargetChannelAutomationList As List(Of AutomationClass)
         If DestChannelID = -1 Then Exit Sub
         Dim ChannelRef As Object = Project.Channel(DestChannelID)
-        If TypeOf ChannelRef Is MidiChannel Then
-            TargetChannelAutomationList = CType(ChannelRef, MidiChannel).Automation
-        ElseIf TypeOf ChannelRef Is AudioChannel Then
-            TargetChannelAutomationList = CType(ChannelRef, AudioChannel).Automation
+        If TypeOf ChannelRef Is Project.MidiChannel Then
+            TargetChannelAutomationList = CType(ChannelRef, Project.MidiChannel).Automation
+        ElseIf TypeOf ChannelRef Is Project.AudioChannel Then
+            TargetChannelAutomationList = CType(ChannelRef, Project.AudioChannel).Automation
         Else
             Exit Sub
         End If
@@ -437,7 +437,7 @@ Public Class frmPasteAt
             ' Events need a mapped group whose channel kind matches the event kind, otherwise the
             ' item is switched off.
             If Group.DestChannelID > 0 Then
-                If TypeOf Project.Channel(Group.DestChannelID) Is AudioChannel Then
+                If TypeOf Project.Channel(Group.DestChannelID) Is Project.AudioChannel Then
                     EnableGroupForSingleClip(Group)
                     Item.Paste = True
                 Else
@@ -451,7 +451,7 @@ Public Class frmPasteAt
             Dim Group As ClipboardManager.ClipGroup = CType(TreeView1.SelectedNode.Parent.Tag, ClipboardManager.ClipGroup)
             Dim Item As ClipboardStorage_ParentClass = CType(SelectedItem, ClipboardStorage_ParentClass)
             If Group.DestChannelID > 0 Then
-                If TypeOf Project.Channel(Group.DestChannelID) Is MidiChannel Then
+                If TypeOf Project.Channel(Group.DestChannelID) Is Project.MidiChannel Then
                     EnableGroupForSingleClip(Group)
                     Item.Paste = True
                 Else
