@@ -263,7 +263,7 @@ Public Class GFControlClass
             If Children(i).Visible AndAlso Children(i).Global_MouseDown(sender, e) Then Return True
         Next
         If Not Enabled Then Return True
-        HandlingMouseDown = True
+        HandlingMouseDown = (e.Button = MouseButtons.Left)
         HasFocus = True
         RaiseEvent GotFocus(Me)
         Handler_MouseDown(sender, e)
