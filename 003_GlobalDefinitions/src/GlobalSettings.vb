@@ -221,6 +221,20 @@ Public Class GFEnvironment
   ''' </summary>
   Public Shared Function IsLAMEPresent() As Boolean
     If LamePrevResult.HasValue = False Then
+      ' Where lame_enc.dll can't be (Unix), the MP3 export's Mp3Encoder.exe stand-in hands on to the
+      ' lame program: the encoder is present when lame runs.
+      If Environment.OSVersion.Platform = PlatformID.Unix Then
+        Try
+          With Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("lame", "--version") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            .StandardOutput.ReadToEnd()
+            .WaitForExit()
+            LamePrevResult = (.ExitCode = 0)
+          End With
+        Catch ex As Exception
+          LamePrevResult = False
+        End Try
+        Return CBool(LamePrevResult)
+      End If
       Dim LameLib As IntPtr = LoadLibrary("lame_enc.dll")
       If LameLib = IntPtr.Zero Then
         LamePrevResult = False

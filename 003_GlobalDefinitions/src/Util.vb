@@ -48,6 +48,9 @@ Public Class Util
         If RelativePath = FilePath And WarnAbsolutePath = True Then
             Throw New System.Exception("Absolute path passed: " & RelativePath)
         End If
+        ' Written as the system writes paths: a program started from it (VideoTools, MP4 Encoder,
+        ' VstTester) finds its libraries in the folder before the last separator.
+        If FilePath <> RelativePath Then FilePath = IO.Path.GetFullPath(FilePath)
 
         Return FilePath
     End Function

@@ -74,8 +74,8 @@ Public Class GlobalDefinitionsTests
 
     <Fact>
     Public Sub PlaceholdersBecomeFolders()
-        Assert.Equal(My.Application.Info.DirectoryPath & "\Icons", Util.GetAbsolutePath(GlobalSettings.IconPath, True))
-        Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\x",
+        Assert.Equal(IO.Path.Combine(My.Application.Info.DirectoryPath, "Icons"), Util.GetAbsolutePath(GlobalSettings.IconPath, True))
+        Assert.Equal(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "x"),
                      Util.GetAbsolutePath("{mydocuments}\x", True))
         Assert.Equal("/abs/x", Util.GetAbsolutePath("/abs/x", False))
         Assert.Throws(Of Exception)(Function() Util.GetAbsolutePath("/abs/x", True))
@@ -91,8 +91,8 @@ Public Class GlobalDefinitionsTests
     End Sub
 
     <Fact>
-    Public Sub AACEncoderIsPresentWhenFfmpegEncodesIt()
+    Public Sub EncodersArePresentWhenFfmpegAndLameRun()
         Assert.True(GFEnvironment.IsAACEncoderPresent())
-        Assert.False(GFEnvironment.IsLAMEPresent())
+        Assert.True(GFEnvironment.IsLAMEPresent())
     End Sub
 End Class

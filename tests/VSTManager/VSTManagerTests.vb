@@ -23,7 +23,6 @@ Public Class VSTManagerTests
         File.Copy(Path.Combine(wOut, "VSTPlugins", "StandInGain.dll"), wPlugin)
         GlobalSettings.Engine = New GlobalSettings.EngineSettings
         GlobalSettings.Engine.VSTPaths.Add(wPlugins)
-        GlobalSettings.VSTTesterPath = Path.Combine(wOut, "VstTester.exe")
         Vsts.VSTList = New List(Of Vsts.VstInfo)
         Manager.VSTList = Vsts.VSTList
         Manager.VstFXContextMenu.MenuItems.Clear()
