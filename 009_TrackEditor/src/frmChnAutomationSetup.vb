@@ -128,7 +128,11 @@ Public Class frmChnAutomationSetup
         undoState.UndoType = BriteRel.UndoStateTypeENUM.Automation
         undoState.SaveState(Project, ChannelID)
         undo.States.Add(undoState)
+        ' The list is not rebuilt for this undo entry (Project_UpdateUndoRedoList): the item being
+        ' checked must stay in it until ItemCheck returns.
+        AllowItemChecked_Event = False
         Project.Undo.AddUndo(undo)
+        AllowItemChecked_Event = True
 
         ' Unchecked gives False, while Checked and Indeterminate give True.
         Aut.Visible = CBool(e.NewValue)
@@ -309,7 +313,7 @@ Public Class frmChnAutomationSetup
     ''' Undo and redo replace automation objects, so the rows are rebuilt from the restored list.
     ''' </summary>
     Private Sub Project_UpdateUndoRedoList() Handles Project.UpdateUndoRedoList
-        UpdateAutomationList()
+        If AllowItemChecked_Event Then UpdateAutomationList()
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click

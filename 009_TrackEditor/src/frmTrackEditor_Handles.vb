@@ -398,7 +398,7 @@ Partial Public Class frmTrackEditor
         If (chn.TrackEventsCtrl.AutomationEditable = True) And (chn.TrackEventsCtrl.AutomationVisible = True) Then
             For Each Auto In chn.TrackEventsCtrl.Automation
                 If wProject.Edit.Automation.AutomationHasSelectedPoints(Auto) = True Then
-                    Dim wEventsObj As AudioEngine.iEventsCommonFunctions = Auto
+                    Dim wEventsObj As AudioEngine.AutomationClass = Auto
                     Dim wState As New Project.UndoState.AutomationEvents
                     wState.AutomationID = Auto.ID
                     wState.SaveState(wProject, chn.ID)
