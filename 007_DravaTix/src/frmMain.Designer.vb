@@ -300,7 +300,6 @@ Partial Class frmMain
         Me.TabPageChannel = New System.Windows.Forms.TabPage()
         Me.Panel_ChannelPropertes = New System.Windows.Forms.Panel()
         Me.lblChannelName = New System.Windows.Forms.Label()
-        Me.Label4 = New System.Windows.Forms.Label()
         Me.CtrlVolume = New DravaTix.ControlVolume()
         Me.lblVolumeValue = New System.Windows.Forms.Label()
         Me.Label5 = New System.Windows.Forms.Label()
@@ -712,7 +711,6 @@ Partial Class frmMain
         Me.TabPageChannel.Name = "TabPageChannel"
         Me.TabPageChannel.Text = "Channel"
         Me.Panel_ChannelPropertes.Controls.Add(Me.lblChannelName)
-        Me.Panel_ChannelPropertes.Controls.Add(Me.Label4)
         Me.Panel_ChannelPropertes.Controls.Add(Me.CtrlVolume)
         Me.Panel_ChannelPropertes.Controls.Add(Me.lblVolumeValue)
         Me.Panel_ChannelPropertes.Controls.Add(Me.Label5)
@@ -731,53 +729,50 @@ Partial Class frmMain
         Me.lblChannelName.Location = New System.Drawing.Point(8, 6)
         Me.lblChannelName.Name = "lblChannelName"
         Me.lblChannelName.Size = New System.Drawing.Size(230, 20)
-        Me.Label4.AutoSize = True
-        Me.Label4.Location = New System.Drawing.Point(8, 38)
-        Me.Label4.Name = "Label4"
-        Me.Label4.Text = "Volume"
-        Me.CtrlVolume.Location = New System.Drawing.Point(60, 34)
+        Me.CtrlVolume.Location = New System.Drawing.Point(10, 32)
         Me.CtrlVolume.Maximum = 6
         Me.CtrlVolume.Minimum = -60
         Me.CtrlVolume.Name = "CtrlVolume"
-        Me.CtrlVolume.Size = New System.Drawing.Size(120, 22)
-        Me.lblVolumeValue.Location = New System.Drawing.Point(184, 38)
+        Me.CtrlVolume.Size = New System.Drawing.Size(36, 160)
+        Me.lblVolumeValue.Location = New System.Drawing.Point(2, 194)
         Me.lblVolumeValue.Name = "lblVolumeValue"
-        Me.lblVolumeValue.Size = New System.Drawing.Size(60, 16)
+        Me.lblVolumeValue.Size = New System.Drawing.Size(56, 16)
         Me.lblVolumeValue.Text = "0.0 dB"
+        Me.lblVolumeValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.Label5.AutoSize = True
-        Me.Label5.Location = New System.Drawing.Point(8, 72)
+        Me.Label5.Location = New System.Drawing.Point(60, 38)
         Me.Label5.Name = "Label5"
         Me.Label5.Text = "Pan"
         Me.TrkBarPan.AutoSize = False
         Me.TrkBarPan.LargeChange = 10
-        Me.TrkBarPan.Location = New System.Drawing.Point(56, 66)
+        Me.TrkBarPan.Location = New System.Drawing.Point(90, 32)
         Me.TrkBarPan.Maximum = 200
         Me.TrkBarPan.Name = "TrkBarPan"
-        Me.TrkBarPan.Size = New System.Drawing.Size(130, 30)
+        Me.TrkBarPan.Size = New System.Drawing.Size(150, 30)
         Me.TrkBarPan.TickFrequency = 50
         Me.TrkBarPan.Value = 100
-        Me.btnMute.Location = New System.Drawing.Point(8, 104)
+        Me.btnMute.Location = New System.Drawing.Point(60, 72)
         Me.btnMute.Name = "btnMute"
-        Me.btnMute.Size = New System.Drawing.Size(70, 26)
+        Me.btnMute.Size = New System.Drawing.Size(56, 26)
         Me.btnMute.Text = "Mute"
-        Me.btnSolo.Location = New System.Drawing.Point(84, 104)
+        Me.btnSolo.Location = New System.Drawing.Point(120, 72)
         Me.btnSolo.Name = "btnSolo"
-        Me.btnSolo.Size = New System.Drawing.Size(70, 26)
+        Me.btnSolo.Size = New System.Drawing.Size(56, 26)
         Me.btnSolo.Text = "Solo"
-        Me.btnRecReady.Location = New System.Drawing.Point(160, 104)
+        Me.btnRecReady.Location = New System.Drawing.Point(180, 72)
         Me.btnRecReady.Name = "btnRecReady"
-        Me.btnRecReady.Size = New System.Drawing.Size(78, 26)
+        Me.btnRecReady.Size = New System.Drawing.Size(62, 26)
         Me.btnRecReady.Tag = ""
-        Me.btnRecReady.Text = "Rec ready"
+        Me.btnRecReady.Text = "Rec"
         Me.lblVoiceRemoval.AutoSize = True
-        Me.lblVoiceRemoval.Location = New System.Drawing.Point(8, 146)
+        Me.lblVoiceRemoval.Location = New System.Drawing.Point(60, 112)
         Me.lblVoiceRemoval.Name = "lblVoiceRemoval"
         Me.lblVoiceRemoval.Text = "Voice removal"
         Me.TrkBarVoiceRemoval.AutoSize = False
-        Me.TrkBarVoiceRemoval.Location = New System.Drawing.Point(96, 140)
+        Me.TrkBarVoiceRemoval.Location = New System.Drawing.Point(60, 130)
         Me.TrkBarVoiceRemoval.Maximum = 100
         Me.TrkBarVoiceRemoval.Name = "TrkBarVoiceRemoval"
-        Me.TrkBarVoiceRemoval.Size = New System.Drawing.Size(142, 30)
+        Me.TrkBarVoiceRemoval.Size = New System.Drawing.Size(182, 30)
         Me.TrkBarVoiceRemoval.TickFrequency = 25
         Me.TabControl2.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.TabControl2.Controls.Add(Me.TabPage1)
