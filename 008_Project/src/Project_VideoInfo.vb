@@ -164,7 +164,8 @@ Public Class Project_VideoInfo
             FirstTime = True
             For i = 0 To TotalSnapshots
                 Try
-                    wImage(i) = Image.FromFile(path & FilePrefix & i & ".jpg")
+                    ' The full path gives the system's separators: GDI+ opens the file itself.
+                    wImage(i) = Image.FromFile(IO.Path.GetFullPath(path & FilePrefix & i & ".jpg"))
                     If FirstTime Then
                         wSnapshotOriginalWidth = wImage(i).Width
                         wSnapshotOriginalHeight = wImage(i).Height

@@ -246,6 +246,10 @@ Partial Public Class frmTrackEditor
                 Me.VideoBar_CacheBitmap = Nothing
 
             Case Project_VideoInfo.MessagesEnum.VideoChanged
+                ' The project sends this one message for a video added, removed or restored by
+                ' undo, so the bar is laid out again and its strip rebuilt from the new snapshots.
+                Me.VideoBar_CacheBitmap = Nothing
+                wProject_VideoObjectMessage(Sender, Project_VideoInfo.MessagesEnum.VideoBarChanged, Nothing)
                 ' Any open preview is closed before a new one is made. An empty file path leaves
                 ' no preview at all.
                 If Me.wfrmVideo IsNot Nothing Then

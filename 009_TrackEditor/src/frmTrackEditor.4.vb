@@ -234,10 +234,10 @@ ResizeLeftOrRight:
     Private Sub wProject_UpdateTracksView(ByVal Sender As Object) Handles wProject.UpdateTracksView
         Do
             For Each Channel As ChannelData In Me.Channels
-                Dim Remove As Boolean = False
-                ' Only channels listed in ChannelsOrder and marked not visible are removed. A
-                ' channel missing from ChannelsOrder stays. If an ID appears twice, the last match
-                ' decides.
+                ' Channels the project no longer holds (removed outside the editor, e.g. with the
+                ' video) are removed, and so are listed channels marked not visible. If an ID
+                ' appears twice, the last match decides.
+                Dim Remove As Boolean = Not wProject.ChannelsOrder.Contains(Channel.ID)
                 For Each CID As Long In wProject.ChannelsOrder
                     If Channel.ID = CID Then
                         Remove = Not wProject.Channel(CID).Visible
