@@ -21,7 +21,9 @@ Public Class frmDialogEX
             Dlg.TextBox1.Text = Text
             ' The buttons and the check box are anchored to the bottom, so they follow the form as
             ' it grows around the text.
-            Dlg.TextBox1.Size = TextRenderer.MeasureText(Text, Dlg.TextBox1.Font) + New Size(8, 8)
+            Using g As Graphics = Dlg.TextBox1.CreateGraphics()
+                Dlg.TextBox1.Size = Size.Ceiling(g.MeasureString(Text, Dlg.TextBox1.Font)) + New Size(12, 8)
+            End Using
             Dlg.ClientSize = New Size(Math.Max(Dlg.ClientSize.Width, Dlg.TextBox1.Right + 5), Dlg.TextBox1.Bottom + 37)
             Dlg.Cancel_Button.Visible = Not OKOnly
             If TTS Then TTS_Class.NotifyAsync(Text)

@@ -110,6 +110,8 @@ Public Class frmEAMConfig
             Next
         Else
             ListBox2.Items.Clear()
+            ' The engine lists the DirectShow devices only when it starts in that mode.
+            If AudioEngine.AE_WDM.WDM_OutputDeviceList Is Nothing Then AudioEngine.AE_WDM.LoadDeviceList()
             For Each deviceName As String In AudioEngine.AE_WDM.WDM_OutputDeviceList
                 ListBox2.Items.Add(deviceName)
                 If AudioEngine.AE_WDM.WDMSettings.DeviceName = deviceName Then

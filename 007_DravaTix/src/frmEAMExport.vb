@@ -62,7 +62,9 @@ Public Class frmEAMExport
                     Dim ModifiedOneCtrl As Boolean = False
                     Dim cr As Rectangle = ctrl.ClientRectangle
                     cr.Offset(ctrl.Left, ctrl.Top)
-                    For i As Integer = 0 To Me.Controls.Count - 1
+                    For i As Integer = 0 To Me.pnlOptions.Controls.Count - 1
+                        ' Each move shortens the panel's list, so the scan ends at its new end.
+                        If i >= Me.pnlOptions.Controls.Count Then Exit For
                         Dim wControl As Control = Me.pnlOptions.Controls.Item(i)
                         Dim wRect As Rectangle = wControl.ClientRectangle()
                         wRect.Offset(wControl.Location)

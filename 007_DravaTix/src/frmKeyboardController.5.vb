@@ -675,6 +675,9 @@ Loop1:
         ' The menu item's Tag holds the target button's Name, not the button itself.
         Dim Btn As CtrlButtonEx1 = FindControl(mnu.Tag, Me)
         If Btn Is Nothing = False Then
+            ' As for the plain-key shortcuts, the button's tab is brought to the front first, since
+            ' PerformClick does nothing for a button that cannot be selected.
+            If TypeOf (Btn.Parent) Is TabPage Then Me.TabControl1.SelectedTab = Btn.Parent
             Btn.PerformClick()
         Else
             Beep()
