@@ -250,23 +250,39 @@ Public Class CommonFormsTests
     End Sub
 
     <Fact>
-    Public Sub AddVideoFileHandsItsFileAndAudioOnlyChoiceToTheProject()
-        Dim p As ProjectClass = NewProject("video")
+    Public Sub AddVideoDialogsHandTheirFileAndAudioOnlyChoiceToTheProject()
         Dim Video As String = Path.Combine(Folder, "clip.mp4")
-        Dim Make As Process = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=10:duration=3 -f lavfi -i sine=duration=3 -shortest -pix_fmt yuv420p """ & Video & """") With {.UseShellExecute = False})
-        Make.WaitForExit()
-        Dim f As New frmAddVideoFile
-        f.Show()
-        Ctl(Of TextBox)(f, "txtFile").Text = Video
-        f.chkAudioOnly.Checked = True
-        Ctl(Of Button)(f, "OK_Button").PerformClick()
-        Assert.Equal(DialogResult.OK, f.DialogResult)
-        ' What the main form does with the answer: the video's sound goes on a new first channel.
-        Assert.True(p.Util.AddVideoFile(f.SelectedVideoFile, f.chkAudioOnly.Checked, Nothing))
-        Assert.False(p.Video.HasVideoFile)
-        Dim Chn As AudioChannel = p.AudioChannel(p.ChannelsOrder(0))
-        Assert.Equal("Video", Chn.ChannelName)
-        Assert.InRange(Chn.AudioEngineEvents.EventsList.Single().LengthMS, 2900, 3100)
+        Directory.CreateDirectory(Folder)
+        Process.Start(New ProcessStartInfo("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=10:duration=3 -f lavfi -i sine=duration=3 -shortest -pix_fmt yuv420p """ & Video & """") With {.UseShellExecute = False}).WaitForExit()
+        Dim p As ProjectClass = NewProject("video")
+        For Each AudioOnly As Boolean In {True, False}
+            Dim File As String, Only As Boolean
+            If AudioOnly Then
+                ' The plain dialog, taken when Media Foundation is not ready.
+                Dim f As New frmAddVideoFile
+                f.Show()
+                Ctl(Of TextBox)(f, "txtFile").Text = Video
+                f.chkAudioOnly.Checked = True
+                Ctl(Of Button)(f, "OK_Button").PerformClick()
+                Assert.Equal(DialogResult.OK, f.DialogResult)
+                File = f.SelectedVideoFile : Only = f.chkAudioOnly.Checked
+            Else
+                ' The previewing dialog, loaded with the file the main form's file picker chose.
+                Dim f As New frmAddVideoFileWMF
+                Assert.True(f.LoadFile(Video))
+                f.Show()
+                Ctl(Of Button)(f, "OK_Button").PerformClick()
+                Assert.Equal(DialogResult.OK, f.DialogResult)
+                File = f.SelectedFile : Only = f.chkAudioOnly.Checked
+            End If
+            ' What the main form does with the answer: the sound goes on a new first channel.
+            Assert.True(p.Util.AddVideoFile(File, Only, Nothing))
+            Assert.Equal(Not AudioOnly, p.Video.HasVideoFile)
+            If Not AudioOnly Then Assert.Equal(Video, p.Video.VideoFile)
+            Dim Chn As AudioChannel = p.AudioChannel(p.ChannelsOrder(0))
+            Assert.Equal("Video", Chn.ChannelName)
+            Assert.InRange(Chn.AudioEngineEvents.EventsList.Single().LengthMS, 2900, 3100)
+        Next
     End Sub
 
     <Fact>
