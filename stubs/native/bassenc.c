@@ -81,8 +81,9 @@ BASSDEF DWORD BASS_Encode_StartACMFile(DWORD handle, const WAVEFORMATEX *form, D
         stub_set_error(BASS_ERROR_NOTAVAIL);
         return 0;
     }
-    FILE *f = file ? fopen(file, "wb") : NULL;
-    if (!f && file && strchr(file, '\\')) {
+    /* A Windows path's "\" is a folder separator here too, never part of a new file's name. */
+    FILE *f = NULL;
+    if (file) {
         char *p = strdup(file);
         for (char *c = p; *c; c++) if (*c == '\\') *c = '/';
         f = fopen(p, "wb");

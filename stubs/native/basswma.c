@@ -34,11 +34,9 @@ BASSDEF DWORD BASS_WMA_EncodeOpenFile(DWORD freq, DWORD chans, DWORD flags, DWOR
         return 0;
     }
     char *path = strdup(file ? file : "");
+    /* A Windows path's "\" is a folder separator here too, never part of a new file's name. */
+    for (char *c = path; *c; c++) if (*c == '\\') *c = '/';
     int fd = open(path, O_WRONLY | O_CREAT | O_TRUNC, 0644);
-    if (fd < 0 && strchr(path, '\\')) {
-        for (char *c = path; *c; c++) if (*c == '\\') *c = '/';
-        fd = open(path, O_WRONLY | O_CREAT | O_TRUNC, 0644);
-    }
     if (fd < 0) { free(path); stub_set_error(BASS_ERROR_CREATE); return 0; }
     close(fd);
 
