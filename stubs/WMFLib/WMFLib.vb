@@ -101,6 +101,11 @@ Public Class wmfPlayer
         PlayTimer.Stop()
     End Sub
 
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then PlayTimer.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+
     Private Sub PlayTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles PlayTimer.Tick
         wPositionSecs = wPlayStartSecs + wPlayClock.Elapsed.TotalSeconds
         If wPositionSecs >= wLengthSecs Then wPositionSecs = wLengthSecs : PlayTimer.Stop()
