@@ -100,6 +100,9 @@ Public Class AudioChannel
         ReDim PanAuto(BufferSize_Samples * 2)
         Out_PreFader.Init(StartSampleN, BufferSize_Samples, EngineSampleRate, False)
         LastRequestedSample = -1
+        ' Each run's takes draw from an empty snapshot (the track editor hands data left in it to
+        ' the run's previous take).
+        RecordingSnapshot.ResetDataCounter(StartSampleN)
         For Each A In AutomationObjs
             A.Init(StartSampleN)
         Next
@@ -298,7 +301,8 @@ Public Class AudioChannel
                     SumR += Math.Abs(Src(i + RightStart))
                     Counted += 1
                     If Counted = PerValue Then
-                        If wTotalData + 2 > SnapshotData.Length Then ReDim Preserve SnapshotData(SnapshotData.Length * 2 - 1)
+                        ' One slot beyond TotalData stays in the array: RecWavesnapshot.SafeData reads index TotalData.
+                        If wTotalData + 2 >= SnapshotData.Length Then ReDim Preserve SnapshotData(SnapshotData.Length * 2 - 1)
                         SnapshotData(wTotalData) = ToLevel(SumL / Counted)
                         SnapshotData(wTotalData + 1) = ToLevel(SumR / Counted)
                         wTotalData += 2

@@ -233,6 +233,8 @@ Partial Public Class frmMain
                     HasInput = True
                 End If
             Next
+            ' A stereo pair's joined name, as frmChooseInput stores it, names an existing input too.
+            If ProjectOBJ.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput) <> -1 Then HasInput = True
 
             'In case not, choose first input
             If HasInput = False Then
