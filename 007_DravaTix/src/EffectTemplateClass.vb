@@ -32,8 +32,8 @@ Public Class EffectTemplateClass
     ''' </summary>
     <XmlIgnore()> Public ReadOnly Property RelativePath() As String
         Get
-            Dim wRoot As String = Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath, False) & "\"
-            Return Replace(Path & "\" & Name, wRoot, "", 1, 1, CompareMethod.Text)
+            Dim wRoot As String = Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False)
+            Return Replace(IO.Path.GetFullPath(Path & "\" & Name), wRoot, "", 1, 1, CompareMethod.Text)
         End Get
     End Property
 
@@ -139,7 +139,7 @@ Public Class EffectTemplateList
     Private Shared Templates As New Dictionary(Of String, EffectTemplateClass)
 
     Public Shared Function GetEffectOBJ(ByVal FilePath As String) As EffectTemplateClass
-        Dim Key As String = LCase(FilePath)
+        Dim Key As String = LCase(IO.Path.GetFullPath(FilePath))
         If Templates.ContainsKey(Key) Then Return Templates(Key)
         Dim wObj As Object = New EffectTemplateClass
         Util.DeSerializeOBJ_FromFile(FilePath, wObj)
@@ -151,7 +151,7 @@ Public Class EffectTemplateList
     End Function
 
     Public Shared Sub SetEffectOBJ(ByVal FilePath As String, ByVal Template As EffectTemplateClass)
-        Templates(LCase(FilePath)) = Template
+        Templates(LCase(IO.Path.GetFullPath(FilePath))) = Template
     End Sub
 
 End Class

@@ -62,9 +62,11 @@ Public Class FXTreeviewUtil
         For Each wFile As String In FilteredList
             Dim wDir As String = Replace(IO.Path.GetDirectoryName(wFile), Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False), "")
             'ajout d'un "\" pour les deux cas suivants : dir = <cur dir>	 ou	 dir <> <repertoire de base>
-            If (StrComp(IO.Path.GetDirectoryName(wFile) & "\", Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False), CompareMethod.Text) = 0) Then
+            If (StrComp(IO.Path.GetDirectoryName(wFile) & IO.Path.DirectorySeparatorChar, Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False), CompareMethod.Text) = 0) Then
                 wDir = ""  'just root of Templates dir
             End If
+            ' Folder keys and nodes are split on "\", whatever separator the system's paths use.
+            wDir = Replace(wDir, IO.Path.DirectorySeparatorChar, "\")
 
             ' Curdir caches the last folder, so consecutive files of one folder skip the lookup.
             ' Keys are compared ignoring case.
@@ -142,7 +144,7 @@ Public Class FXTreeviewUtil
         With FxTreeView.SelectedNode
             If .Tag IsNot Nothing Then 'effect selected
                 Dim wret As String = CStr(.Tag)
-                wret = Replace(wret, Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath, False) & "\", "", 1, -1, CompareMethod.Text)
+                wret = Replace(wret, Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\", False), "", 1, -1, CompareMethod.Text)
                 ' A preset in the root gives "\Bright" because its directory part is empty.
                 Return IO.Path.GetDirectoryName(wret) & "\" & IO.Path.GetFileNameWithoutExtension(wret)
             Else
@@ -258,9 +260,9 @@ Public Class FXTreeviewUtil
         ReplaceNodesImages(3, 2, FxTreeView.Nodes) 'searh existing nodes with  type = template used = yellow) -> replace to as free.
 
         If wChn Is Nothing OrElse wChn.FxTemplate = "" Then GoTo KoSection
-        Dim wFXPath As String = Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath, False) & "\"
-        ' This must match the absolute Tag paths built by UpdateEffectsTreeView.
-        wFXPath = wFXPath & wChn.FxTemplate & ".xml"
+        ' This must match the absolute Tag paths built by UpdateEffectsTreeView, written as the
+        ' system writes paths.
+        Dim wFXPath As String = Util.GetAbsolutePath(GlobalSettings.EffectsTemplatePath & "\" & wChn.FxTemplate & ".xml", False)
         Dim wSearchResult As TreeNode = FXTreeviewUtil.GetChannelTemplate_TreeItem(Project, wFXPath, FxTreeView)
         If wSearchResult Is Nothing Then GoTo KoSection 'no template found
 

@@ -92,7 +92,9 @@ Partial Public Class frmMain
 
     Private Sub btnLockFX_Click(sender As System.Object, e As System.EventArgs) Handles btnLockFX.Click
         If ProjectOBJ Is Nothing Then Return
-
+        ' While locked, a double-click in the templates tree loads nothing (FxTreeView_DoubleClick).
+        FxAllowSelect = Not FxAllowSelect
+        lblLocked.Visible = Not FxAllowSelect
     End Sub
 
 

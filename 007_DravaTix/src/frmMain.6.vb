@@ -214,6 +214,31 @@ Partial Public Class frmMain
         ' "-03.0dB".
         GLabel.Text = Format(Value, "00.0") & "dB"
 
+        ' The gain goes to that band of every selected clip's EQ; the band is the gain label's digit.
+        If ProjectOBJ Is Nothing Then Exit Sub
+        Dim Band As Integer = CInt(Microsoft.VisualBasic.Right(CStr(GLabel.Tag), 1))
+        Dim SelectedIDs As List(Of Long) = Nothing
+        TrackEditor.ProjectHasSelectedAudioClips(SelectedIDs)
+        For Each ID As Long In SelectedIDs
+            Dim ChnID As Long
+            Dim wEvent = CType(ProjectOBJ.Util.FindEvent(ID, ChnID, True), AudioEngine.WaveEventClass)
+            CallByName(wEvent.FXSettings, "Band" & Band & "Gain", CallType.Let, Value)
+        Next
+
+    End Sub
+    ''' <summary>
+    ''' The bars and gain labels show the clip's EQ gains; with no single clip selected, 0 dB.
+    ''' </summary>
+    Private Sub UpdateClipEQBars(wEvent As AudioEngine.WaveEventClass)
+        For Each C As Control In PanelClipEQ.Controls
+            ' Only bars linked to their gain label by InitClipFreqPanel.
+            If Not TypeOf C.Tag Is Label Then Continue For
+            Dim GLabel As Label = DirectCast(C.Tag, Label)
+            Dim Gain As Double = 0
+            If wEvent IsNot Nothing Then Gain = wEvent.FXSettings.BandGain(CInt(Microsoft.VisualBasic.Right(CStr(GLabel.Tag), 1)))
+            DirectCast(C, VScrollBar).Value = CInt(120 - Gain * 10)
+            GLabel.Text = Format(Gain, "00.0") & "dB"
+        Next
     End Sub
     Private Function UpdateClipTab() As Boolean
 
@@ -238,6 +263,7 @@ Partial Public Class frmMain
             ' Clearing the WithEvents field stops bypass events from the previously selected clip.
             FXListHandler = Nothing
             UpdateClipFXList(Nothing)
+            UpdateClipEQBars(Nothing)
             UpdateClipGain()
             UpdateClipMuteCheckbox()
             UpdateClipFadeValues()
@@ -252,6 +278,7 @@ Partial Public Class frmMain
             FXListHandler = Nothing
             FXListHandler = New FXList_HandlerClass(SingleSelectedClip)
             UpdateClipFXList(SingleSelectedClip)
+            UpdateClipEQBars(SingleSelectedClip)
             UpdateClipGain()
             UpdateClipMuteCheckbox()
             UpdateClipFadeValues()

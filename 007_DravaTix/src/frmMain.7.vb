@@ -580,8 +580,9 @@ Partial Public Class frmMain
             ' FixBound keeps the position within 0 and the scrollbar's Maximum before it becomes
             ' the Value.
             TrackEditor.HScrollBar1.Value = FixBound(item.BeatPos, 0, TrackEditor.HScrollBar1.Maximum)
-            ProjectOBJ.Cursor.SetPosition(item.BeatPos)
         End If
+        ' The cursor goes to the clip also when the whole project fits the view (no scrolling).
+        ProjectOBJ.Cursor.SetPosition(item.BeatPos)
     End Sub
 
 
