@@ -471,6 +471,9 @@ Partial Public Class AudioChannelController
         Static LastClickY As Integer = 0
         Dim LastClickRectangle As Rectangle
 
+        ' The container ends a press it loses focus during (a dialog opened by the double-click)
+        ' without event arguments.
+        If e Is Nothing Then Exit Sub
         If e.Button = Windows.Forms.MouseButtons.Left Then
 
             ' The double-click is detected by hand: the second click must come within the system

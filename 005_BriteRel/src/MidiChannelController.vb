@@ -230,6 +230,9 @@ Partial Public Class MidiChannelController
         ' These Static values persist between calls. Because the title-bar path calls into this
         ' method, label clicks and title-bar clicks share one double-click timer and position.
         Static DoubleClickTime As Integer = 0, mousex As Integer = 0, mousey As Integer = 0
+        ' The container ends a press it loses focus during (a dialog opened by the double-click)
+        ' without event arguments.
+        If e Is Nothing Then Exit Sub
         If e.Button = Windows.Forms.MouseButtons.Left Then
 
             ' A second left click counts as a double click only if it lands within

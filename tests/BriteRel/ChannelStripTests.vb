@@ -71,6 +71,15 @@ Public Class ChannelStripTests
     End Sub
 
     <Fact>
+    Public Sub Losing_the_focus_during_a_press_on_the_title_ends_the_press_quietly()
+        ' As when the double-click's rename box opens before the release.
+        Dim Title As GFLabel = TestContainer.FindAll(Of GFLabel)(Strip).Find(Function(l) l.Text = "Guitar")
+        C.Press(Title.Rect.X + 5, Title.Rect.Y + 5)
+        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(C, {EventArgs.Empty})
+        Assert.False(Title.HandlingMouseDown)
+    End Sub
+
+    <Fact>
     Public Sub Dragging_the_title_starts_a_move_and_the_bottom_edge_a_resize()
         Dim Moves, Resizes As Integer
         AddHandler Strip.BeginVerticalMove, Sub(s, e) Moves += 1
