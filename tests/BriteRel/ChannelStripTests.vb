@@ -111,7 +111,8 @@ Public Class ChannelStripTests
         Dim Panel As GFInsertPanel = Find(Of GFInsertPanel)()
         C.ClickAt(Panel.Rect.X + 8, Panel.Rect.Y + 9)
         Assert.True(Ch.Inserts(0).Bypass)
-        Assert.Contains("Insert bypass status|FxList|0|100", Ch.UndoCalls)
+        ' The caption is the program's setting (the main program names inserts "Effect").
+        Assert.Contains(BriteRel.Settings.InsertCaption & " bypass status|FxList|0|100", Ch.UndoCalls)
 
         C.Press(Panel.Rect.X + 40, Panel.Rect.Y + 27)
         C.MoveTo(Panel.Rect.X + 40, Panel.Rect.Y + 2, MouseButtons.Left)
@@ -119,7 +120,7 @@ Public Class ChannelStripTests
         Assert.Equal(0, Ch.Inserts(1).InsertNumber)
         Assert.Equal(1, Ch.Inserts(0).InsertNumber)
         Assert.Equal("EQ", Panel.InsertList(0).Name)
-        Assert.Contains("Insert order change|FxList|0|100", Ch.UndoCalls)
+        Assert.Contains(BriteRel.Settings.InsertCaption & " order change|FxList|0|100", Ch.UndoCalls)
 
         C.DoubleClickAt(Panel.Rect.X + 40, Panel.Rect.Y + 9)
         Assert.Equal(11L, Ch.ShownInsert)
