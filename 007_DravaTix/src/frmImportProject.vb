@@ -28,6 +28,8 @@ Public Class frmImportProject
         For Each Index As Integer In CheckedListBox1.CheckedIndices
             ImportChannel(wProject.AudioChannel(ChannelIDs(Index)))
         Next
+        ' As after every channel the main window adds, the main channels stay last.
+        activeProject.Edit.Track.PutMainsAtLast()
         activeProject.RaiseEvent_UpdateTracksView(Me)
         Me.DialogResult = DialogResult.OK
         Me.Close()

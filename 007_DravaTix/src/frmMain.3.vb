@@ -58,13 +58,13 @@ Partial Public Class frmMain
         If CheckRegistrationClass.CheckInstallDate > 30 Then
             ' Either answer lets startup continue. OK only opens the order page.
             If MsgBox("The evaluation period has ended. If you wish to continue using the software, " & vbCrLf & "you will need to purchase Easy audio mixer. Click OK to get more information" & vbCrLf & "about the ordering process.", MsgBoxStyle.OkCancel, "Trial period") = MsgBoxResult.Ok Then
-                Process.Start(CheckRegistrationClass.RegLink)
+                OpenLink(CheckRegistrationClass.RegLink)
             End If
         End If
     End Sub
 
     Private Sub mnuForum_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Process.Start("http://www.mixerforum.example")
+        OpenLink("http://www.mixerforum.example")
     End Sub
 
     Private Sub mnuCleanUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -133,7 +133,19 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuBuy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Process.Start(CheckRegistrationClass.RegLink)
+        OpenLink(CheckRegistrationClass.RegLink)
+    End Sub
+
+    ''' <summary>
+    ''' Opens a web page in the user's browser. Mono opens no URL through the shell, so on Unix the
+    ''' desktop's opener (xdg-open) is handed the link.
+    ''' </summary>
+    Private Sub OpenLink(ByVal Url As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & Url & """")
+        Else
+            Process.Start(Url)
+        End If
     End Sub
 
     Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

@@ -491,13 +491,16 @@ Partial Public Class frmMain
 
 
     Private Sub frmThreadTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles frmThreadTimer.Tick
-        ' Tag carries one pending message of the form "Kind/value" and is cleared after each tick.
+        ' Tag carries one pending message of the form "Kind/value" and is cleared as a tick takes it.
         ' A position written several times between ticks is shown once, with its latest value.
         If frmThreadTimer.Tag Is Nothing Then Exit Sub
 
         Dim TotalSecs As Double
         Dim Params() As String
         Params = Split(frmThreadTimer.Tag, "/")
+        ' Cleared before the message is acted on: the auto-stop below moves the cursor back, and
+        ' that position's message must stay for the next tick.
+        frmThreadTimer.Tag = Nothing
 
         Select Case Params(0)
 
@@ -523,8 +526,6 @@ Partial Public Class frmMain
                 End If
 
         End Select
-
-        frmThreadTimer.Tag = Nothing
 
     End Sub
 #End Region

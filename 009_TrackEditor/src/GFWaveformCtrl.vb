@@ -205,7 +205,8 @@ Public Class GFWaveformCtrl
     End Sub
 
     Public Overrides Sub Handler_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        If isCopy Then Exit Sub
+        ' The container hands no MouseEventArgs when it loses the focus during a press.
+        If isCopy OrElse e Is Nothing Then Exit Sub
         If e.Button = MouseButtons.Right AndAlso Mode = GFTrackEventsCtrlParentClass.TrackEditorModeENUM.Standard Then
             RaiseEvent RightClicked(Me, e.X, e.Y)
         End If
