@@ -315,7 +315,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub btnLoadAutoTuner_Click(sender As Object, e As EventArgs)
-
+        Dim AutoTuner As New frmAutoTuner
+        AutoTuner.Show(Me)
     End Sub
 
 #Region "Channel Tab"
