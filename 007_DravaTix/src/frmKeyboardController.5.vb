@@ -818,6 +818,6 @@ Loop1:
     End Sub
 
     Private Sub mnuHelpLink_Click(sender As System.Object, e As System.EventArgs) Handles mnuHelpLink.Click
-        System.Diagnostics.Process.Start(HelpLink)
+        MainForm.OpenLink(HelpLink)
     End Sub
 End Class

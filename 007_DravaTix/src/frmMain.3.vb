@@ -140,7 +140,7 @@ Partial Public Class frmMain
     ''' Opens a web page in the user's browser. Mono opens no URL through the shell, so on Unix the
     ''' desktop's opener (xdg-open) is handed the link.
     ''' </summary>
-    Private Sub OpenLink(ByVal Url As String)
+    Friend Sub OpenLink(ByVal Url As String)
         If Environment.OSVersion.Platform = PlatformID.Unix Then
             Process.Start("xdg-open", """" & Url & """")
         Else
