@@ -42,6 +42,9 @@ Partial Public Class EditTrackClass
         Dim Chn As New AudioChannel(Project)
         If ChannelID <> -1 Then Chn.ID = ChannelID
         Chn.Type = Type
+        ' Input channels show their record button and their input (music channels never do).
+        Chn.ShowRecordButton = (Type = AudioChannel.AudioChannelType.Input)
+        Chn.ShowInput = Chn.ShowRecordButton
         Chn.ChannelNumber = GetAudioChannelNumber(Type, False)
         Select Case Type
             Case AudioChannel.AudioChannelType.Input : Chn.ChannelName = "Channel " & Chn.ChannelNumber

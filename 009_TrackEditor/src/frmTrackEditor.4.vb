@@ -470,6 +470,9 @@ RestartSearch:
             Me.GfControlContainer1.RemoveControl(tChannel.TrackEventsCtrl)
             Me.GfControlContainer1.RemoveControl(tChannel.TrackSettingsCtrl)
             Me.GfControlContainer1.RemoveControl(tChannel.Controller)
+            ' The removed controllers stop handling their channel's events (outside a container they
+            ' have nothing to redraw).
+            If tChannel.IsAudioChannel Then tChannel.AudioController.AudioChannel = Nothing Else tChannel.MidiController.MidiChannel = Nothing
         Next
         Channels.Clear()
         UpdateChannelsControls()
