@@ -500,10 +500,6 @@ Partial Public Class frmMain
     Private Sub DebugShowButtons()
     End Sub
 
-    Private Sub TrackEditor_ShowDebugInfo(info As DebugInfo)
-        If info.Ex IsNot Nothing Then Throw info.Ex
-    End Sub
-
     Private Sub TrackEditor_ShowAdditionalDebugInfo(text As String)
     End Sub
 
