@@ -55,6 +55,11 @@ Friend Class MainWindowHarness
         Answers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(f) TypeOf f Is T, Sub(f) Answer(DirectCast(f, T))))
     End Sub
 
+    ''' <summary>The next form that Match accepts gets Answer (a form with no class of its own, as the VB input box).</summary>
+    Public Sub OnForm(ByVal Match As Func(Of Form, Boolean), ByVal Answer As Action(Of Form))
+        Answers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Match, Answer))
+    End Sub
+
     ''' <summary>The next message box that opens is answered with the button named Caption.</summary>
     Public Sub OnMessageBox(ByVal Caption As String)
         Answers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(
@@ -62,13 +67,13 @@ Friend Class MainWindowHarness
             Sub(f) f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = Caption).PerformClick()))
     End Sub
 
-    ''' <summary>The next file dialog gets the file name typed in, then Open.</summary>
-    Public Sub OnFileDialog(ByVal FileName As String)
+    ''' <summary>The next file dialog gets the file name typed in, then Open (a save dialog's is Save).</summary>
+    Public Sub OnFileDialog(ByVal FileName As String, Optional ByVal Button As String = "Open")
         Answers.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(
             Function(f) f.GetType().Name = "DialogForm",
             Sub(f)
                 f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
-                f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                f.Controls.OfType(Of Button)().First(Function(b) b.Text = Button).PerformClick()
             End Sub))
     End Sub
 
