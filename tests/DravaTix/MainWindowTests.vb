@@ -7,12 +7,12 @@ Imports GlobalDefinitions
 <Collection("AudioEngine")>
 Public Class MainWindowTests
 
-    Private Shared Function ProjectOf(ByVal Main As DravaTix.frmMain) As Project.ProjectClass
+    Friend Shared Function ProjectOf(ByVal Main As DravaTix.frmMain) As Project.ProjectClass
         Return DirectCast(MainWindowHarness.GetField(Main, "ProjectOBJ"), Project.ProjectClass)
     End Function
 
     ''' <summary>File > New, a name typed on the start page and Create.</summary>
-    Private Shared Function NewProject(ByVal H As MainWindowHarness, ByVal Main As DravaTix.frmMain, ByVal Name As String) As Project.ProjectClass
+    Friend Shared Function NewProject(ByVal H As MainWindowHarness, ByVal Main As DravaTix.frmMain, ByVal Name As String) As Project.ProjectClass
         H.OnForm(Of DravaTix.frmEAMStartMenu2)(Sub(f)
                                                   MainWindowHarness.Control(Of TextBox)(f, "txtProjectName").Text = Name
                                                   MainWindowHarness.Control(Of Button)(f, "btnNewProject").PerformClick()
