@@ -224,15 +224,7 @@ Public Class GFEnvironment
       ' Where lame_enc.dll can't be (Unix), the MP3 export's Mp3Encoder.exe stand-in hands on to the
       ' lame program: the encoder is present when lame runs.
       If Environment.OSVersion.Platform = PlatformID.Unix Then
-        Try
-          With Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("lame", "--version") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            .StandardOutput.ReadToEnd()
-            .WaitForExit()
-            LamePrevResult = (.ExitCode = 0)
-          End With
-        Catch ex As Exception
-          LamePrevResult = False
-        End Try
+        LamePrevResult = pvProgramRuns("lame", "--version")
         Return CBool(LamePrevResult)
       End If
       Dim LameLib As IntPtr = LoadLibrary("lame_enc.dll")
@@ -248,6 +240,18 @@ Public Class GFEnvironment
       Return CBool(LamePrevResult)
     End If
   End Function
+  ''' <summary>Whether the program starts and exits with 0.</summary>
+  Private Shared Function pvProgramRuns(ByVal FileName As String, ByVal Arguments As String) As Boolean
+    Try
+      With Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(FileName, Arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        .StandardOutput.ReadToEnd()
+        .WaitForExit()
+        Return .ExitCode = 0
+      End With
+    Catch ex As Exception
+      Return False
+    End Try
+  End Function
   Public Shared Function IsAACEncoderPresent() As Boolean
     If wIsAACEncoderPresent.HasValue Then
       Return CBool(wIsAACEncoderPresent)
@@ -256,12 +260,9 @@ Public Class GFEnvironment
       Dim wObjectEncoder As Object
       ' Where there is no COM (Unix), creating the object would end the process. There the CLSID
       ' stands for the AAC transform of the Media Foundation stand-in that MP4 Encoder uses, which
-      ' encodes through ffmpeg: it is present when ffmpeg encodes AAC. A missing ffmpeg throws.
+      ' encodes through ffmpeg: it is present when ffmpeg encodes AAC.
       If Environment.OSVersion.Platform = PlatformID.Unix Then
-        With Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("ffmpeg", "-v quiet -f lavfi -i anullsrc -t 0.1 -c:a aac -f null -") With {.UseShellExecute = False})
-          .WaitForExit()
-          wIsAACEncoderPresent = (.ExitCode = 0)
-        End With
+        wIsAACEncoderPresent = pvProgramRuns("ffmpeg", "-v quiet -f lavfi -i anullsrc -t 0.1 -c:a aac -f null -")
         Return CBool(wIsAACEncoderPresent)
       End If
       ' An unregistered CLSID makes CreateInstance throw, and the catch caches False.

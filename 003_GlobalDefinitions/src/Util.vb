@@ -122,6 +122,29 @@ Public Class Util
     End Function
 
     ''' <summary>
+    ''' True when Name can name a project folder; otherwise tells the user, under Caption, and
+    ''' gives False.
+    ''' </summary>
+    Public Shared Function CheckProjectName(Name As String, Caption As String) As Boolean
+        If Name = "" OrElse Name.IndexOfAny(IO.Path.GetInvalidFileNameChars) >= 0 OrElse Name.Contains("\") Then
+            MsgBox("Please type a name for the project (without \ / : * ? "" < > |)", MsgBoxStyle.Exclamation, Caption)
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The folder for a new project Name in ParentFolder, as GetAvailableDirName gives it (an
+    ''' existing folder of that name is never reused). "" after telling the user, under Caption,
+    ''' when no numbered name is free.
+    ''' </summary>
+    Public Shared Function GetNewProjectFolder(ParentFolder As String, Name As String, Caption As String) As String
+        Dim wFolder As String = GetAvailableDirName(ParentFolder & "\" & Name)
+        If wFolder = "" Then MsgBox("No free folder for a project named " & Name, MsgBoxStyle.Exclamation, Caption)
+        Return wFolder
+    End Function
+
+    ''' <summary>
     ''' "a.txt" becomes "a-1.txt", "a-2.txt" and so on. An exception is thrown after 1000 tries.
     ''' </summary>
     Public Shared Function GetFreeFilePath(DesiredFilePath As String) As String

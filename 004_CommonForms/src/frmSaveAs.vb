@@ -19,20 +19,14 @@ Public Class frmSaveAs
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         Dim wName As String = Trim(txtName.Text)
-        If wName = "" OrElse wName.IndexOfAny(IO.Path.GetInvalidFileNameChars) >= 0 OrElse wName.Contains("\") Then
-            MsgBox("Please type a name for the project (without \ / : * ? "" < > |)", MsgBoxStyle.Exclamation, "Save as")
-            Exit Sub
-        End If
+        If Not GlobalDefinitions.Util.CheckProjectName(wName, "Save as") Then Exit Sub
         If Not IO.Directory.Exists(txtFolder.Text) Then
             MsgBox(txtFolder.Text & " doesn't exist", MsgBoxStyle.Exclamation, "Save as")
             Exit Sub
         End If
         ' An existing folder of that name is never reused: "name (1)" and so on is taken instead.
-        Dim wFolder As String = GlobalDefinitions.Util.GetAvailableDirName(txtFolder.Text & "\" & wName)
-        If wFolder = "" Then
-            MsgBox("No free folder for a project named " & wName, MsgBoxStyle.Exclamation, "Save as")
-            Exit Sub
-        End If
+        Dim wFolder As String = GlobalDefinitions.Util.GetNewProjectFolder(txtFolder.Text, wName, "Save as")
+        If wFolder = "" Then Exit Sub
 
         Dim OldAudioPath As String = IO.Path.GetFullPath(Project.Paths.AudioPath)
         Dim OldSnapshotsPath As String = Project.Paths.VideoSnapshotsPath

@@ -37,17 +37,23 @@ Public Class filteredListBox
         AllItems.AddRange(Items)
     End Sub
 
+    ''' <summary>
+    ''' True when Text holds every word of Filter (words split at spaces, case ignored).
+    ''' </summary>
+    Public Shared Function HoldsEveryWord(ByVal Text As String, ByVal Filter As String) As Boolean
+        Dim Words() As String = Split(Trim(LCase(Filter)), " ")
+        Dim LowerText As String = LCase(Text)
+        For Each Word As String In Words
+            If Word <> "" AndAlso Not LowerText.Contains(Word) Then Return False
+        Next
+        Return True
+    End Function
+
     Public Sub UpdateList()
-        Dim Words() As String = Split(Trim(LCase(TextBox1.Text)), " ")
         ListBox1.BeginUpdate()
         ListBox1.Items.Clear()
         For Each Item As Object In AllItems
-            Dim Text As String = LCase(CStr(Item.ToString))
-            Dim Match As Boolean = True
-            For Each Word As String In Words
-                If Word <> "" AndAlso Not Text.Contains(Word) Then Match = False : Exit For
-            Next
-            If Match Then ListBox1.Items.Add(Item)
+            If HoldsEveryWord(CStr(Item.ToString), TextBox1.Text) Then ListBox1.Items.Add(Item)
         Next
         ListBox1.EndUpdate()
     End Sub

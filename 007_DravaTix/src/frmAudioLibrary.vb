@@ -11,17 +11,11 @@ Public Class frmAudioLibrary
     ''' Lists the library's files whose title, artist, album or path holds every word of Filter.
     ''' </summary>
     Public Sub UpdateFileListView(ByVal Filter As String)
-        Dim Words() As String = Split(Trim(LCase(Filter)), " ")
         ListView1.BeginUpdate()
         ListView1.Items.Clear()
         If pvAudioLibrary IsNot Nothing Then
             For Each wFile As MusicLibraryFileHolder In pvAudioLibrary.AudioFilesList
-                Dim Text As String = LCase(wFile.Title & " " & wFile.Artist & " " & wFile.Album & " " & wFile.FilePath)
-                Dim Match As Boolean = True
-                For Each Word As String In Words
-                    If Word <> "" AndAlso Not Text.Contains(Word) Then Match = False : Exit For
-                Next
-                If Match Then
+                If filteredListBox.HoldsEveryWord(wFile.Title & " " & wFile.Artist & " " & wFile.Album & " " & wFile.FilePath, Filter) Then
                     Dim Item As New ListViewItem(New String() {wFile.Title, wFile.Artist, wFile.FilePath})
                     Item.Tag = wFile.FilePath
                     ListView1.Items.Add(Item)

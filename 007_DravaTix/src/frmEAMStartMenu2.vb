@@ -31,16 +31,10 @@ Public Class frmEAMStartMenu2
 
     Private Sub btnNewProject_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNewProject.Click
         Dim wName As String = Trim(txtProjectName.Text)
-        If wName = "" OrElse wName.IndexOfAny(IO.Path.GetInvalidFileNameChars) >= 0 OrElse wName.Contains("\") Then
-            MsgBox("Please type a name for the project (without \ / : * ? "" < > |)", MsgBoxStyle.Exclamation, "New project")
-            Exit Sub
-        End If
+        If Not Util.CheckProjectName(wName, "New project") Then Exit Sub
 
-        Dim wFolder As String = Util.GetAvailableDirName(Util.GetAbsolutePath(GlobalSettings.NewProjectsPath, False) & "\" & wName)
-        If wFolder = "" Then
-            MsgBox("No free folder for a project named " & wName, MsgBoxStyle.Exclamation, "New project")
-            Exit Sub
-        End If
+        Dim wFolder As String = Util.GetNewProjectFolder(Util.GetAbsolutePath(GlobalSettings.NewProjectsPath, False), wName, "New project")
+        If wFolder = "" Then Exit Sub
 
         Dim wFileName As String = wFolder & "\" & IO.Path.GetFileName(wFolder) & ".dravatix"
         RunAfterClose(Sub() CreateProject(wFileName))

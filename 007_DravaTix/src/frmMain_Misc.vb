@@ -226,15 +226,9 @@ Partial Public Class frmMain
         ' ignoring case.
         If AudioEngine.AE.ASIOInputs.Count > 0 Then
 
-            'Check if default input exists
-            Dim HasInput As Boolean = False
-            For Each Input As DeviceID In AudioEngine.AE.ASIOInputs
-                If StrComp(Input.DisplayName, GlobalSettings.Engine.DefaultInput, CompareMethod.Text) = 0 Then
-                    HasInput = True
-                End If
-            Next
-            ' A stereo pair's joined name, as frmChooseInput stores it, names an existing input too.
-            If ProjectOBJ.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput) <> -1 Then HasInput = True
+            'Check if default input exists (an input's name, or a stereo pair's joined name as
+            'frmChooseInput stores it)
+            Dim HasInput As Boolean = ProjectOBJ.Audio.GetInputDeviceID_by_Name(GlobalSettings.Engine.DefaultInput) <> -1
 
             'In case not, choose first input
             If HasInput = False Then

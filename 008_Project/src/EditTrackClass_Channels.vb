@@ -72,8 +72,12 @@ Partial Public Class EditTrackClass
         Return Chn.ID
     End Function
 
-    Public Function AddNewMidiTrack() As Long
+    ''' <summary>
+    ''' A ChannelID other than -1 is reused, as undoing a removal needs.
+    ''' </summary>
+    Public Function AddNewMidiTrack(Optional ByVal ChannelID As Long = -1) As Long
         Dim Chn As New MidiChannel(Project)
+        If ChannelID <> -1 Then Chn.ID = ChannelID
         Chn.ChannelNumber = GetMidiChannelNumber()
         Chn.ChannelName = "Midi " & Chn.ChannelNumber
         Chn.AudioEngineChannel = New AudioEngine.MidiChannel

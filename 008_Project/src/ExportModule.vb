@@ -84,10 +84,12 @@ Public Class Export
             Dlg.FastBounceObj = Project.AudioEngineOBJ.FastBounceObj
             Dlg.AudioEngineOBJ = Project.AudioEngineOBJ
             '----------- execute dialog ------
-            If Dlg.ShowDialog(OwnerForm) = Windows.Forms.DialogResult.OK Then
-                ' The engine is stopped and freed before any encoder opens the bounced file.
-                Project.AudioEngineOBJ.Stop()
-                Project.AudioEngineOBJ.Free(False, True)
+            Dim Answer As DialogResult = Dlg.ShowDialog(OwnerForm)
+            ' The engine is stopped and freed before any encoder opens the bounced file, and after
+            ' a cancelled bounce too.
+            Project.AudioEngineOBJ.Stop()
+            Project.AudioEngineOBJ.Free(False, True)
+            If Answer = Windows.Forms.DialogResult.OK Then
                 Select Case wFormat
                     Case AudioFormatEnum.Wave
                         If ShowDoneDialog = True Then
@@ -145,9 +147,7 @@ Public Class Export
                         Return rt
                 End Select
             Else
-                ' A cancelled bounce releases the engine and removes the temporary file too.
-                Project.AudioEngineOBJ.Stop()
-                Project.AudioEngineOBJ.Free(False, True)
+                ' A cancelled bounce removes the temporary file too.
                 If wFormat > AudioFormatEnum.Wave Then
                     Try : IO.File.Delete(Project.AudioEngineOBJ.FastBounceObj.FilePath) : Catch ex As Exception : End Try
                 End If

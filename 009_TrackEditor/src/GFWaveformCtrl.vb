@@ -314,6 +314,8 @@ Public Class GFWaveformCtrl
         Dim startSample As Long = MidiClock.GetSample_From_BeatN(BeatPos, tm)
         Dim prevMS As Double = WaveStartSampleMS + (MidiClock.GetSample_From_BeatN(BeatPos + StartDrawBeatN, tm) - startSample) * 1000 / sampleRate
 
+        ' One brush per channel for the whole paint (a pen's Brush is a new object at each read).
+        Using LeftBrush As New SolidBrush(WaveFormPenLEFT.Color), RightBrush As New SolidBrush(WaveFormPenRIGHT.Color)
         For px As Integer = 0 To area.Width - 1
             Dim beatOff As Double = StartDrawBeatN + (px + 1) / PixelsPerBeat
             Dim nextMS As Double = WaveStartSampleMS + (MidiClock.GetSample_From_BeatN(BeatPos + beatOff, tm) - startSample) * 1000 / sampleRate
@@ -334,17 +336,18 @@ Public Class GFWaveformCtrl
                 Dim mid As Double = area.Y + bandH * c + bandH / 2
                 Dim half As Integer = CInt(amp * (bandH / 2 - 1))
                 Dim softPen As Pen = If(c = 0, WaveFormPenLEFTsoft, WaveFormPenRIGHTsoft)
-                Dim mainPen As Pen = If(c = 0, WaveFormPenLEFT, WaveFormPenRIGHT)
+                Dim mainBrush As Brush = If(c = 0, LeftBrush, RightBrush)
                 If half > 0 Then
                     g.DrawLine(softPen, x, CInt(mid) - half, x, CInt(mid) + half)
-                    g.FillRectangle(mainPen.Brush, x, CInt(mid) - half, 1, 1)
-                    g.FillRectangle(mainPen.Brush, x, CInt(mid) + half, 1, 1)
+                    g.FillRectangle(mainBrush, x, CInt(mid) - half, 1, 1)
+                    g.FillRectangle(mainBrush, x, CInt(mid) + half, 1, 1)
                 Else
-                    g.FillRectangle(mainPen.Brush, x, CInt(mid), 1, 1)
+                    g.FillRectangle(mainBrush, x, CInt(mid), 1, 1)
                 End If
             Next
             prevMS = nextMS
         Next
+        End Using
     End Sub
 
     ''' <summary>

@@ -1,3 +1,4 @@
+Imports System.Runtime.InteropServices
 Imports MediaFoundation
 Imports MediaFoundation.Misc
 Imports MediaFoundation.MFAttributesClsid
@@ -69,6 +70,13 @@ Public Module WMFUtil
 
         Return True
     End Function
+
+    ''' <summary>
+    ''' Releases a COM object; an object that is no COM object (a managed stand-in) is left alone.
+    ''' </summary>
+    Public Sub ReleaseCom(ByVal o As Object)
+        If Marshal.IsComObject(o) Then Marshal.ReleaseComObject(o)
+    End Sub
 
     Public Sub PrintMediaTypeAttributes(ByVal pType As IMFMediaType)
         Dim wCount As Integer

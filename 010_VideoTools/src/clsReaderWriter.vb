@@ -213,7 +213,7 @@ Public Class clsReaderWriter
                     wBuffer.SetCurrentLength(bufferSize)
                     Return True
                 Else
-                    If Marshal.IsComObject(wBuffer) Then Marshal.ReleaseComObject(wBuffer)
+                    ReleaseCom(wBuffer)
                 End If
             End If
             Return False
@@ -370,8 +370,8 @@ Public Class clsReaderWriter
                     wImg = Nothing
                 End If
 
-                If wMediaFormat IsNot Nothing AndAlso Marshal.IsComObject(wMediaFormat) Then Marshal.ReleaseComObject(wMediaFormat)
-                If wBuffer IsNot Nothing AndAlso Marshal.IsComObject(wBuffer) Then Marshal.ReleaseComObject(wBuffer)
+                If wMediaFormat IsNot Nothing Then ReleaseCom(wMediaFormat)
+                If wBuffer IsNot Nothing Then ReleaseCom(wBuffer)
 
             End If
             Me.disposedValue = True
@@ -446,7 +446,7 @@ Public Class clsReaderWriter
 
         ' Released before hr is checked, so the attributes are freed on both the success and the
         ' failure path.
-        If Marshal.IsComObject(pAttributes) Then Marshal.ReleaseComObject(pAttributes)
+        ReleaseCom(pAttributes)
         If hr <> Success Then Return False
 
         ' Deselects stream indices 0 to 20; the first failing index ends the loop and is taken as
@@ -514,7 +514,7 @@ Public Class clsReaderWriter
             1) 'True
 
         hr = MFExtern.MFCreateSinkWriterFromURL(filepath, Nothing, pAttributes, sinkWriter)
-        If Marshal.IsComObject(pAttributes) Then Marshal.ReleaseComObject(pAttributes)
+        ReleaseCom(pAttributes)
 
         If hr = Success Then
             If VideoOutMediaType IsNot Nothing Then
@@ -791,7 +791,7 @@ Public Class clsReaderWriter
                         'A known memory leak earlier occured when WMF/IMF samples had bitmap buffers locked into the process by the driver,
                         'if in Windows 7+ releasing pSample doesnt also release the internal buffer, then a different mechanism will have to be devised
 
-                        If Marshal.IsComObject(pSample) Then Marshal.ReleaseComObject(pSample)
+                        ReleaseCom(pSample)
 
                     Else
                         ' A stream has ended
@@ -849,18 +849,18 @@ Public Class clsReaderWriter
                 If TypeOf VideoSrcReader Is ImageSourceReader Then
 
                 Else
-                    If Marshal.IsComObject(VideoSrcReader) Then Marshal.ReleaseComObject(VideoSrcReader)
+                    ReleaseCom(VideoSrcReader)
 
                 End If
             End If
-            If VideoSrcMediaType IsNot Nothing AndAlso Marshal.IsComObject(VideoSrcMediaType) Then Marshal.ReleaseComObject(VideoSrcMediaType)
-            If VideoOutMediaType IsNot Nothing AndAlso Marshal.IsComObject(VideoOutMediaType) Then Marshal.ReleaseComObject(VideoOutMediaType)
+            If VideoSrcMediaType IsNot Nothing Then ReleaseCom(VideoSrcMediaType)
+            If VideoOutMediaType IsNot Nothing Then ReleaseCom(VideoOutMediaType)
 
-            If AudioSrcReader IsNot Nothing AndAlso Marshal.IsComObject(AudioSrcReader) Then Marshal.ReleaseComObject(AudioSrcReader)
-            If AudioSrcMediaType IsNot Nothing AndAlso Marshal.IsComObject(AudioSrcMediaType) Then Marshal.ReleaseComObject(AudioSrcMediaType)
-            If AudioOutMediaType IsNot Nothing AndAlso Marshal.IsComObject(AudioOutMediaType) Then Marshal.ReleaseComObject(AudioOutMediaType)
+            If AudioSrcReader IsNot Nothing Then ReleaseCom(AudioSrcReader)
+            If AudioSrcMediaType IsNot Nothing Then ReleaseCom(AudioSrcMediaType)
+            If AudioOutMediaType IsNot Nothing Then ReleaseCom(AudioOutMediaType)
 
-            If sinkWriter IsNot Nothing AndAlso Marshal.IsComObject(sinkWriter) Then Marshal.ReleaseComObject(sinkWriter)
+            If sinkWriter IsNot Nothing Then ReleaseCom(sinkWriter)
 
         End If
         Me.disposedValue = True

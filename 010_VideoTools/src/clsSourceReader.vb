@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports MediaFoundation
 Imports MediaFoundation.Misc
 Imports MediaFoundation.ReadWrite
@@ -144,7 +143,7 @@ Public Class clsSourceReader
             End If
             If wSample IsNot Nothing Then
                 RaiseEvent BufferReady(StreamType(wIndex), wTimeStamp, wSample)
-                If Marshal.IsComObject(wSample) Then Marshal.ReleaseComObject(wSample)
+                ReleaseCom(wSample)
             End If
             If (wFlags And MF_SOURCE_READER_FLAG.EndOfStream) <> 0 Then wRemaining -= 1
         Loop
@@ -163,7 +162,7 @@ Public Class clsSourceReader
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Reader IsNot Nothing AndAlso Marshal.IsComObject(Reader) Then Marshal.ReleaseComObject(Reader)
+        If Reader IsNot Nothing Then ReleaseCom(Reader)
         Reader = Nothing
     End Sub
 

@@ -568,7 +568,7 @@ Public Class frmVideoExtract
                 wAudioCallback.BufferCB(timeStamp / (10000 * 1000), pSampleBuffer, Max)
                 oMediaBuffer.Unlock()
                 ' Releases each buffer right away instead of leaving it to the garbage collector.
-                If Runtime.InteropServices.Marshal.IsComObject(oMediaBuffer) Then Runtime.InteropServices.Marshal.ReleaseComObject(oMediaBuffer)
+                ReleaseCom(oMediaBuffer)
             End If
         ElseIf sampleMajorType = clsSourceReader.MajorType.Video Then
             Dim oMediaBuffer As MediaFoundation.IMFMediaBuffer
@@ -579,7 +579,7 @@ Public Class frmVideoExtract
                 oMediaBuffer.Lock(pSampleBuffer, Nothing, Max)
                 wVideoCallback.BufferCB(timeStamp / (10000 * 1000), pSampleBuffer, Max)
                 oMediaBuffer.Unlock()
-                If Runtime.InteropServices.Marshal.IsComObject(oMediaBuffer) Then Runtime.InteropServices.Marshal.ReleaseComObject(oMediaBuffer)
+                ReleaseCom(oMediaBuffer)
             End If
         End If
     End Sub
@@ -723,7 +723,7 @@ Public Class frmVideoExtract
         End Try
         ' Stop and release run on both success and failure.
         pControl.Stop()
-        If Marshal.IsComObject(filt) Then Marshal.ReleaseComObject(filt)
+        ReleaseCom(filt)
         Return Result
     End Function
     ''' <summary>
@@ -876,7 +876,7 @@ Public Class frmVideoExtract
             Result = hr
         End Try
         pControl.Stop()
-        If Marshal.IsComObject(filt) Then Marshal.ReleaseComObject(filt)
+        ReleaseCom(filt)
         Return Result
     End Function
     ''' <summary>

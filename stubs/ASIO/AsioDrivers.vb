@@ -18,7 +18,7 @@ Public Class AsioDriverList
     ''' <summary>Nothing when no driver of that name is installed.</summary>
     Public Shared Function Open(ByVal DriverName As String) As AsioDriver
         If DriverName <> StandInDriverName Then Return Nothing
-        Return New AsioDriver(DriverName)
+        Return New AsioDriver()
     End Function
 End Class
 
@@ -26,15 +26,13 @@ Public Class AsioDriver
     Public Const SampleTypeFloat32LSB As Integer = 19
     Private Const Channels As Integer = 2
 
-    Public ReadOnly Name As String
     Private wBufferSize As Integer
     Private Buffers As New List(Of IntPtr)
     Private Callback As BufferSwitchCallback
     Private Worker As Thread
     Private Running As Boolean
 
-    Friend Sub New(ByVal Name As String)
-        Me.Name = Name
+    Friend Sub New()
     End Sub
 
     Public Sub GetChannels(ByRef NumInputs As Integer, ByRef NumOutputs As Integer)

@@ -9,6 +9,9 @@ Public Interface IMFAttributes
     Function GetUINT32(ByVal guidKey As Guid, ByRef punValue As Integer) As HResult
     Function SetUINT32(ByVal guidKey As Guid, ByVal unValue As Integer) As HResult
     Function SetGUID(ByVal guidKey As Guid, ByVal guidValue As Guid) As HResult
+    Function GetCount(ByRef pcItems As Integer) As HResult
+    Function GetItemByIndex(ByVal unIndex As Integer, ByRef pguidKey As Guid, ByVal pValue As PropVariant) As HResult
+    Function CopyAllItems(ByVal pDest As IMFAttributes) As HResult
 End Interface
 
 Public Interface IMFMediaType

@@ -29,6 +29,21 @@ Public Class AttributeStore
         Items(guidKey) = guidValue
         Return HResult.S_OK
     End Function
+    Public Function GetCount(ByRef pcItems As Integer) As HResult Implements IMFAttributes.GetCount
+        pcItems = Items.Count
+        Return HResult.S_OK
+    End Function
+    Public Function GetItemByIndex(ByVal unIndex As Integer, ByRef pguidKey As Guid, ByVal pValue As PropVariant) As HResult Implements IMFAttributes.GetItemByIndex
+        If unIndex < 0 OrElse unIndex >= Items.Count Then Return HResult.E_INVALIDARG
+        pguidKey = Items.Keys(unIndex)
+        Return GetItem(pguidKey, pValue)
+    End Function
+    Public Function CopyAllItems(ByVal pDest As IMFAttributes) As HResult Implements IMFAttributes.CopyAllItems
+        For Each wItem In Items
+            pDest.SetItem(wItem.Key, New PropVariant(wItem.Value))
+        Next
+        Return HResult.S_OK
+    End Function
 End Class
 
 Public Class MediaType

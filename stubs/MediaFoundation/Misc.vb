@@ -22,6 +22,9 @@ Namespace Misc
         Public Function GetULong() As ULong
             Return Convert.ToUInt64(Value)
         End Function
+        Public Overrides Function ToString() As String
+            Return Convert.ToString(Value, Globalization.CultureInfo.InvariantCulture)
+        End Function
     End Class
 
     ''' <summary>An attribute value that GetItem fills in place.</summary>

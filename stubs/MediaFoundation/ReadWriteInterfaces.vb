@@ -1,40 +1,7 @@
 ' Stand-in for the Media Foundation interop library's source reader and sink writer interfaces
-' (Windows only, not served), and the attribute members that copy and list a store's items and
-' show a value.
+' (Windows only, not served).
 ' SourceReader (ReadWriteSourceReader.vb) and SinkWriter (ReadWriteSinkWriter.vb) implement them.
 Imports MediaFoundation.Misc
-
-Partial Public Interface IMFAttributes
-    Function GetCount(ByRef pcItems As Integer) As HResult
-    Function GetItemByIndex(ByVal unIndex As Integer, ByRef pguidKey As Guid, ByVal pValue As PropVariant) As HResult
-    Function CopyAllItems(ByVal pDest As IMFAttributes) As HResult
-End Interface
-
-Partial Public Class AttributeStore
-    Public Function GetCount(ByRef pcItems As Integer) As HResult Implements IMFAttributes.GetCount
-        pcItems = Items.Count
-        Return HResult.S_OK
-    End Function
-    Public Function GetItemByIndex(ByVal unIndex As Integer, ByRef pguidKey As Guid, ByVal pValue As PropVariant) As HResult Implements IMFAttributes.GetItemByIndex
-        If unIndex < 0 OrElse unIndex >= Items.Count Then Return HResult.E_INVALIDARG
-        pguidKey = Items.Keys(unIndex)
-        Return GetItem(pguidKey, pValue)
-    End Function
-    Public Function CopyAllItems(ByVal pDest As IMFAttributes) As HResult Implements IMFAttributes.CopyAllItems
-        For Each wItem In Items
-            pDest.SetItem(wItem.Key, New PropVariant(wItem.Value))
-        Next
-        Return HResult.S_OK
-    End Function
-End Class
-
-Namespace Misc
-    Partial Public Class ConstPropVariant
-        Public Overrides Function ToString() As String
-            Return Convert.ToString(Value, Globalization.CultureInfo.InvariantCulture)
-        End Function
-    End Class
-End Namespace
 
 Namespace ReadWrite
 

@@ -1,7 +1,9 @@
 ' Part of the Media Foundation stand-in's source reader and sink writer: they hand decoding,
-' probing and encoding to Debian's ffmpeg and ffprobe, started here.
+' probing and encoding to Debian's ffmpeg and ffprobe, started here. The sink writer and the AAC
+' transform read media type attributes with GuidOf and NumberOf.
 Imports System.Diagnostics
 Imports System.Text
+Imports MediaFoundation.Misc
 
 Namespace ReadWrite
 
@@ -74,6 +76,20 @@ Namespace ReadWrite
                 wTotal += wRead
             Loop
             Return wTotal
+        End Function
+
+        ''' <summary>A media type's GUID attribute; Guid.Empty when the type lacks it.</summary>
+        Friend Function GuidOf(ByVal MediaType As IMFMediaType, ByVal Key As Guid) As Guid
+            Dim wValue As New PropVariant
+            If MediaType.GetItem(Key, wValue) <> HResult.S_OK Then Return Guid.Empty
+            Return wValue.GetGuid()
+        End Function
+
+        ''' <summary>A media type's UINT32 attribute; DefaultValue when there is no type or it lacks the attribute.</summary>
+        Friend Function NumberOf(ByVal MediaType As IMFMediaType, ByVal Key As Guid, ByVal DefaultValue As Integer) As Integer
+            Dim wValue As Integer
+            If MediaType Is Nothing OrElse MediaType.GetUINT32(Key, wValue) <> HResult.S_OK Then Return DefaultValue
+            Return wValue
         End Function
 
     End Module

@@ -41,18 +41,6 @@ Namespace ReadWrite
             Me.OutputFile = MediaProcess.LocalPath(OutputFile)
         End Sub
 
-        Private Shared Function GuidOf(ByVal MediaType As IMFMediaType, ByVal Key As Guid) As Guid
-            Dim wValue As New PropVariant
-            If MediaType.GetItem(Key, wValue) <> HResult.S_OK Then Return Guid.Empty
-            Return wValue.GetGuid()
-        End Function
-
-        Private Shared Function NumberOf(ByVal MediaType As IMFMediaType, ByVal Key As Guid, ByVal DefaultValue As Integer) As Integer
-            Dim wValue As Integer
-            If MediaType.GetUINT32(Key, wValue) <> HResult.S_OK Then Return DefaultValue
-            Return wValue
-        End Function
-
         ''' <summary>Video must be H.264 and audio AAC.</summary>
         Public Function AddStream(ByVal pTargetMediaType As IMFMediaType, ByRef pdwStreamIndex As Integer) As HResult Implements IMFSinkWriter.AddStream
             If Writing Then Return HResult.MF_E_INVALIDREQUEST

@@ -6,6 +6,7 @@
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Threading
+Imports MediaFoundation.ReadWrite
 
 Namespace Transform
 
@@ -19,32 +20,22 @@ Namespace Transform
         Private ReadOnly Frames As New Queue(Of Byte())
         Private Draining As Boolean
 
-        Private Function GetValue(ByVal pType As IMFMediaType, ByVal guidKey As Guid) As Integer
-            Dim wValue As Integer = 0
-            If pType IsNot Nothing Then pType.GetUINT32(guidKey, wValue)
-            Return wValue
-        End Function
-        Private Function IsSubtype(ByVal pType As IMFMediaType, ByVal Subtype As Guid) As Boolean
-            Dim wValue As New Misc.PropVariant
-            Return pType.GetItem(MFAttributesClsid.MF_MT_SUBTYPE, wValue) = HResult.S_OK AndAlso wValue.GetGuid() = Subtype
-        End Function
-
         Public Function GetInputStreamInfo(ByVal dwInputStreamID As Integer, ByRef pStreamInfo As MFTInputStreamInfo) As HResult Implements IMFTransform.GetInputStreamInfo
-            pStreamInfo.cbSize = GetValue(InputType, MFAttributesClsid.MF_MT_AUDIO_NUM_CHANNELS) * 2
+            pStreamInfo.cbSize = MediaProcess.NumberOf(InputType, MFAttributesClsid.MF_MT_AUDIO_NUM_CHANNELS, 0) * 2
             Return HResult.S_OK
         End Function
         ''' <summary>An AAC-LC frame holds at most 6144 bits per channel.</summary>
         Public Function GetOutputStreamInfo(ByVal dwOutputStreamID As Integer, ByRef pStreamInfo As MFTOutputStreamInfo) As HResult Implements IMFTransform.GetOutputStreamInfo
-            pStreamInfo.cbSize = GetValue(OutputType, MFAttributesClsid.MF_MT_AUDIO_NUM_CHANNELS) * 768
+            pStreamInfo.cbSize = MediaProcess.NumberOf(OutputType, MFAttributesClsid.MF_MT_AUDIO_NUM_CHANNELS, 0) * 768
             Return HResult.S_OK
         End Function
         Public Function SetInputType(ByVal dwInputStreamID As Integer, ByVal pType As IMFMediaType, ByVal dwFlags As Integer) As HResult Implements IMFTransform.SetInputType
-            If Not IsSubtype(pType, MFMediaType.PCM) OrElse GetValue(pType, MFAttributesClsid.MF_MT_AUDIO_BITS_PER_SAMPLE) <> 16 Then Return HResult.MF_E_INVALIDMEDIATYPE
+            If MediaProcess.GuidOf(pType, MFAttributesClsid.MF_MT_SUBTYPE) <> MFMediaType.PCM OrElse MediaProcess.NumberOf(pType, MFAttributesClsid.MF_MT_AUDIO_BITS_PER_SAMPLE, 0) <> 16 Then Return HResult.MF_E_INVALIDMEDIATYPE
             InputType = pType
             Return HResult.S_OK
         End Function
         Public Function SetOutputType(ByVal dwOutputStreamID As Integer, ByVal pType As IMFMediaType, ByVal dwFlags As Integer) As HResult Implements IMFTransform.SetOutputType
-            If Not IsSubtype(pType, MFMediaType.AAC) Then Return HResult.MF_E_INVALIDMEDIATYPE
+            If MediaProcess.GuidOf(pType, MFAttributesClsid.MF_MT_SUBTYPE) <> MFMediaType.AAC Then Return HResult.MF_E_INVALIDMEDIATYPE
             OutputType = pType
             Return HResult.S_OK
         End Function
@@ -116,9 +107,9 @@ Namespace Transform
             If Encoder IsNot Nothing OrElse InputType Is Nothing OrElse OutputType Is Nothing Then Exit Sub
             Dim wInfo As New ProcessStartInfo("ffmpeg", String.Format(
                 "-v error -f s16le -ar {0} -ac {1} -i pipe:0 -c:a aac -b:a {2} -f adts pipe:1",
-                GetValue(InputType, MFAttributesClsid.MF_MT_AUDIO_SAMPLES_PER_SECOND),
-                GetValue(InputType, MFAttributesClsid.MF_MT_AUDIO_NUM_CHANNELS),
-                GetValue(OutputType, MFAttributesClsid.MF_MT_AUDIO_AVG_BYTES_PER_SECOND) * 8))
+                MediaProcess.NumberOf(InputType, MFAttributesClsid.MF_MT_AUDIO_SAMPLES_PER_SECOND, 0),
+                MediaProcess.NumberOf(InputType, MFAttributesClsid.MF_MT_AUDIO_NUM_CHANNELS, 0),
+                MediaProcess.NumberOf(OutputType, MFAttributesClsid.MF_MT_AUDIO_AVG_BYTES_PER_SECOND, 0) * 8))
             wInfo.UseShellExecute = False
             wInfo.RedirectStandardInput = True
             wInfo.RedirectStandardOutput = True
@@ -132,27 +123,18 @@ Namespace Transform
         ''' <summary>Splits ffmpeg's ADTS stream into raw frames: a 7-byte header, 9 with a CRC.</summary>
         Private Sub ReadFrames(ByVal wOutput As Stream)
             Dim wHeader(8) As Byte
-            Do While ReadFully(wOutput, wHeader, 7)
+            Do While MediaProcess.ReadFully(wOutput, wHeader, 7) = 7
                 If wHeader(0) <> &HFF OrElse (wHeader(1) And &HF0) <> &HF0 Then Exit Do
                 Dim wHeaderLength As Integer = If((wHeader(1) And 1) = 1, 7, 9)
                 Dim wFrameLength As Integer = ((wHeader(3) And 3) << 11) Or (CInt(wHeader(4)) << 3) Or (wHeader(5) >> 5)
-                If wHeaderLength = 9 AndAlso Not ReadFully(wOutput, New Byte(1) {}, 2) Then Exit Do
+                If wHeaderLength = 9 AndAlso MediaProcess.ReadFully(wOutput, New Byte(1) {}, 2) < 2 Then Exit Do
                 Dim wFrame(wFrameLength - wHeaderLength - 1) As Byte
-                If Not ReadFully(wOutput, wFrame, wFrame.Length) Then Exit Do
+                If MediaProcess.ReadFully(wOutput, wFrame, wFrame.Length) < wFrame.Length Then Exit Do
                 SyncLock Frames
                     Frames.Enqueue(wFrame)
                 End SyncLock
             Loop
         End Sub
-        Private Shared Function ReadFully(ByVal wStream As Stream, ByVal wBytes As Byte(), ByVal wCount As Integer) As Boolean
-            Dim wRead As Integer = 0
-            Do While wRead < wCount
-                Dim n As Integer = wStream.Read(wBytes, wRead, wCount - wRead)
-                If n <= 0 Then Return False
-                wRead += n
-            Loop
-            Return True
-        End Function
     End Class
 
 End Namespace

@@ -698,8 +698,10 @@ BASSDEF BOOL BASS_ChannelPlay(DWORD handle, BOOL restart)
     chan *c = get(handle);
     if (!c) FAIL(BASS_ERROR_HANDLE, 0);
     if (c->kind == CH_REC) {
-        if (restart || !c->playing) c->rec_read = c->rec_base = 0;
-        if (restart || !c->playing) c->last = now();
+        if (restart || !c->playing) {
+            c->rec_read = c->rec_base = 0;
+            c->last = now();
+        }
         c->playing = 1;
         OK(1);
     }

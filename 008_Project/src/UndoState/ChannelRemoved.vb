@@ -84,14 +84,7 @@ Public Class ChannelRemoved
         Auxiliars.SaveState(Project, ChannelID)
 
         'automation
-        For Each aobj In chn.Automation
-            ' Each automation object gets its own copy, keyed by its ID. On restore, each copy's
-            ' copyObj is appended to the new channel.
-            Dim Newobj As New AutomationObjCopy
-            Newobj.AutomationID = aobj.ID
-            Newobj.SaveState(Project, ChannelID)
-            AutomationStates.Add(Newobj)
-        Next
+        SaveAutomation(Project, chn.Automation)
 
         With chn
             'Channel variables
@@ -111,16 +104,22 @@ Public Class ChannelRemoved
     End Sub
 
 
-    Private Sub SaveMidiChannelSettings(ByVal Project As Project.ProjectClass, ByVal chn As MidiChannel)
-        SignalSettings.SaveState(Project, ChannelID)
-        InstrumentSettings.SaveState(Project, ChannelID)
-        Events.SaveState(Project, ChannelID)
-        For Each aobj In chn.Automation
+    Private Sub SaveAutomation(ByVal Project As Project.ProjectClass, ByVal Automation As List(Of AudioEngine.AutomationClass))
+        For Each aobj In Automation
+            ' Each automation object gets its own copy, keyed by its ID. On restore, each copy's
+            ' copyObj is appended to the new channel.
             Dim Newobj As New AutomationObjCopy
             Newobj.AutomationID = aobj.ID
             Newobj.SaveState(Project, ChannelID)
             AutomationStates.Add(Newobj)
         Next
+    End Sub
+
+    Private Sub SaveMidiChannelSettings(ByVal Project As Project.ProjectClass, ByVal chn As MidiChannel)
+        SignalSettings.SaveState(Project, ChannelID)
+        InstrumentSettings.SaveState(Project, ChannelID)
+        Events.SaveState(Project, ChannelID)
+        SaveAutomation(Project, chn.Automation)
         wChannelNumber = chn.ChannelNumber
         wChannelName = chn.ChannelName
         wEventsColorRGB = chn.EventsColorRGB
@@ -174,11 +173,8 @@ Public Class ChannelRemoved
     End Sub
 
     Private Sub RestoreMidiTrack(ByVal Project As Project.ProjectClass)
-        ' The new channel takes back the removed channel's ID, in its list and in ChannelsOrder.
-        Dim NewID As Long = Project.Edit.Track.AddNewMidiTrack()
-        Dim chn As MidiChannel = Project.MidiChannel(NewID)
-        chn.ID = ChannelID
-        Project.ChannelsOrder(Project.ChannelOrder(NewID)) = ChannelID
+        ' The new channel takes back the removed channel's ID.
+        Dim chn As MidiChannel = Project.MidiChannel(Project.Edit.Track.AddNewMidiTrack(ChannelID))
         chn.ChannelName = wChannelName
         chn.ChannelNumber = wChannelNumber
         chn.EventsColorRGB = wEventsColorRGB
