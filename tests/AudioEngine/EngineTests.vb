@@ -27,7 +27,11 @@ Public Class EngineTests
 
     ''' <summary>A 16-bit WAV of Rate Hz; Sample(channel, frame) gives each value.</summary>
     Friend Shared Function MakeWave(ByVal Frames As Integer, ByVal Channels As Integer, ByVal Sample As Func(Of Integer, Integer, Short)) As String
-        Dim wPath As String = TempPath(".wav")
+        Return MakeWave(TempPath(".wav"), Frames, Channels, Sample)
+    End Function
+
+    ''' <summary>The same WAV written at wPath.</summary>
+    Friend Shared Function MakeWave(ByVal wPath As String, ByVal Frames As Integer, ByVal Channels As Integer, ByVal Sample As Func(Of Integer, Integer, Short)) As String
         Using w As New BinaryWriter(File.Create(wPath))
             w.Write("RIFF".ToCharArray()) : w.Write(36 + Frames * 2 * Channels) : w.Write("WAVEfmt ".ToCharArray())
             w.Write(16) : w.Write(1S) : w.Write(CShort(Channels)) : w.Write(Rate) : w.Write(Rate * 2 * Channels)
@@ -53,6 +57,20 @@ Public Class EngineTests
         Dim s(n - 1) As Short
         Buffer.BlockCopy(b, o + 8, s, 0, n * 2)
         Return s
+    End Function
+
+    ''' <summary>What ffprobe reads of Entries in FilePath; in the default Format, the values alone, one a line.</summary>
+    Friend Shared Function Probe(ByVal FilePath As String, ByVal Entries As String, Optional ByVal Format As String = "default=nw=1:nk=1") As String
+        Dim wInfo As New Diagnostics.ProcessStartInfo("ffprobe", "-v error -show_entries " & Entries & " -of " & Format & " """ & FilePath & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using Proc As Diagnostics.Process = Diagnostics.Process.Start(wInfo)
+            Probe = Proc.StandardOutput.ReadToEnd().Trim()
+            Proc.WaitForExit()
+        End Using
+    End Function
+
+    ''' <summary>The duration in seconds that ffprobe reads in FilePath (the file's, unless Entries names another).</summary>
+    Friend Shared Function Seconds(ByVal FilePath As String, Optional ByVal Entries As String = "format=duration") As Double
+        Return Double.Parse(Probe(FilePath, Entries), Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>An engine with one input channel playing Clips into a main channel on outputs 1-2.</summary>
@@ -255,12 +273,7 @@ Public Class EngineTests
         Do Until Encoder.Encode(Done)
         Loop
         Assert.Equal(1.0, Done)
-        Dim Probe As New Diagnostics.ProcessStartInfo("ffprobe", "-v error -show_entries format=duration:stream=codec_name -of default=nw=1 " & Wma) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Dim Info As String
-        Using P As Diagnostics.Process = Diagnostics.Process.Start(Probe)
-            Info = P.StandardOutput.ReadToEnd()
-            P.WaitForExit()
-        End Using
+        Dim Info As String = Probe(Wma, "format=duration:stream=codec_name", "default=nw=1")
         Assert.Contains("codec_name=wmav2", Info)
         Dim Seconds As Double = Double.Parse(Info.Split({"duration="}, StringSplitOptions.None)(1).Split(CChar(vbLf))(0), Globalization.CultureInfo.InvariantCulture)
         ' The bounce ends on a whole block: 3 s and at most one block more.

@@ -4,6 +4,7 @@ Imports CommonForms
 Imports GlobalDefinitions
 Imports Project
 Imports AudioChannel = Project.AudioChannel
+Imports H_ = Tests.MainWindowHarness
 
 ''' <summary>
 ''' The dialogs, opened on a ProjectClass as the main program and the track editor open them and
@@ -22,9 +23,7 @@ Public Class CommonFormsTests
     Public Sub New()
         Settings = GlobalDefinitionsTests.UseTempSettingsFolder()
         GlobalSettings.Engine = New GlobalSettings.EngineSettings
-        AE.DriverMode = AE.DriverMode_Enum.WDM
-        GetType(DeviceID).GetField("IDCounter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, 1)
-        Assert.True(AE.Global_Init(IntPtr.Zero), AE.Global_Init_ERRORMSG)
+        ProjectTests.StartEngine()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -55,15 +54,7 @@ Public Class CommonFormsTests
 
     ''' <summary>A stereo 16-bit WAV of Seconds in the project's audio folder (a recording's place).</summary>
     Private Shared Function Recording(ByVal p As ProjectClass, ByVal Name As String, ByVal Seconds As Integer) As String
-        Dim wPath As String = p.Paths.AudioPath & "\" & Name & ".wav"
-        Dim Bytes As Integer = Seconds * Rate * 4
-        Using w As New BinaryWriter(File.Create(wPath))
-            w.Write(Text.Encoding.ASCII.GetBytes("RIFF")) : w.Write(36 + Bytes)
-            w.Write(Text.Encoding.ASCII.GetBytes("WAVEfmt ")) : w.Write(16) : w.Write(1S) : w.Write(2S)
-            w.Write(Rate) : w.Write(Rate * 4) : w.Write(4S) : w.Write(16S)
-            w.Write(Text.Encoding.ASCII.GetBytes("data")) : w.Write(Bytes) : w.Write(New Byte(Bytes - 1) {})
-        End Using
-        Return wPath
+        Return EngineTests.MakeWave(p.Paths.AudioPath & "\" & Name & ".wav", Seconds * Rate, 2, Function(c, i) 0S)
     End Function
 
     ''' <summary>A clip of the whole file at BeatPos (seconds, at the project's 60 BPM).</summary>
@@ -71,10 +62,6 @@ Public Class CommonFormsTests
         Chn.AudioEngineEvents.LockEventList()
         AddClip = p.Edit.Events.AddAudioEvent(Chn.ID, BeatPos, New AudioFileInfo(FilePath), False)
         Chn.AudioEngineEvents.UnLockEventList()
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal f As Form, ByVal Name As String) As T
-        Return DirectCast(f.Controls.Find(Name, True)(0), T)
     End Function
 
     Private Shared Function Music(ByVal p As ProjectClass) As AudioChannel
@@ -100,12 +87,12 @@ Public Class CommonFormsTests
                 Dim f As Form = DirectCast(Dlg, Form)
                 f.Show()
                 ' Only music clips are listed; the "after" choice takes the row picked.
-                Dim List As ListView = Ctl(Of ListView)(f, "MusicEventsView1")
+                Dim List As ListView = H_.Control(Of ListView)(f, "MusicEventsView1")
                 Assert.Equal({"a", "b"}, List.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
                 If Choice = "RadioButton2" Then List.Items(0).Selected = True
-                Ctl(Of RadioButton)(f, Choice).Checked = True
+                H_.Control(Of RadioButton)(f, Choice).Checked = True
                 Dlg.Checkbox2_Checked = MakeSpace
-                Ctl(Of Button)(f, "btnAdd").PerformClick()
+                H_.Control(Of Button)(f, "btnAdd").PerformClick()
                 Assert.Equal(DialogResult.OK, f.DialogResult)
                 Assert.False(f.Visible)
                 Assert.Equal(MakeSpace, Dlg.Checkbox2_Checked)
@@ -123,9 +110,9 @@ Public Class CommonFormsTests
         AddClip(p, p.AudioChannels(0), 1, Recording(p, "voice", 1))
         Dim f As New frmAddAudioFile With {.File = Recording(p, "new", 1), .Project = p}
         f.Show()
-        Ctl(Of CheckBox)(f, "CheckBox1").Checked = False
+        H_.Control(Of CheckBox)(f, "CheckBox1").Checked = False
         ' In start order, with start and end times.
-        Dim Rows = Ctl(Of ListView)(f, "MusicEventsView1").Items.Cast(Of ListViewItem)
+        Dim Rows = H_.Control(Of ListView)(f, "MusicEventsView1").Items.Cast(Of ListViewItem)
         Assert.Equal({"voice", "song"}, Rows.Select(Function(i) i.SubItems(2).Text).ToArray())
         Assert.Equal({"00:05.00", "00:07.00"}, {Rows(1).Text, Rows(1).SubItems(1).Text})
     End Sub
@@ -141,21 +128,21 @@ Public Class CommonFormsTests
             ' Started on the music channel, the group of the copied channel goes there.
             Dim f As New frmPasteAt With {.Project = p, .StartChannelID = Music(p).ID}
             f.Show()
-            Dim Tree As TreeView = Ctl(Of TreeView)(f, "TreeView1")
+            Dim Tree As TreeView = H_.Control(Of TreeView)(f, "TreeView1")
             Assert.Equal("Channel 1... to ... Music 1", Tree.Nodes(0).Text)
             Assert.Equal({0, 0}, {Tree.Nodes(0).ImageIndex, Tree.Nodes(0).Nodes(0).ImageIndex})
             Assert.Equal("Events", Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single().Text)
             Tree.SelectedNode = Tree.Nodes(0)
             If Skip Then
-                Ctl(Of Button)(f, "btnSkipSelected").PerformClick()
+                H_.Control(Of Button)(f, "btnSkipSelected").PerformClick()
                 Assert.Equal({1, 1}, {Tree.Nodes(0).ImageIndex, Tree.Nodes(0).Nodes(0).ImageIndex})
             Else
                 ' Mapped instead to its own channel through the channel list.
-                Dim Channels As ListBox = Ctl(Of ListBox)(f, "ListBox1")
+                Dim Channels As ListBox = H_.Control(Of ListBox)(f, "ListBox1")
                 Channels.SelectedIndex = Channels.Items.Cast(Of Object).ToList().FindIndex(Function(i) i.ToString() = "Channel 1")
                 Assert.Equal("Channel 1... to ... Channel 1", Tree.Nodes(0).Text)
             End If
-            Ctl(Of Button)(f, "btnPaste").PerformClick()
+            H_.Control(Of Button)(f, "btnPaste").PerformClick()
             Assert.False(f.Visible)
         Next
         Assert.Equal({1.0, 20.0}, Voice.AudioEngineEvents.EventsList.Select(Function(c) c.BeatPos).OrderBy(Function(b) b).ToArray())
@@ -174,7 +161,7 @@ Public Class CommonFormsTests
         f.TrackBar1.Value = 10
         f.TrackBar1.Value = -35
         Assert.Equal({Tuple.Create(-1.5, True), Tuple.Create(-6.0, False)}, Changes.ToArray())
-        Assert.Equal("-3.5 dB", Ctl(Of Label)(f, "Label1").Text)
+        Assert.Equal("-3.5 dB", H_.Control(Of Label)(f, "Label1").Text)
     End Sub
 
     ''' <summary>The main form's part of the volume pop-up.</summary>
@@ -237,10 +224,10 @@ Public Class CommonFormsTests
         Dim f As New frmCleanUp
         f.Show()
         p.Util.CleanUp(True, f)
-        Assert.Equal("File: 1/1", Ctl(Of Label)(f, "Label2").Text)
-        Assert.Equal(Path.GetFileName(Unused), Path.GetFileName(Ctl(Of Label)(f, "Label1").Text))
-        Assert.True(Ctl(Of Label)(f, "Label4").Visible)
-        Assert.Equal("1", Ctl(Of Label)(f, "Label4").Text)
+        Assert.Equal("File: 1/1", H_.Control(Of Label)(f, "Label2").Text)
+        Assert.Equal(Path.GetFileName(Unused), Path.GetFileName(H_.Control(Of Label)(f, "Label1").Text))
+        Assert.True(H_.Control(Of Label)(f, "Label4").Visible)
+        Assert.Equal("1", H_.Control(Of Label)(f, "Label4").Text)
         Assert.False(File.Exists(Unused))
         f.Close()
         Assert.True(f.Visible)
@@ -261,9 +248,9 @@ Public Class CommonFormsTests
                 ' The plain dialog, taken when Media Foundation is not ready.
                 Dim f As New frmAddVideoFile
                 f.Show()
-                Ctl(Of TextBox)(f, "txtFile").Text = Video
+                H_.Control(Of TextBox)(f, "txtFile").Text = Video
                 f.chkAudioOnly.Checked = True
-                Ctl(Of Button)(f, "OK_Button").PerformClick()
+                H_.Control(Of Button)(f, "OK_Button").PerformClick()
                 Assert.Equal(DialogResult.OK, f.DialogResult)
                 File = f.SelectedVideoFile : Only = f.chkAudioOnly.Checked
             Else
@@ -271,7 +258,7 @@ Public Class CommonFormsTests
                 Dim f As New frmAddVideoFileWMF
                 Assert.True(f.LoadFile(Video))
                 f.Show()
-                Ctl(Of Button)(f, "OK_Button").PerformClick()
+                H_.Control(Of Button)(f, "OK_Button").PerformClick()
                 Assert.Equal(DialogResult.OK, f.DialogResult)
                 File = f.SelectedFile : Only = f.chkAudioOnly.Checked
             End If
@@ -295,10 +282,10 @@ Public Class CommonFormsTests
         Project.SaveFileManager.TrackEditor = New TrackEditor.frmTrackEditor
         Dim f As New frmSaveAs With {.Project = p}
         f.Show()
-        Assert.Equal("song", Ctl(Of TextBox)(f, "txtName").Text)
-        Ctl(Of TextBox)(f, "txtName").Text = "song v2"
-        Ctl(Of TextBox)(f, "txtFolder").Text = Parent
-        Ctl(Of Button)(f, "OK_Button").PerformClick()
+        Assert.Equal("song", H_.Control(Of TextBox)(f, "txtName").Text)
+        H_.Control(Of TextBox)(f, "txtName").Text = "song v2"
+        H_.Control(Of TextBox)(f, "txtFolder").Text = Parent
+        H_.Control(Of Button)(f, "OK_Button").PerformClick()
         Assert.Equal(DialogResult.OK, f.DialogResult)
 
         Dim NewFolder As String = Parent & "\song v2"
@@ -331,10 +318,10 @@ Public Class CommonFormsTests
         AddHandler p.UpdateEventsView, Sub(Sender, ID) Views += 1
         Dim f As New frmSelectFrom With {.Project = p}
         f.Show()
-        Assert.Equal(7D, Ctl(Of NumericUpDown)(f, "numTo").Value)
-        Ctl(Of NumericUpDown)(f, "numFrom").Value = 4.5D
-        Ctl(Of NumericUpDown)(f, "numTo").Value = 6.5D
-        Ctl(Of Button)(f, "OK_Button").PerformClick()
+        Assert.Equal(7D, H_.Control(Of NumericUpDown)(f, "numTo").Value)
+        H_.Control(Of NumericUpDown)(f, "numFrom").Value = 4.5D
+        H_.Control(Of NumericUpDown)(f, "numTo").Value = 6.5D
+        H_.Control(Of Button)(f, "OK_Button").PerformClick()
         Assert.Equal({False, True}, {First.Selected, Second.Selected})
         Assert.Equal({False, False, False, True}, Volume.Points.Select(Function(pt) pt.Selected).ToArray())
         Assert.Equal(1, Views)
@@ -344,7 +331,7 @@ Public Class CommonFormsTests
     Public Sub RecordHelpForgetsItselfWhenClosed()
         RuntimeSettings.frmRecordHelpObj = New frmRecordHelp
         RuntimeSettings.frmRecordHelpObj.Show()
-        Ctl(Of Button)(RuntimeSettings.frmRecordHelpObj, "btnClose").PerformClick()
+        H_.Control(Of Button)(RuntimeSettings.frmRecordHelpObj, "btnClose").PerformClick()
         Assert.Null(RuntimeSettings.frmRecordHelpObj)
     End Sub
 End Class

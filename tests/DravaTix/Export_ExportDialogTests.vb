@@ -17,7 +17,7 @@ Public Class Export_ExportDialogTests
         Main = H.StartMainWindow()
         GlobalSettings.Engine.DefaultInput = "In 1"
         Main.CreateNewProject(IO.Path.Combine(H.ProjectsFolder, "Mix", "Mix.dravatix"), True)
-        Dim P = DirectCast(H_.GetField(Main, "ProjectOBJ"), Project.ProjectClass)
+        Dim P = MainWindowTests.ProjectOf(Main)
         Dim Wav As String = IO.Path.Combine(H.Folder, "tone.wav")
         H_.MakeWav(Wav, 16)
         Dim Music = P.AudioChannels.First(Function(c) c.IsMusicChannel)
@@ -43,18 +43,6 @@ Public Class Export_ExportDialogTests
         H_.Run(Main, "mnuExportTo_Click", Main, EventArgs.Empty)
     End Sub
 
-    Private Shared Function Probe(ByVal FilePath As String, ByVal Entries As String) As String
-        Dim wInfo As New ProcessStartInfo("ffprobe", "-v error -show_entries " & Entries & " -of default=nw=1:nk=1 """ & FilePath & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using Proc As Process = Process.Start(wInfo)
-            Probe = Proc.StandardOutput.ReadToEnd().Trim().Replace(vbLf, " ")
-            Proc.WaitForExit()
-        End Using
-    End Function
-
-    Private Shared Function Seconds(ByVal FilePath As String) As Double
-        Return Double.Parse(Probe(FilePath, "format=duration"), Globalization.CultureInfo.InvariantCulture)
-    End Function
-
     <Fact>
     Public Sub ExportsTheMixToWaveMp3AndWmaWithTheTrialSilence()
         ' The save dialog's types: m4a (ffmpeg's AAC is there), wav, wma, mp3 (lame is there).
@@ -70,8 +58,8 @@ Public Class Export_ExportDialogTests
                    End Sub)
             H_.WaitFor(Kind.Ext, Function() IO.File.Exists(Target))
             H_.Pump(500)
-            Assert.Equal(Kind.Codec & " 44100 2", Probe(Target, "stream=codec_name,sample_rate,channels"))
-            Assert.InRange(Seconds(Target), 15.9, 16.2)
+            Assert.Equal(Kind.Codec & " 44100 2", EngineTests.Probe(Target, "stream=codec_name,sample_rate,channels").Replace(vbLf, " "))
+            Assert.InRange(EngineTests.Seconds(Target), 15.9, 16.2)
         Next
         Dim b() As Byte = IO.File.ReadAllBytes(IO.Path.Combine(H.Folder, "mix.wav"))
         Dim Silent As Integer = Enumerable.Range(0, 15 * 44100 + 30000).Count(Function(f) BitConverter.ToInt16(b, 44 + f * 4) = 0)
@@ -96,7 +84,7 @@ Public Class Export_ExportDialogTests
 
     <Fact>
     Public Sub ExportsTheMixToM4aThroughTheMp4Encoder()
-        Dim P = DirectCast(H_.GetField(Main, "ProjectOBJ"), Project.ProjectClass)
+        Dim P = MainWindowTests.ProjectOf(Main)
         ' With an artist the encoder asks for no tags; it waits for its Start button and ends on its
         ' own "Done !" message, which are pressed as a user presses them.
         P.ExportTagSettings.tagArtist = "Tester"
@@ -111,9 +99,9 @@ Public Class Export_ExportDialogTests
                    Press(f, "btnExpAudio")
                End Sub)
         Assert.True(Presser.Wait(60000))
-        Assert.Equal("aac 44100 2", Probe(Target, "stream=codec_name,sample_rate,channels"))
-        Assert.InRange(Seconds(Target), 15.9, 16.2)
-        Assert.Equal("Tester", Probe(Target, "format_tags=artist"))
+        Assert.Equal("aac 44100 2", EngineTests.Probe(Target, "stream=codec_name,sample_rate,channels").Replace(vbLf, " "))
+        Assert.InRange(EngineTests.Seconds(Target), 15.9, 16.2)
+        Assert.Equal("Tester", EngineTests.Probe(Target, "format_tags=artist").Replace(vbLf, " "))
     End Sub
 
 End Class

@@ -31,7 +31,7 @@ Public Class KC_KeyboardControllerTests
         Dim Main = H.StartMainWindow()
         GlobalSettings.Engine.DefaultInput = "In 1"
         Main.CreateNewProject(IO.Path.Combine(H.ProjectsFolder, "KC", "KC.dravatix"), True)
-        P = DirectCast(H_.GetField(Main, "ProjectOBJ"), Project.ProjectClass)
+        P = MainWindowTests.ProjectOf(Main)
         H_.Run(Main, "mnuKeyboardController_Click", Main, EventArgs.Empty)
         KC = DirectCast(H_.GetField(Main, "frmKeyboardControllerOBJ"), DravaTix.frmKeyboardController)
         H_.WaitFor("keyboard controller", Function() KC.Visible)

@@ -42,7 +42,7 @@ Friend Class MainWindowHarness
         GlobalSettings.MRUList = New MRUList
         ' Device IDs count on from every earlier engine start in this process; the routing
         ' expects them from 1, as at a program's start.
-        GetType(AudioEngine.DeviceID).GetField("IDCounter", BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, 1)
+        ProjectTests.ResetDeviceIDs()
         Dim wForm As New DravaTix.frmMain
         wForm.Show()
         WaitFor("start-up", Function() Not CBool(GetField(wForm, "AppIsLoading")))
@@ -137,16 +137,7 @@ Friend Class MainWindowHarness
     ''' <summary>Writes a 16-bit stereo WAV file of a sine tone.</summary>
     Public Shared Sub MakeWav(ByVal Path As String, ByVal Seconds As Double)
         Dim wRate As Integer = 44100
-        Dim wFrames As Integer = CInt(wRate * Seconds)
-        Using w As New IO.BinaryWriter(IO.File.Create(Path))
-            w.Write("RIFF".ToCharArray) : w.Write(36 + wFrames * 4) : w.Write("WAVE".ToCharArray)
-            w.Write("fmt ".ToCharArray) : w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(2)) : w.Write(wRate) : w.Write(wRate * 4) : w.Write(CShort(4)) : w.Write(CShort(16))
-            w.Write("data".ToCharArray) : w.Write(wFrames * 4)
-            For i As Integer = 0 To wFrames - 1
-                Dim s As Short = CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / wRate))
-                w.Write(s) : w.Write(s)
-            Next
-        End Using
+        EngineTests.MakeWave(Path, CInt(wRate * Seconds), 2, Function(c, i) CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / wRate)))
     End Sub
 
     ''' <summary>

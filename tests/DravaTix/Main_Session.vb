@@ -35,7 +35,7 @@ Friend Class MainSession
 
     Public ReadOnly Property P As Project.ProjectClass
         Get
-            Return DirectCast(MainWindowHarness.GetField(Main, "ProjectOBJ"), Project.ProjectClass)
+            Return MainWindowTests.ProjectOf(Main)
         End Get
     End Property
 

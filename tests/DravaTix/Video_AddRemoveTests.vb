@@ -43,13 +43,6 @@ Public Class Video_AddRemoveTests
         Return P.AudioChannels.Cast(Of Project.AudioChannel)().Where(Function(c) c.IsVideoAudio).ToArray()
     End Function
 
-    Private Shared Function Duration(ByVal FilePath As String) As Double
-        Dim wInfo As New ProcessStartInfo("ffprobe", "-v error -show_entries format=duration -of default=nw=1:nk=1 """ & FilePath & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(wInfo)
-            Return Double.Parse(p.StandardOutput.ReadToEnd(), Globalization.CultureInfo.InvariantCulture)
-        End Using
-    End Function
-
     <Fact>
     Public Sub AddedVideoGivesItsAudioChannelSnapshotBarAndPreview()
         Using H As New MainWindowHarness
@@ -62,7 +55,7 @@ Public Class Video_AddRemoveTests
             Assert.True(Chn.IsMusicChannel AndAlso Chn.IsVideoAudio)
             Dim Clip = Chn.AudioEngineEvents.EventsList.Cast(Of AudioEngine.WaveEventClass)().Single()
             Assert.Equal("clip", Clip.Title)
-            Assert.InRange(Duration(Clip.FilePath.Replace("\", "/")), 2.9, 3.1)
+            Assert.InRange(EngineTests.Seconds(Clip.FilePath.Replace("\", "/")), 2.9, 3.1)
             ' Snapshots every 2 s, at 0 and 2 s, shown in the editor's bar.
             Assert.Equal(1, P.Video.TotalSnapshots)
             Assert.NotNull(P.Video.SnapshotImage(1))

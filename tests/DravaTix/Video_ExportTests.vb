@@ -31,16 +31,9 @@ Public Class Video_ExportTests
         Assert.Equal(0, H.Unanswered)
     End Sub
 
-    Private Shared Function Probe(ByVal FilePath As String, ByVal Entries As String) As String
-        Dim wInfo As New ProcessStartInfo("ffprobe", "-v error -show_entries " & Entries & " -of default=nw=1:nk=1 """ & FilePath & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(wInfo)
-            Return p.StandardOutput.ReadToEnd().Trim()
-        End Using
-    End Function
-
     ''' <summary>H.264 video of the given size and AAC audio, both lasting Seconds.</summary>
     Private Shared Sub AssertVideo(ByVal FilePath As String, ByVal Size As String, ByVal Seconds As Double)
-        Dim wStreams() As String = Probe(FilePath, "stream=codec_name,width,height,duration").Split(CChar(vbLf))
+        Dim wStreams() As String = EngineTests.Probe(FilePath, "stream=codec_name,width,height,duration").Split(CChar(vbLf))
         Assert.Equal("h264", wStreams(0))
         Assert.Equal(Size, wStreams(1) & "x" & wStreams(2))
         Assert.Equal("aac", wStreams(4))

@@ -14,17 +14,7 @@ Public Class MP4EncoderTests
 
     ''' <summary>A canonical 44-byte-header WAV, 44100 Hz stereo 16-bit, 440 Hz at amplitude 8000.</summary>
     Private Shared Function MakeWave(ByVal Frames As Integer) As String
-        Dim wPath As String = TempPath(".wav")
-        Using w As New BinaryWriter(File.Create(wPath))
-            w.Write("RIFF".ToCharArray()) : w.Write(36 + Frames * 4) : w.Write("WAVEfmt ".ToCharArray())
-            w.Write(16) : w.Write(CShort(1)) : w.Write(CShort(2)) : w.Write(44100) : w.Write(44100 * 4)
-            w.Write(CShort(4)) : w.Write(CShort(16)) : w.Write("data".ToCharArray()) : w.Write(Frames * 4)
-            For i As Integer = 0 To Frames - 1
-                Dim v As Short = CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / 44100))
-                w.Write(v) : w.Write(v)
-            Next
-        End Using
-        Return wPath
+        Return EngineTests.MakeWave(TempPath(".wav"), Frames, 2, Function(c, i) CShort(8000 * Math.Sin(2 * Math.PI * 440 * i / 44100)))
     End Function
 
     Private Shared Function Run(ByVal Tool As String, ByVal Arguments As String) As Byte()

@@ -30,12 +30,17 @@ Public Class ProjectTests
         SaveFileManager.TrackEditor = New EditorSettings
     End Sub
 
-    Private Shared Sub StartEngine()
+    ''' <summary>The engine started on the WDM devices as the program starts it.</summary>
+    Friend Shared Sub StartEngine()
         AE.DriverMode = AE.DriverMode_Enum.WDM
+        ResetDeviceIDs()
+        Assert.True(AE.Global_Init(IntPtr.Zero), AE.Global_Init_ERRORMSG)
+    End Sub
+
+    Friend Shared Sub ResetDeviceIDs()
         ' The program starts the engine once, so its devices are numbered from 1, as the output
         ' routing (indexed by device ID) expects; other tests have started it before.
         GetType(DeviceID).GetField("IDCounter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, 1)
-        Assert.True(AE.Global_Init(IntPtr.Zero), AE.Global_Init_ERRORMSG)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -92,16 +97,7 @@ Public Class ProjectTests
     Private Function MakeWave(ByVal Seconds As Double, ByVal Level As Short) As String
         Directory.CreateDirectory(Folder)
         Dim wPath As String = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".wav")
-        Dim Frames As Integer = CInt(Seconds * Rate)
-        Using w As New BinaryWriter(File.Create(wPath))
-            w.Write("RIFF".ToCharArray()) : w.Write(36 + Frames * 4) : w.Write("WAVEfmt ".ToCharArray())
-            w.Write(16) : w.Write(1S) : w.Write(2S) : w.Write(Rate) : w.Write(Rate * 4)
-            w.Write(4S) : w.Write(16S) : w.Write("data".ToCharArray()) : w.Write(Frames * 4)
-            For i As Integer = 0 To Frames * 2 - 1
-                w.Write(Level)
-            Next
-        End Using
-        Return wPath
+        Return EngineTests.MakeWave(wPath, CInt(Seconds * Rate), 2, Function(c, i) Level)
     End Function
 
     ''' <summary>An undo step holding the channel's clips, as the editors take it before a clip edit.</summary>

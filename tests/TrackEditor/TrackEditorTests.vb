@@ -29,10 +29,8 @@ Public Class TrackEditorTests
 
     Public Sub New()
         GlobalSettings.Engine = New GlobalSettings.EngineSettings
-        AE.DriverMode = AE.DriverMode_Enum.WDM
         ' As at the program's start, the devices are numbered from 1 (other tests started the engine).
-        GetType(DeviceID).GetField("IDCounter", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, 1)
-        Assert.True(AE.Global_Init(IntPtr.Zero), AE.Global_Init_ERRORMSG)
+        ProjectTests.StartEngine()
         ' The engines of the project (and of the editor's own first project) take the devices that
         ' Global_Init lists.
         P = New ProjectClass
@@ -78,19 +76,11 @@ Public Class TrackEditorTests
     ''' <summary>A 16-bit stereo WAV whose level swells and falls once a second.</summary>
     Private Function MakeWave(ByVal Seconds As Integer) As String
         Directory.CreateDirectory(Folder)
-        Dim wPath As String = Path.Combine(Folder, "tone.wav")
-        Dim Frames As Integer = Seconds * Rate
-        Using w As New BinaryWriter(File.Create(wPath))
-            w.Write("RIFF".ToCharArray()) : w.Write(36 + Frames * 4) : w.Write("WAVEfmt ".ToCharArray())
-            w.Write(16) : w.Write(1S) : w.Write(2S) : w.Write(Rate) : w.Write(Rate * 4)
-            w.Write(4S) : w.Write(16S) : w.Write("data".ToCharArray()) : w.Write(Frames * 4)
-            For i As Integer = 0 To Frames - 1
-                Dim t As Double = i / Rate
-                Dim s As Short = CShort(6000 * Math.Abs(Math.Sin(Math.PI * t)) * Math.Sin(2 * Math.PI * 220 * t))
-                w.Write(s) : w.Write(s)
-            Next
-        End Using
-        Return wPath
+        Return EngineTests.MakeWave(Path.Combine(Folder, "tone.wav"), Seconds * Rate, 2,
+                                    Function(c, i)
+                                        Dim t As Double = i / Rate
+                                        Return CShort(6000 * Math.Abs(Math.Sin(Math.PI * t)) * Math.Sin(2 * Math.PI * 220 * t))
+                                    End Function)
     End Function
 
     Private Sub AddClip(ByVal ChannelID As Long, ByVal BeatPos As Double, ByVal FilePath As String)

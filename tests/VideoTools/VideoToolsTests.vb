@@ -39,14 +39,6 @@ Public Class VideoToolsTests
         Return wPath
     End Function
 
-    Private Shared Function ProbeValue(ByVal FilePath As String, ByVal Entries As String) As String
-        Return Run("ffprobe", "-show_entries " & Entries & " -of default=nw=1:nk=1 """ & FilePath & """").Trim()
-    End Function
-
-    Private Shared Function Seconds(ByVal Text As String) As Double
-        Return Double.Parse(Text, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
     ''' <summary>The colour of the top and the bottom row's middle pixel.</summary>
     Private Shared Sub AssertUpright(ByVal Frame As Bitmap)
         Dim wTop As Color = Frame.GetPixel(Frame.Width \ 2, 2)
@@ -98,8 +90,8 @@ Public Class VideoToolsTests
             Assert.Equal(New Size(120, 80), wSnap.Size)
             AssertUpright(wSnap)
         End Using
-        Assert.Equal("pcm_s16le" & vbLf & "44100" & vbLf & "2", ProbeValue(wWave, "stream=codec_name,sample_rate,channels"))
-        Assert.InRange(Seconds(ProbeValue(wWave, "format=duration")), 2.9, 3.1)
+        Assert.Equal("pcm_s16le" & vbLf & "44100" & vbLf & "2", EngineTests.Probe(wWave, "stream=codec_name,sample_rate,channels"))
+        Assert.InRange(EngineTests.Seconds(wWave), 2.9, 3.1)
     End Sub
 
     ''' <summary>The form as Main shows it, with Media Foundation started.</summary>
@@ -136,9 +128,9 @@ Public Class VideoToolsTests
 
         ' The clip's own audio is replaced by the WAV, which is longer than the video.
         Assert.Equal("h264" & vbLf & "Main" & vbLf & "video" & vbLf & "64" & vbLf & "48" & vbLf & "aac" & vbLf & "LC" & vbLf & "audio",
-                     ProbeValue(wOut, "stream=codec_name,profile,width,height,codec_type"))
-        Assert.Equal("48000" & vbLf & "2", ProbeValue(wOut, "stream=sample_rate,channels -select_streams a"))
-        Assert.InRange(Seconds(ProbeValue(wOut, "format=duration")), 3.95, 4.1)
+                     EngineTests.Probe(wOut, "stream=codec_name,profile,width,height,codec_type"))
+        Assert.Equal("48000" & vbLf & "2", EngineTests.Probe(wOut, "stream=sample_rate,channels -select_streams a"))
+        Assert.InRange(EngineTests.Seconds(wOut), 3.95, 4.1)
         AssertFirstFrameUpright(wOut)
     End Sub
 
@@ -149,9 +141,9 @@ Public Class VideoToolsTests
         Dim wOut As String = TempPath(".mp4")
         Assert.True(Encode(wImage, MakeWave(2.5), wOut))
 
-        Assert.Equal("h264" & vbLf & "aac", ProbeValue(wOut, "stream=codec_name"))
-        Assert.InRange(Seconds(ProbeValue(wOut, "stream=duration -select_streams v")), 2.45, 2.6)
-        Assert.InRange(Seconds(ProbeValue(wOut, "format=duration")), 2.45, 2.6)
+        Assert.Equal("h264" & vbLf & "aac", EngineTests.Probe(wOut, "stream=codec_name"))
+        Assert.InRange(EngineTests.Seconds(wOut, "stream=duration -select_streams v"), 2.45, 2.6)
+        Assert.InRange(EngineTests.Seconds(wOut), 2.45, 2.6)
         AssertFirstFrameUpright(wOut)
     End Sub
 
