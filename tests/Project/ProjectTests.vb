@@ -336,6 +336,7 @@ Public Class ProjectTests
         Opened.Add(q)
         Assert.Equal({"Voice", "Music 1", "Main 1"}, q.ChannelsOrder.Select(Function(id) q.AudioChannel(id).ChannelName).ToArray())
         Assert.Equal(AudioChannel.AudioChannelType.Main, q.AudioChannel(q.ChannelsOrder(2)).Type)
+        Assert.Contains(q.AudioChannel(q.ChannelsOrder(2)).AudioEngineChannel, q.AudioEngineOBJ.MainChannels)
         Dim Chn As AudioChannel = q.AudioChannel(q.ChannelsOrder(0))
         Assert.Equal(-3, Chn.Volume, 3)
         Assert.Equal(1, Chn.AudioEngineEvents.EventsList.Single().BeatPos, 6)

@@ -455,13 +455,12 @@ LoadVerifyPaths:
 			End If
 			ResizeFact = BriteRel.DPI.GetDpiX() / SaveFileDPI
 			For Each chn As AudioChannel In AudioChannelsList
-				Dim newChnID As Long = Project.Edit.Track.AddNewAudioTrack()
-				Dim newChn As Project.AudioChannel = Project.AudioChannel(newChnID)
+				' Made with its own type and ID, so that the engine holds it in the list of its kind.
+				Project.Edit.Track.AddCustomAudioTrack(chn.Type, chn.ID, -1)
+				Dim newChn As Project.AudioChannel = Project.AudioChannel(chn.ID)
 				With newChn
-					.ID = chn.ID
 					.ChannelName = chn.Name
 					.InputDeviceID = pvGetMatchingInputDevice(chn.InputID, chn.InputName)
-					.Type = chn.Type
 					.Pan = chn.Pan
 					.Trim = chn.Trim
 					.Volume = chn.Volume
