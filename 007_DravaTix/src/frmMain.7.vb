@@ -500,7 +500,11 @@ Partial Public Class frmMain
     Private Sub DebugShowButtons()
     End Sub
 
-    Private Sub TrackEditor_ShowAdditionalDebugInfo(text As String)
+    Private Sub TrackEditor_ShowDebugInfo(info As DebugInfo) Handles TrackEditor.ShowDebugInfo
+        If info.Ex IsNot Nothing Then Throw info.Ex
+    End Sub
+
+    Private Sub TrackEditor_ShowAdditionalDebugInfo(text As String) Handles TrackEditor.ShowAdditionalDebugInfo
     End Sub
 
     Private Sub ShowDebugTab()

@@ -13,6 +13,8 @@ Partial Public Class frmTrackEditor
     Public Event StartClipMovement As StartClipMovementEventHandler
     Public Event PlayerSeekRelative As PlayerSeekRelativeEventHandler
     Public Event ClipGainShortCut As ClipGainShortCutEventHandler
+    Public Event ShowDebugInfo(info As DebugInfo)
+    Public Event ShowAdditionalDebugInfo(text As String)
 
 #End Region
 
