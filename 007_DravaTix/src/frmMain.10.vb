@@ -652,7 +652,12 @@ Partial Public Class frmMain
         tmpF.activeProject = ProjectOBJ
         tmpF.saveObj = tmpSaveObj
         tmpF.lblProject.Text = IO.Path.GetFileNameWithoutExtension(OpenFile)
+        Dim ChannelsBefore As New List(Of AudioChannel)(ProjectOBJ.AudioChannels)
         tmpF.ShowDialog(Me)
+        ' Each imported channel is recorded as a channel added from the Channels menu is.
+        For Each Chn As AudioChannel In ProjectOBJ.AudioChannels.Except(ChannelsBefore)
+            utilAddNewChannelUndo(Chn.ID, "channel")
+        Next
         ' The inspected project is deactivated once the dialog closes, whatever the dialog's
         ' result was.
         tmpProject.Deactivate()

@@ -28,6 +28,10 @@ Public Class Main_Project
             Assert.Equal({1.0}, MainSession.Clips(Copies(1)).Select(Function(c) c.BeatPos))
             Assert.Empty(MainSession.Clips(S.Channel("Music 1")))
             Assert.Equal("Main 1", S.P.AudioChannel(S.P.ChannelsOrder.Last()).ChannelName)
+            ' The import is a change of the project, and Undo takes it back.
+            Assert.True(S.P.FileChanged)
+            S.Click("btnUndo_Click")
+            Assert.Single(S.P.AudioChannels.Where(Function(c) c.ChannelName = "Channel 1"))
         End Using
     End Sub
 
