@@ -433,6 +433,10 @@ Loop1:
     End Sub
 
     Private Sub frmKeyboardController_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        ' A closed controller stops listening to the channels, as it does for a removed channel.
+        For Each ch As Project.AudioChannel In wProject.AudioChannels
+            ProjectChannelEvents_ChannelRemoved(ch)
+        Next
         MainFormCalls = Nothing
         wProject = Nothing
 

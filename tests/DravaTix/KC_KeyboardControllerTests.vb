@@ -120,6 +120,19 @@ Public Class KC_KeyboardControllerTests
     End Sub
 
     <Fact>
+    Public Sub ReopenedControllerChangesTheVolume()
+        Dim Main = DirectCast(KC.Owner, DravaTix.frmMain)
+        KC.Close()
+        H_.Run(Main, "mnuKeyboardController_Click", Main, EventArgs.Empty)
+        Dim Reopened = DirectCast(H_.GetField(Main, "frmKeyboardControllerOBJ"), DravaTix.frmKeyboardController)
+        H_.WaitFor("keyboard controller", Function() Reopened.Visible)
+        H_.Pump(300)
+        Dim Chn = P.AudioChannel(CLng(H_.GetField(Reopened, "SelectedChannelID")))
+        H_.Run(Reopened, "frmKeyboardController_KeyDown", Reopened, New KeyEventArgs(Keys.Add))
+        Assert.Equal(1, Chn.Volume, 6)
+    End Sub
+
+    <Fact>
     Public Sub VolumeReminderShowsUntilDontShowAgainIsTicked()
         Dim Reminders As Integer = 0
         For Each Level As String In {"3", "-2.5"}
