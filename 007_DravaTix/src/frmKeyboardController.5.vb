@@ -662,10 +662,10 @@ Loop1:
 
     Private Sub frmKeyboardController_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         util_AddSubMenuItems(mnuTrim, TabPage2)
-        util_AddSubMenuItems(mnuSplit, TabPage3)
-        util_AddSubMenuItems(mnuMovement, TabPage4)
-        util_AddSubMenuItems(mnuFadeInOut, TabPage5)
-        util_AddSubMenuItems(mnuClipGain, TabPage6)
+        util_AddSubMenuItems(mnuSplit, TabPage6)
+        util_AddSubMenuItems(mnuMovement, TabPage3)
+        util_AddSubMenuItems(mnuFadeInOut, TabPage4)
+        util_AddSubMenuItems(mnuClipGain, TabPage5)
 
         CreateButtonsShortCuts()
 

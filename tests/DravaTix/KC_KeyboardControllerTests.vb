@@ -117,6 +117,13 @@ Public Class KC_KeyboardControllerTests
         H_.Pump(200)
         Assert.Equal(1.0, Clip.GetEndBeatN(Clock, 0), 3)
         Assert.Equal(Keys.Control Or Keys.R, Trim.DropDownItems.OfType(Of ToolStripMenuItem)().First(Function(m) m.Text = "Trim right").ShortcutKeys)
+        ' Each submenu holds the buttons of the tab it names: Split's one item splits at the cursor.
+        P.Seek(0.5)
+        Dim Split = DirectCast(H_.GetField(KC, "mnuSplit"), ToolStripMenuItem)
+        Assert.Equal({"Split"}, Split.DropDownItems.OfType(Of ToolStripMenuItem)().Select(Function(m) m.Text))
+        Split.DropDownItems(0).PerformClick()
+        H_.Pump(200)
+        Assert.Equal(0.5, Clip.GetEndBeatN(Clock, 0), 3)
     End Sub
 
     <Fact>
