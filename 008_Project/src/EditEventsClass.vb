@@ -643,8 +643,8 @@ L1:
             If BeatN - ev1.BeatPos < ev1.FadeIN_LengthBeats Then ev1.FadeIN_LengthBeats = BeatN - ev1.BeatPos
 
             ' Each effect on the new piece is replaced by the object returned from
-            ' Manager.CloneVST, initialised, and then given the source effect's saved program. If
-            ' cloning fails, the original effect stays at that index.
+            ' Manager.CloneVST, loaded, initialised, and then given the source effect's saved program.
+            ' If cloning fails, the original effect stays at that index.
             ReAssignClonedClipVSTs(ev2)
 
             Return True
@@ -659,7 +659,9 @@ L1:
             Dim src_vst = src_fx.FXList(index)
             Dim dest_vst = Manager.CloneVST(src_vst, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
 
-            If dest_vst IsNot Nothing Then
+            ' The copy is loaded from the source's path, as every place that recreates an effect does.
+            If dest_vst IsNot Nothing AndAlso VSTUtil.LoadVstEX(dest_vst, src_vst.Info.dllPath, Project.GetHashCode) Then
+                dest_vst.DisplayName = src_vst.DisplayName : dest_vst.workMode = src_vst.workMode
                 src_fx.ReplaceFX_at_Index(index, dest_vst)
 
                 dest_vst.Init(0, AudioEngine.AE.ASIO_BufferSize, AudioEngine.AE.SampleRate, False)

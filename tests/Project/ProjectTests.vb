@@ -122,6 +122,17 @@ Public Class ProjectTests
         Return p.AudioChannel(ChannelID).AudioEngineEvents.EventsList
     End Function
 
+    ''' <summary>Splits the clip at BeatN with the list locked, as the editors split; returns the right-hand piece.</summary>
+    Private Shared Function SplitClip(ByVal p As ProjectClass, ByVal ChannelID As Long, ByVal Ev As WaveEventClass, ByVal BeatN As Double) As WaveEventClass
+        Dim SecondID As Long
+        With p.AudioChannel(ChannelID).AudioEngineEvents
+            .LockEventList()
+            Assert.True(p.Edit.Events.SplitEvent(Ev.ID, BeatN, ChannelID, SecondID))
+            .UnLockEventList()
+        End With
+        Return Clips(p, ChannelID).Single(Function(c) c.ID = SecondID)
+    End Function
+
     <Fact>
     Public Sub NewProjectHasItsDefaultChannelsRouted()
         Dim p As ProjectClass = NewProject("new")
@@ -212,13 +223,8 @@ Public Class ProjectTests
         Assert.Equal(3, Ev.GetEndBeatN(p.AudioEngineOBJ.MidiClock), 3)
 
         EventsUndo(p, ChnID, "split")
-        Dim SecondID As Long
-        With p.AudioChannel(ChnID).AudioEngineEvents
-            .LockEventList()
-            Assert.True(p.Edit.Events.SplitEvent(Ev.ID, 2, ChnID, SecondID))
-            .UnLockEventList()
-        End With
-        Dim Second As WaveEventClass = Clips(p, ChnID).Single(Function(c) c.ID = SecondID)
+        Dim Second As WaveEventClass = SplitClip(p, ChnID, Ev, 2)
+        Dim SecondID As Long = Second.ID
         Assert.Equal(2, Ev.GetEndBeatN(p.AudioEngineOBJ.MidiClock), 3)
         Assert.Equal(1000, Second.StartSampleMS, 1)
 
@@ -247,6 +253,34 @@ Public Class ProjectTests
         p.Undo.DoRedo()
         Assert.Equal(2, Clips(p, ChnID).Count)
         Assert.Equal("split", p.Undo.UndoCaption)
+    End Sub
+
+    <Fact>
+    Public Sub SplitGivesBothPiecesTheClipsPlugInWithItsProgram()
+        ' The stand-in plug-in, scanned from its folder as the program scans its plug-in folders.
+        Dim Plugin As String = Path.Combine(Path.GetDirectoryName(GetType(VSTFx).Assembly.Location), "VSTPlugins", "StandInGain.dll")
+        GlobalSettings.Engine.VSTPaths.Add(Path.GetDirectoryName(Plugin))
+        Manager.ScanVSTs(New Manager.VSTManagerEventClass)
+        Dim p As ProjectClass = NewProject("splitfx")
+        Dim ChnID As Long = p.AudioChannels(0).ID
+        Dim Ev As WaveEventClass = AddClip(p, ChnID, 0, MakeWave(2, 8000))
+        ' A clip effect as the main window adds one: loaded, initialised, its gain halved.
+        Dim Fx As VSTFx = Manager.GetVSTObj(Plugin, AE.SampleRate, p.AudioEngineOBJ.MidiClock)
+        Assert.True(VSTUtil.LoadVstEX(Fx, Plugin, p.GetHashCode))
+        Fx.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
+        Fx.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
+        Fx.Program_SetParameter(0, 0.25)
+        Ev.FXSettings.AddVST(Fx)
+        Ev.FXSettings.ChangeFXPathOrderFLAG = True
+
+        Dim Copy As VSTFx = SplitClip(p, ChnID, Ev, 1).FXSettings.FXList(0)
+        Assert.NotSame(Fx, Copy)
+        Assert.Equal(0.25F, Copy.Program_GetParamValue(0))
+        ' Both pieces sound through their own plug-in: the export has the file's level halved throughout.
+        Dim Target As String = Path.Combine(Folder, "splitfx.wav")
+        Assert.True(Export.ExportToAudio(p, Target, Export.AudioFormatEnum.Wave, Nothing, False, New BounceDialog, False))
+        Dim b() As Byte = File.ReadAllBytes(Target)
+        Assert.Equal({4000S, 4000S}, {0.5, 1.5}.Select(Function(s) BitConverter.ToInt16(b, 44 + CInt(s * Rate) * 4)))
     End Sub
 
     <Fact>
