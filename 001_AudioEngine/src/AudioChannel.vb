@@ -113,9 +113,13 @@ Public Class AudioChannel
                 Return False
             End If
         Next
+        ' Each insert reads the link before it, as RequestData_Internal hands it on, from its Init on.
+        Dim Prev As DataFlow_ParentClass = Me
         For Each Fx In FXList
             If Fx.workMode = VSTFx.workMode_Enum.None Then Fx.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
+            Fx.InputObj = Prev
             Fx.Init(StartSampleN, BufferSize_Samples, EngineSampleRate, False)
+            Prev = Fx
         Next
         Return True
     End Function

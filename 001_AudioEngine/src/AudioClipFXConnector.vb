@@ -83,6 +83,14 @@ Public Class AudioClipFXConnector
         ' -1 rebuilds all six filters and clears all filter history.
         SetupEQ(EngineSampleRate, -1)
         Me.ErrorString = Me.InputObj.ErrorString
+        ' The clip's effects are initialised here, each after it gets the link before it as
+        ' RequestData_Internal wires the chain (an effect may take its input at Init).
+        Dim Prev As DataFlow_ParentClass = If(wFXSettings.DoEQ, Me, InputObj)
+        For I = 0 To wFXSettings.FXCount - 1
+            wFXSettings.FXList(I).InputObj = Prev
+            wFXSettings.FXList(I).Init(StartSampleN, BufferSize_Samples, EngineSampleRate, False)
+            Prev = wFXSettings.FXList(I)
+        Next
 
 
         Return NewSyncCodesDetected

@@ -202,6 +202,34 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub AmpSimShapesTheBounceAsChannelInsertAndAsClipEffect()
+        ' Added as the program adds them with the engine stopped: the insert unwired in the channel's
+        ' list, the clip effect initialised before the clip's chain is wired.
+        Dim Source As String = MakeWave(Rate, 2, Function(c, i) CShort(3000 * Math.Sin(2 * Math.PI * 500 * i / Rate)))
+        Dim Input As AudioChannel = Nothing
+        Dim Dry() As Short = Bounce(MakeEngine({Clip(Source, 0, 0, 1000)}, Input), Rate, False)
+        Dim Engine As AE = MakeEngine({Clip(Source, 0, 0, 1000)}, Input)
+        Dim Insert As VSTFx = EffectTests.MakeFx("AmpSim FX")
+        Insert.InputObj = Nothing
+        Input.FXList.Add(Insert)
+        Dim AsInsert() As Short = Bounce(Engine, Rate, False)
+        AudioClipFX_Settings.ClipFXPool = New ClipFXPool_Class
+        Dim Ev As WaveEventClass = Clip(Source, 0, 0, 1000)
+        Dim ClipFx As VSTFx = EffectTests.MakeFx("AmpSim FX")
+        ClipFx.InputObj = Nothing
+        ClipFx.Init(0, AE.ASIO_BufferSize, Rate, False)
+        Ev.FXSettings.AddVST(ClipFx)
+        Ev.FXSettings.ChangeFXPathOrderFLAG = True
+        Dim AsClipFx() As Short = Bounce(MakeEngine({Ev}, Input), Rate, False)
+        Dim Level = Function(S() As Short) S.Max(Function(v) Math.Abs(CInt(v)))
+        For Each Wet In {AsInsert, AsClipFx}
+            Assert.Equal(Dry.Length, Wet.Length)
+            Assert.NotInRange(Level(Wet), Level(Dry) * 0.9, Level(Dry) * 1.1)
+        Next
+        File.Delete(Source)
+    End Sub
+
+    <Fact>
     Public Sub PreFaderSendReachesTheAuxWithItsTrimAndPan()
         ' The input channel is muted; its block before the fader goes through a send at -6 dB trim,
         ' panned hard left, to an aux channel, which the main channel mixes.
