@@ -40,6 +40,12 @@ Public Class GFControlClass
     Public Event MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
     Public Event MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
 
+    ''' <summary>
+    ''' The deepest element that took the last press, its Preview_MouseDown included. As WinForms
+    ''' clicks only the control that was pressed, a click reaches no other element: not one that a
+    ''' drag ended over, nor one under an element that took the press for itself.
+    ''' </summary>
+    Private Shared Pressed As GFControlClass
     Private wChildControls As New List(Of GFControlClass)
     Private wDPIScaled As Boolean
     Private wMouseInside As Boolean
@@ -241,7 +247,7 @@ Public Class GFControlClass
         For i As Integer = Children.Count - 1 To 0 Step -1
             If Children(i).Visible AndAlso Children(i).Global_Click(sender, X, Y, Button) Then Return True
         Next
-        If Enabled Then Handler_Click(sender, X, Y, Button)
+        If Enabled AndAlso Pressed Is Me Then Handler_Click(sender, X, Y, Button)
         Return True
     End Function
 
@@ -257,6 +263,7 @@ Public Class GFControlClass
 
     Public Function Global_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) As Boolean
         If Not Rect.Contains(e.X, e.Y) Then Return False
+        Pressed = Me
         If Preview_MouseDown(sender, e) Then Return True
         Dim Children As List(Of GFControlClass) = SortedChildren()
         For i As Integer = Children.Count - 1 To 0 Step -1

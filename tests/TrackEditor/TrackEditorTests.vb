@@ -148,6 +148,19 @@ Public Class TrackEditorTests
     End Sub
 
     <Fact>
+    Public Sub DraggingAClipIntoTheLaneAboveMovesItThere()
+        Dim From As Point = Body(ClipCtrl(MusicID))
+        Dim Target As Rectangle = Lane(AudioID).Rect
+        Drag(From, 0, Target.Y + Target.Height * 3 \ 4 - From.Y)
+        Assert.Empty(Clips(MusicID))
+        Assert.Equal({1.0, 8.0}, Clips(AudioID).Select(Function(c) c.BeatPos).OrderBy(Function(b) b).ToArray())
+        Assert.Equal("move event(s)", P.Undo.UndoCaption)
+        P.Undo.DoUndo()
+        Assert.Equal(1, Clips(MusicID).Single().BeatPos, 3)
+        Assert.Equal(8, Clips(AudioID).Single().BeatPos, 3)
+    End Sub
+
+    <Fact>
     Public Sub DraggingTheEdgesResizesTheClip()
         Dim PPB As Double = Lane(AudioID).PixelsPerBeat
         Dim Ctrl As GFWaveformCtrl = ClipCtrl(AudioID)
@@ -323,11 +336,12 @@ Public Class TrackEditorTests
         Raise(Name, New MouseEventArgs(Button, 1, At.X, At.Y, 0))
     End Sub
 
+    ''' <summary>A release over the container raises Click before MouseUp, as WinForms does.</summary>
     Private Sub ClickAt(ByVal At As Point, Optional ByVal Button As MouseButtons = MouseButtons.Left)
         Mouse("MouseMove", At)
         Mouse("MouseDown", At, Button)
-        Mouse("MouseUp", At, Button)
         Raise("Click", EventArgs.Empty)
+        Mouse("MouseUp", At, Button)
     End Sub
 
     Private Sub Drag(ByVal From As Point, ByVal DX As Integer, ByVal DY As Integer)
@@ -336,6 +350,7 @@ Public Class TrackEditorTests
         Mouse("MouseDown", From, MouseButtons.Left)
         Mouse("MouseMove", New Point(From.X + DX \ 2, From.Y + DY \ 2), MouseButtons.Left)
         Mouse("MouseMove", [To], MouseButtons.Left)
+        Raise("Click", EventArgs.Empty)
         Mouse("MouseUp", [To], MouseButtons.Left)
     End Sub
 
