@@ -243,6 +243,24 @@ Public Class TrackEditorTests
         Assert.Equal("move automation points", P.Undo.UndoCaption)
     End Sub
 
+    <Fact>
+    Public Sub DraggingAPointOverAClipMovesThatLaneAlone()
+        ' The audio clip ends the project, so selecting it would select every lane's point 1.
+        Dim Pan As AutomationClass = P.Edit.Automation.AddAutomationToChannel(AudioID, AutomationClass.AutomationType_ENUM.Pan, 0, 0, 0)
+        P.Edit.Automation.AddPoint(Pan, 12, 0.5)
+        Pan.UnLockEventList()
+        Editor.UpdateAllChannelsEvents()
+        Shot().Dispose()
+        Dim VolumeBefore As Double() = Volume.Points.Select(Function(pt) pt.Value).ToArray()
+        Dim ChannelVolume As Double = P.AudioChannel(AudioID).Volume
+        Dim At As Point = OnLine(12, 0.5)
+        ClickAt(At)
+        Drag(At, 0, -48)
+        Assert.True(Pan.Points.Single(Function(pt) pt.BeatN = 12).Value > 0.6)
+        Assert.Equal(VolumeBefore, Volume.Points.Select(Function(pt) pt.Value).ToArray())
+        Assert.Equal(ChannelVolume, P.AudioChannel(AudioID).Volume)
+    End Sub
+
     Private Function Controller(ByVal ChannelID As Long) As AudioChannelController
         Return Box.ChildControls.OfType(Of AudioChannelController).Single(Function(c) c.AudioChannel.ID = ChannelID)
     End Function
