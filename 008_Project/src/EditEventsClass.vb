@@ -661,7 +661,7 @@ L1:
 
             ' The copy is loaded from the source's path, as every place that recreates an effect does.
             If dest_vst IsNot Nothing AndAlso VSTUtil.LoadVstEX(dest_vst, src_vst.Info.dllPath, Project.GetHashCode) Then
-                dest_vst.DisplayName = src_vst.DisplayName : dest_vst.workMode = src_vst.workMode
+                dest_vst.DisplayName = src_vst.DisplayName : dest_vst.workMode = src_vst.workMode : dest_vst.Bypass = src_vst.Bypass
                 src_fx.ReplaceFX_at_Index(index, dest_vst)
 
                 dest_vst.Init(0, AudioEngine.AE.ASIO_BufferSize, AudioEngine.AE.SampleRate, False)

@@ -255,32 +255,88 @@ Public Class ProjectTests
         Assert.Equal("split", p.Undo.UndoCaption)
     End Sub
 
-    <Fact>
-    Public Sub SplitGivesBothPiecesTheClipsPlugInWithItsProgram()
-        ' The stand-in plug-in, scanned from its folder as the program scans its plug-in folders.
+    ''' <summary>Puts the stand-in plug-in, scanned from its folder, on the clip as the main window adds a clip effect: loaded, initialised, its gain set.</summary>
+    Private Shared Function AddStandInGain(ByVal p As ProjectClass, ByVal Ev As WaveEventClass, ByVal Gain As Single) As VSTFx
         Dim Plugin As String = Path.Combine(Path.GetDirectoryName(GetType(VSTFx).Assembly.Location), "VSTPlugins", "StandInGain.dll")
         GlobalSettings.Engine.VSTPaths.Add(Path.GetDirectoryName(Plugin))
         Manager.ScanVSTs(New Manager.VSTManagerEventClass)
+        AddStandInGain = Manager.GetVSTObj(Plugin, AE.SampleRate, p.AudioEngineOBJ.MidiClock)
+        Assert.True(VSTUtil.LoadVstEX(AddStandInGain, Plugin, p.GetHashCode))
+        AddStandInGain.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
+        AddStandInGain.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
+        AddStandInGain.Program_SetParameter(0, Gain)
+        Ev.FXSettings.AddVST(AddStandInGain)
+        Ev.FXSettings.ChangeFXPathOrderFLAG = True
+    End Function
+
+    ''' <summary>Exports the project to a WAV and reads the left sample at each of the seconds.</summary>
+    Private Function ExportedLevels(ByVal p As ProjectClass, ByVal ParamArray Seconds() As Double) As Short()
+        Dim Target As String = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".wav")
+        Assert.True(Export.ExportToAudio(p, Target, Export.AudioFormatEnum.Wave, Nothing, False, New BounceDialog, False))
+        Dim b() As Byte = File.ReadAllBytes(Target)
+        Return Seconds.Select(Function(s) BitConverter.ToInt16(b, 44 + CInt(s * Rate) * 4)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub SplitGivesBothPiecesTheClipsPlugInsWithTheirProgramAndBypass()
         Dim p As ProjectClass = NewProject("splitfx")
         Dim ChnID As Long = p.AudioChannels(0).ID
         Dim Ev As WaveEventClass = AddClip(p, ChnID, 0, MakeWave(2, 8000))
-        ' A clip effect as the main window adds one: loaded, initialised, its gain halved.
-        Dim Fx As VSTFx = Manager.GetVSTObj(Plugin, AE.SampleRate, p.AudioEngineOBJ.MidiClock)
-        Assert.True(VSTUtil.LoadVstEX(Fx, Plugin, p.GetHashCode))
-        Fx.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
-        Fx.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
-        Fx.Program_SetParameter(0, 0.25)
-        Ev.FXSettings.AddVST(Fx)
-        Ev.FXSettings.ChangeFXPathOrderFLAG = True
+        Dim Fx As VSTFx = AddStandInGain(p, Ev, 0.25)
+        ' A second effect, switched off in the clip's list: were it on, it would silence the clip.
+        AddStandInGain(p, Ev, 0).Bypass = True
 
         Dim Copy As VSTFx = SplitClip(p, ChnID, Ev, 1).FXSettings.FXList(0)
         Assert.NotSame(Fx, Copy)
         Assert.Equal(0.25F, Copy.Program_GetParamValue(0))
-        ' Both pieces sound through their own plug-in: the export has the file's level halved throughout.
-        Dim Target As String = Path.Combine(Folder, "splitfx.wav")
-        Assert.True(Export.ExportToAudio(p, Target, Export.AudioFormatEnum.Wave, Nothing, False, New BounceDialog, False))
-        Dim b() As Byte = File.ReadAllBytes(Target)
-        Assert.Equal({4000S, 4000S}, {0.5, 1.5}.Select(Function(s) BitConverter.ToInt16(b, 44 + CInt(s * Rate) * 4)))
+        ' Both pieces sound through their own halving plug-in, and neither through the switched-off one.
+        Assert.Equal({4000S, 4000S}, ExportedLevels(p, 0.5, 1.5))
+    End Sub
+
+    <Fact>
+    Public Sub UndoOfADeletedClipBringsItBackWithItsPlugIn()
+        Dim p As ProjectClass = NewProject("deletefx")
+        Dim ChnID As Long = p.AudioChannels(0).ID
+        Dim Ev As WaveEventClass = AddClip(p, ChnID, 0, MakeWave(1, 8000))
+        AddStandInGain(p, Ev, 0.25)
+        ' As the track editor deletes the selected clips.
+        EventsUndo(p, ChnID, "delete event(s)")
+        With p.AudioChannel(ChnID).AudioEngineEvents
+            .LockEventList()
+            p.Edit.Events.RemoveEvent(Ev.ID, ChnID)
+            .UnLockEventList()
+        End With
+        ' The deleted clip's plug-in is freed; the undo step keeps its snapshot.
+        p.Undo.ScanAndFillVstData()
+        Assert.Empty(Clips(p, ChnID))
+
+        p.Undo.DoUndo()
+        Assert.Equal(Ev.ID, Clips(p, ChnID).Single().ID)
+        Assert.Equal({4000S}, ExportedLevels(p, 0.5))
+        p.Undo.DoRedo()
+        Assert.Empty(Clips(p, ChnID))
+    End Sub
+
+    <Fact>
+    Public Sub UndoOfASplitJoinsAClipWhosePlugInCameBackByRedo()
+        Dim p As ProjectClass = NewProject("redofx")
+        Dim ChnID As Long = p.AudioChannels(0).ID
+        Dim Ev As WaveEventClass = AddClip(p, ChnID, 0, MakeWave(2, 8000))
+        ' As the Clip tab adds an effect: the undo step first, then the plug-in.
+        Dim Added As New UndoClass("add clip fx", ChnID, BriteRel.UndoStateTypeENUM.ClipFX, UndoClass.InternalType.None)
+        Dim State As New UndoState.ClipFxAdded With {.EventID = Ev.ID}
+        State.SaveState(p, ChnID)
+        Added.States.Add(State)
+        p.Undo.AddUndo(Added)
+        AddStandInGain(p, Ev, 0.25)
+        p.Undo.DoUndo()
+        p.Undo.DoRedo()
+
+        EventsUndo(p, ChnID, "split")
+        SplitClip(p, ChnID, Ev, 1)
+        p.Undo.DoUndo()
+        Assert.Equal(Ev.ID, Clips(p, ChnID).Single().ID)
+        Assert.Equal({4000S, 4000S}, ExportedLevels(p, 0.5, 1.5))
     End Sub
 
     <Fact>

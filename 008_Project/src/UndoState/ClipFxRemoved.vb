@@ -46,6 +46,9 @@ Public Class ClipFxRemoved
                 If engine Then chn.AudioEngineEvents.LockEventList()
                 ' A fresh clone is used, so the saved copy stays unchanged for a later restore.
                 wev.FXSettings = DirectCast(FX_SettingsCopy.Clone, AudioEngine.AudioClipFX_Settings)
+                ' The clone shares the saved snapshot, which is cleared on the clip, so a later
+                ' restore of the clip does not load its plug-ins into the pool a second time.
+                wev.FXSettings.VSTDataSnapshot = Nothing
                 wev.FXSettings.ChangeFXPathOrderFLAG = True
                 For Each VstObjID In ListOfFxRemoved
                     Dim vstsnap = FX_SettingsCopy.VSTDataSnapshot.Item(VstObjID)

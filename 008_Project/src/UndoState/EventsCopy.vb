@@ -112,6 +112,7 @@ Public Class EventsCopy
                     Dim VSTpath As String = data.VSTPath
                     Dim VSTOBj As AudioEngine.VSTFx = VSTManager.Manager.GetVSTObj(VSTpath, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
                     If VSTUtil.LoadVstEX(VSTOBj, VSTpath, Project.GetHashCode) Then
+                        VSTOBj.workMode = AudioEngine.VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                         VSTOBj.Bypass = data.Bypass
                         ' The original ID is put back, so the event's effect IDs find this object
                         ' in the pool.

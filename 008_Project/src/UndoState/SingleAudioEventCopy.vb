@@ -62,6 +62,7 @@ Namespace UndoState
                         Dim VstObj As VSTFx = VSTManager.Manager.GetVSTObj(vstPath, AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
 
                         If VSTUtil.LoadVstEX(VstObj, vstPath, Project.GetHashCode) = True Then
+                            VstObj.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
                             VstObj.Bypass = Item.Bypass 'Set bypass state
                             VstObj.ObjectID = Item.OriginalID 'Original ObjectID is copied here, so is possible to use suspend even in the undo state
                             VstObj.DisplayName = Item.DisplayName
