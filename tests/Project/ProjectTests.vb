@@ -258,8 +258,11 @@ Public Class ProjectTests
     ''' <summary>Puts the stand-in plug-in, scanned from its folder, on the clip as the main window adds a clip effect: loaded, initialised, its gain set.</summary>
     Private Shared Function AddStandInGain(ByVal p As ProjectClass, ByVal Ev As WaveEventClass, ByVal Gain As Single) As VSTFx
         Dim Plugin As String = Path.Combine(Path.GetDirectoryName(GetType(VSTFx).Assembly.Location), "VSTPlugins", "StandInGain.dll")
-        GlobalSettings.Engine.VSTPaths.Add(Path.GetDirectoryName(Plugin))
-        Manager.ScanVSTs(New Manager.VSTManagerEventClass)
+        ' Its folder is added and scanned once a test, as the program scans its plug-in folders.
+        If Not GlobalSettings.Engine.VSTPaths.Contains(Path.GetDirectoryName(Plugin)) Then
+            GlobalSettings.Engine.VSTPaths.Add(Path.GetDirectoryName(Plugin))
+            Manager.ScanVSTs(New Manager.VSTManagerEventClass)
+        End If
         AddStandInGain = Manager.GetVSTObj(Plugin, AE.SampleRate, p.AudioEngineOBJ.MidiClock)
         Assert.True(VSTUtil.LoadVstEX(AddStandInGain, Plugin, p.GetHashCode))
         AddStandInGain.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
