@@ -296,6 +296,7 @@ namespace VSTManager
                 }
             }
             // Create Vst sub menu
+            VstFXContextMenu.MenuItems.Clear();
             CreateVSTMenu(true, VstFXContextMenu);
             // The separator and the "Copy from..." item go after the plug-in entries, so they
             // always sit at the bottom.
