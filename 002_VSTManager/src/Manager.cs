@@ -6,7 +6,6 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
-using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using VSTManager.My;
 using VstInfo = GlobalDefinitions.Vsts.VstInfo;
@@ -33,11 +32,11 @@ namespace VSTManager
         /// </summary>
         public static VSTFx GetVSTObj(string dllVstPath, int SampleRate, MidiClock MidiClock)
         {
-            if (Strings.StrComp(Strings.Left(dllVstPath, Conversions.ToInteger(3.0)), "GF\\", CompareMethod.Text) == 0)
+            if (Strings.StrComp(Strings.Left(dllVstPath, 3), "GF\\", CompareMethod.Text) == 0)
             {
                 return AudioEngine.DrateRix.AudioFxListClass.GetNewFxObj(Strings.Replace(dllVstPath, "GF\\", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock);
             }
-            else if (Strings.StrComp(Strings.Left(dllVstPath, Conversions.ToInteger(3.0)), "GF:", CompareMethod.Text) == 0)
+            else if (Strings.StrComp(Strings.Left(dllVstPath, 3), "GF:", CompareMethod.Text) == 0)
             {
                 return AudioEngine.DrateRix.AudioFxListClass.GetNewFxObj(Strings.Replace(dllVstPath, "GF:", "", 1, -1, CompareMethod.Text), SampleRate, MidiClock);
             }
@@ -54,8 +53,7 @@ namespace VSTManager
         public static VSTFx CloneVST(VSTFx SourceVst, int SampleRate, MidiClock MidiClock)
         {
             VSTFx VST;
-            var t = SourceVst.Info.dllPath;
-            VST = GetVSTObj(t, SampleRate, MidiClock);
+            VST = GetVSTObj(SourceVst.Info.dllPath, SampleRate, MidiClock);
             // A null from GetVSTObj is passed on as null rather than raising an error.
             if (VST != null)
             {
@@ -83,7 +81,7 @@ namespace VSTManager
             string gf_name;
             VSTFx ef;
             // The clock takes its argument by reference, so it needs a local to point at.
-            NotUsed = RuntimeHelpers.GetObjectValue(new object());
+            NotUsed = new object();
             MidiClock = new MidiClock(ref NotUsed);
             f_list = AudioEngine.DrateRix.AudioFxListClass.FxList;
             int FxIndex;
@@ -92,19 +90,16 @@ namespace VSTManager
                 gf_name = f_list[FxIndex];
                 ef = AudioEngine.DrateRix.AudioFxListClass.GetNewFxObj(gf_name, AE.SampleRate, MidiClock);
                 GFEffect = new VstInfo();
-                {
-                    var Entry = GFEffect;
-                    Entry.Enabled = true;
-                    Entry.FileSize = GFEffectFileSize;
-                    Entry.NonCompatible = false;
-                    // The stored path carries the built-in prefix so that GetVSTObj routes it back
-                    // to the built-in list.
-                    Entry.Path = "GF\\" + gf_name;
-                    Entry.Valid = true;
-                    Entry.VstINFO = ef.Info;
-                    Entry.RelativeFolderPath = "BRIRETO Software";
-                    Entry.SettingsPath = ef.Info.productName;
-                }
+                GFEffect.Enabled = true;
+                GFEffect.FileSize = GFEffectFileSize;
+                GFEffect.NonCompatible = false;
+                // The stored path carries the built-in prefix so that GetVSTObj routes it back
+                // to the built-in list.
+                GFEffect.Path = "GF\\" + gf_name;
+                GFEffect.Valid = true;
+                GFEffect.VstINFO = ef.Info;
+                GFEffect.RelativeFolderPath = "BRIRETO Software";
+                GFEffect.SettingsPath = ef.Info.productName;
                 // Built-in entries are appended after the previous ones were removed, so they
                 // never appear twice.
                 VSTList.Add(GFEffect);
@@ -237,25 +232,22 @@ namespace VSTManager
                             if (InfoFileInOk)
                             {
                                 VST = new VstInfo();
+                                VST.Enabled = true;
+                                VST.FileSize = (int)Fd.Length;
+                                VST.Path = DLLpath;
+                                VST.Valid = true;
+                                VST.VstINFO = SerINFO;
+                                // Entries with a VST version below 2300, or without replacing
+                                // processing, are kept but marked non-compatible and left out
+                                // of the menus.
+                                VST.NonCompatible = (VST.VstINFO.effectWrittenForVstVersion < 2300) | (VST.VstINFO.CanReplacingProcess == false);
+                                VST.RelativeFolderPath = Path.GetDirectoryName(Strings.Replace(DLLpath, DLLfile.SourceFolder, "", 1, -1, CompareMethod.Text));
+                                if (Operators.CompareString(VST.RelativeFolderPath, "", false) != 0)
                                 {
-                                    var Entry = VST;
-                                    Entry.Enabled = true;
-                                    Entry.FileSize = (int)Fd.Length;
-                                    Entry.Path = DLLpath;
-                                    Entry.Valid = true;
-                                    Entry.VstINFO = SerINFO;
-                                    // Entries with a VST version below 2300, or without replacing
-                                    // processing, are kept but marked non-compatible and left out
-                                    // of the menus.
-                                    Entry.NonCompatible = (Entry.VstINFO.effectWrittenForVstVersion < 2300) | (Entry.VstINFO.CanReplacingProcess == false);
-                                    Entry.RelativeFolderPath = Path.GetDirectoryName(Strings.Replace(DLLpath, DLLfile.SourceFolder, "", 1, -1, CompareMethod.Text));
-                                    if (Operators.CompareString(Entry.RelativeFolderPath, "", false) != 0)
-                                    {
-                                        if (Operators.CompareString(Strings.Left(Entry.RelativeFolderPath, 1), Path.DirectorySeparatorChar.ToString(), false) == 0)
-                                            Entry.RelativeFolderPath = Strings.Right(Entry.RelativeFolderPath, Entry.RelativeFolderPath.Length - 1);
-                                    }
-                                    Entry.SettingsPath = Path.GetFileNameWithoutExtension(DLLpath);
+                                    if (Operators.CompareString(Strings.Left(VST.RelativeFolderPath, 1), Path.DirectorySeparatorChar.ToString(), false) == 0)
+                                        VST.RelativeFolderPath = Strings.Right(VST.RelativeFolderPath, VST.RelativeFolderPath.Length - 1);
                                 }
+                                VST.SettingsPath = Path.GetFileNameWithoutExtension(DLLpath);
                                 // Check uniqueness
                                 if (VST.NonCompatible == false)
                                 {
@@ -308,21 +300,18 @@ namespace VSTManager
         {
             VstInfo VSTinf = new VstInfo();
             string DLLpath = dllfile.FilePath;
+            VSTinf.Enabled = false;
+            VSTinf.FileSize = (int)fi.Length;
+            VSTinf.Path = DLLpath;
+            VSTinf.Valid = true;
+            VSTinf.NonCompatible = true;
+            VSTinf.RelativeFolderPath = Path.GetDirectoryName(Strings.Replace(DLLpath, dllfile.SourceFolder, "", 1, -1, CompareMethod.Text));
+            if (Operators.CompareString(VSTinf.RelativeFolderPath, "", false) != 0)
             {
-                var Entry = VSTinf;
-                Entry.Enabled = false;
-                Entry.FileSize = (int)fi.Length;
-                Entry.Path = DLLpath;
-                Entry.Valid = true;
-                Entry.NonCompatible = true;
-                Entry.RelativeFolderPath = Path.GetDirectoryName(Strings.Replace(DLLpath, dllfile.SourceFolder, "", 1, -1, CompareMethod.Text));
-                if (Operators.CompareString(Entry.RelativeFolderPath, "", false) != 0)
-                {
-                    if (Operators.CompareString(Strings.Left(Entry.RelativeFolderPath, 1), Path.DirectorySeparatorChar.ToString(), false) == 0)
-                        Entry.RelativeFolderPath = Strings.Right(Entry.RelativeFolderPath, Entry.RelativeFolderPath.Length - 1);
-                }
-                Entry.SettingsPath = "";
+                if (Operators.CompareString(Strings.Left(VSTinf.RelativeFolderPath, 1), Path.DirectorySeparatorChar.ToString(), false) == 0)
+                    VSTinf.RelativeFolderPath = Strings.Right(VSTinf.RelativeFolderPath, VSTinf.RelativeFolderPath.Length - 1);
             }
+            VSTinf.SettingsPath = "";
             VSTList.Add(VSTinf);
             // The list is written to disk at once, so the placeholder persists even if the process
             // dies during the test.
@@ -482,7 +471,7 @@ namespace VSTManager
         /// </summary>
         public static VstInfo GetVstInfo(string FilePath)
         {
-            if (Strings.StrComp(Strings.Left(FilePath, Conversions.ToInteger(3.0)), "GF:", CompareMethod.Text) == 0)
+            if (Strings.StrComp(Strings.Left(FilePath, 3), "GF:", CompareMethod.Text) == 0)
                 FilePath = Strings.Replace(FilePath, "GF:", "GF\\", 1, 1, CompareMethod.Text);
             foreach (VstInfo i in VSTList)
             {

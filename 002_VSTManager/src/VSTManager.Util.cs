@@ -34,9 +34,9 @@ namespace VSTManager
                 var f = Folders[FolderIndex];
                 var Collection = new GlobalDefinitions.Util.GetFilesClass();
                 // A configured folder that does not exist adds no files and raises no error.
-                if (VSTManager.My.MyProject.Computer.FileSystem.DirectoryExists(f.ToString()))
+                if (VSTManager.My.MyProject.Computer.FileSystem.DirectoryExists(f))
                 {
-                    Collection.GetFiles(f.ToString(), sfilter);
+                    Collection.GetFiles(f, sfilter);
                 }
                 fPaths = Collection.FilesResult;
                 foreach (string fPath in fPaths)
