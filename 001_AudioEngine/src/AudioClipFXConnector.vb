@@ -41,6 +41,9 @@ Public Class AudioClipFXConnector
             Return wFXSettings
         End Get
         Set
+            If wFXSettings IsNot Nothing Then
+                RemoveHandler wFXSettings.EQPropertyChanged, AddressOf EQPropertyChanged_Handler
+            End If
             wFXSettings = Value
             If Value IsNot Nothing Then
                 AddHandler wFXSettings.EQPropertyChanged, AddressOf EQPropertyChanged_Handler
@@ -205,6 +208,10 @@ Public Class AudioClipFXConnector
 
                 wFXSettings.ChangeFXPathOrderFLAG = False
             End If
+
+            Dim firstVst As VSTFx = wFXSettings.FXList(0)
+            Dim firstInput As DataFlow_ParentClass = If(DoEQ, Me, Me.InputObj)
+            If firstVst.InputObj IsNot firstInput Then firstVst.InputObj = firstInput
 
             For I = 0 To wFXSettings.FXCount - 1
 
