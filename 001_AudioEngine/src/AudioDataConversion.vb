@@ -202,7 +202,7 @@ Module AudioDataConversion
             ElseIf TempValue < -1 Then
                 TempValue = -1
             End If
-            If Double.IsInfinity(TempValue) Then
+            If Double.IsInfinity(TempValue) OrElse Double.IsNaN(TempValue) Then
                 TempValue = 0
             End If
             ' Scaling by 32767 keeps the output symmetric, and -32768 is never produced.
@@ -226,7 +226,7 @@ Module AudioDataConversion
             ElseIf TempValue < -1 Then
                 TempValue = -1
             End If
-            If Double.IsInfinity(TempValue) Then
+            If Double.IsInfinity(TempValue) OrElse Double.IsNaN(TempValue) Then
                 TempValue = 0
             End If
             ' The implicit Double to Integer conversion rounds to nearest; 1.0 gives 2147483647
@@ -251,7 +251,7 @@ Module AudioDataConversion
             ElseIf TempValue < -1 Then
                 TempValue = -1
             End If
-            If Double.IsInfinity(TempValue) Then
+            If Double.IsInfinity(TempValue) OrElse Double.IsNaN(TempValue) Then
                 TempValue = 0
             End If
 
