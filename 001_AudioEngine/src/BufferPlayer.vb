@@ -103,14 +103,14 @@ Public Class BufferPlayer
                 If EndI = -1 Then EndI = Buffer.Count - 1
                 If ClearPreviousData Then
                     ReDim SrcBuffer(EndI - StartI)
-                    Array.Copy(Buffer, StartI, SrcBuffer, 0, EndI - StartI)
+                    Array.Copy(Buffer, StartI, SrcBuffer, 0, EndI - StartI + 1)
                     PlaybackIndex = 0
                 Else
                     ' Appending keeps PlaybackIndex, so playback continues from where it is.
                     Dim CurBufferLen As Integer = 0
-                    If SrcBuffer IsNot Nothing Then CurBufferLen = SrcBuffer.Count - 1
+                    If SrcBuffer IsNot Nothing Then CurBufferLen = SrcBuffer.Count
                     ReDim Preserve SrcBuffer(CurBufferLen + (EndI - StartI))
-                    Array.Copy(Buffer, StartI, SrcBuffer, CurBufferLen, EndI - StartI)
+                    Array.Copy(Buffer, StartI, SrcBuffer, CurBufferLen, EndI - StartI + 1)
                 End If
                 ' For copied data, only the data length ends playback.
                 PlaybackEndIndex = -1
@@ -119,8 +119,10 @@ Public Class BufferPlayer
     End Sub
 
     Public Sub FreeData()
-        PlaybackIndex = 0
-        SrcBuffer = Nothing
+        SyncLock SyncLockOBJ
+            PlaybackIndex = 0
+            SrcBuffer = Nothing
+        End SyncLock
     End Sub
 
     Public Sub New(ByVal BufferSampleRate As Integer, ByVal Channels As Integer)
