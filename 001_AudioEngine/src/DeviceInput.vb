@@ -71,6 +71,7 @@ Public Class DeviceInput
         If wEnabled Then
             Enabled = False
         End If
+        Return True
     End Function
 
     Public Overrides Function Init(ByVal StartSampleN As Long, ByVal BufferSize_Samples As Integer, ByVal EngineSampleRate As Integer, ByVal InitNextChildObj As Boolean) As Boolean
