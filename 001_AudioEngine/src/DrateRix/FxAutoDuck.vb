@@ -327,6 +327,7 @@ Public Class FxAutoDuck
                 ' hold or release does not jump back to 0 dB.
                 If CurState <> StateEnum.Wait Then VolumeChangeObj(StateEnum.Decreasing).CurdB = VolumeChangeObj(CurState).CurdB _
                 Else VolumeChangeObj(StateEnum.Decreasing).CurdB = 0
+                VolumeChangeObj(StateEnum.Decreasing).SetFactors()
                 VolumeChangeObj(StateEnum.Decreasing).SamplesCounter = 0
                 CurState = StateEnum.Decreasing
             End If
@@ -462,6 +463,7 @@ Public Class FxAutoDuck
             If frmAutoDuckOBJ IsNot Nothing Then frmAutoDuckOBJ.Close()
             frmAutoDuckOBJ = Nothing
         End If
+        Return True
 
 
     End Function
