@@ -221,6 +221,7 @@ Namespace DrateRix
                 ' the last reported level in place.
                 FxAutoDuck.DuckInputList.RemovePlugin(Me.GetHashCode)
             End If
+            Return True
         End Function
 
 #Region "DelagateFunctions"
