@@ -76,7 +76,7 @@ Namespace DrateRix
                 xmem1 = 0
                 xmem2 = 0
                 ymem1 = 0
-                xmem2 = 0
+                ymem2 = 0
 
             End Sub
             Private A, c, s, alpha As Double
@@ -329,7 +329,6 @@ Namespace DrateRix
             WindowFixedSize = AE.SampleRate / 40
 
             With Me
-                Dim FreqRange As Integer = BufferSize_Samples
                 Dim ChunkSize As Integer = Buffer.Length - 1
 
                 ' Notes 40 to 100 make 61 bands; 60 is only the starting capacity.
@@ -338,9 +337,9 @@ Namespace DrateRix
                 ' which is narrower than a semitone (about 6%).
                 Dim Q As Double = 100
                 For i As Integer = 40 To 100
-                    ' Band buffers are BufferSize_Samples long. The centre is rounded to 0.1 Hz,
+                    ' Band buffers are ScanAvgSamples long. The centre is rounded to 0.1 Hz,
                     ' so note 40 gives 82.4 Hz and note 100 gives 2637.0 Hz.
-                    Bands.Add(New BandBufferClass(FreqRange, Math.Round(util_Get_MidiNoteFreq440(i), 1)))
+                    Bands.Add(New BandBufferClass(ScanAvgSamples, Math.Round(util_Get_MidiNoteFreq440(i), 1)))
                     With Bands.Last
                         .BandPassOBJ.Q = Q
                         .BandPassOBJ.Freq = .CenterFreq
@@ -374,6 +373,7 @@ Namespace DrateRix
                 If frmBandTestObj IsNot Nothing Then frmBandTestObj.Close()
                 frmBandTestObj = Nothing
             End If
+            Return True
         End Function
 
         ''' <summary>
