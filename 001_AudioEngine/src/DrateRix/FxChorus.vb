@@ -239,6 +239,7 @@ Public Class FxChorus
             End If
         End If
 
+        Return True
     End Function
 #End Region
 
