@@ -224,7 +224,7 @@ Public Class FxCompressor
 
             Next
         End With
-        SumPeaks /= (RequestedSamples + 1I)
+        SumPeaks /= Math.Max(RequestedSamples, 1I)
         avgLinear = SumPeaks
 
         ' This puts the unprocessed right channel back over the processed one, while the envelope
@@ -322,6 +322,7 @@ Public Class FxCompressor
                 frmCompressorOBJ = Nothing
             End If
         End If
+        Return True
     End Function
     Public Overrides Function [Stop]() As Boolean
 
