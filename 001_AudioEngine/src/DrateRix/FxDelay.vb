@@ -363,6 +363,7 @@ Public Class FxDelay : Inherits VSTFx
             End If
         End If
 
+        Return True
     End Function
 
     Shared Sub New()
