@@ -168,6 +168,7 @@ Public Class FxFlanger
         If TemporaryRelease = False AndAlso frmFlangerOBJ IsNot Nothing Then
             frmFlangerOBJ.Close() : frmFlangerOBJ = Nothing
         End If
+        Return True
     End Function
 #Region " Parameters "
     Dim ParamNames() As String = New String() _
