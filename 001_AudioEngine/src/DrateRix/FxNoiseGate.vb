@@ -193,7 +193,7 @@ Public Class FxNoiseGate
         End With
 
         ' avgLinear feeds the editor's level meter through Avg_dB.
-        avg = avg / (RequestedSamples + 1)
+        avg = avg / Max(RequestedSamples, 1)
         avgLinear = avg
 
         ' Debug option: the right channel is overwritten with the dry input.
@@ -265,6 +265,7 @@ Public Class FxNoiseGate
                 frmNoiseGateOBJ = Nothing
             End If
         End If
+        Return True
     End Function
     Public Overrides Function [Stop]() As Boolean
         ' Clearing the average lets the level meter fall while stopped.
