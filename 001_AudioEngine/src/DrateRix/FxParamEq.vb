@@ -318,6 +318,8 @@ Public Class FxParamEq
             End If
         End If
 
+        Return True
+
     End Function
 
 
@@ -338,7 +340,7 @@ Public Class FxParamEq
     Private CurProgramIndex As Integer = 0
 
     Private ParamNames() As String = {"Frequency", "Q", "Gain"}
-    Private ParamLabels() As String = {"", "Hz", "dB"}
+    Private ParamLabels() As String = {"Hz", "", "dB"}
     Private ParamValues() As Single
     Private ProgramNames() As String = {"Default"}
 
