@@ -252,7 +252,7 @@ Partial Public Class FxSaturation
                 frmAmpSimOBJ = Nothing
             End If
         End If
-
+        Return True
     End Function
 
 #Region "Custom Make VST Editor Code"
