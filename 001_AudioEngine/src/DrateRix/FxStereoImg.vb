@@ -272,6 +272,7 @@ Public Class FxStereoImg
             End If
         End If
 
+        Return True
     End Function
 
     '-----------------------------------------------------------
