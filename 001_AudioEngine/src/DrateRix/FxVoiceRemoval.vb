@@ -209,6 +209,7 @@ Public Class FxVoiceRemoval
                 frmVoiceRemovalOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
     Public Event evUpdateControls()
