@@ -280,7 +280,7 @@ Public Class FxReverb
             End If
             ' Reallocation gives six zero-filled buffers, which drops any tail, and it forces the
             ' write index back to 0 to match the new tap positions.
-            If highestDelaySamples <> prevBufferSize Then
+            If ResetReadIndexes OrElse highestDelaySamples > prevBufferSize Then
                 '*** If we need more than the available buffer then resize it
                 '*** Calculate the bit needed so that AND (&) operations
                 '*** can be done to rapidly find module of read IO Indexes
@@ -303,6 +303,11 @@ Public Class FxReverb
             '*** Reset values
             If ResetReadIndexes = True Then
                 ReverbBufferWriteI = 0
+            Else
+                ' Mix alone keeps the tail: the taps set above from index 0 move to the write index.
+                For i = 0 To Me.MaxDelays
+                    Me.DelayPosition(i) = (Me.DelayPosition(i) + ReverbBufferWriteI) And Me.IndexMask
+                Next
             End If
 
         End SyncLock
@@ -701,6 +706,9 @@ Public Class FxReverb
                 Me.frmReverbOBJ = Nothing
             End If
         End If
+
+        '*** Return Success
+        Return True
 
     End Function
 
