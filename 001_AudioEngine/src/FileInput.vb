@@ -103,6 +103,7 @@ Public Class FileInput
 
             'read data
             ReadBufferFromFile = 0
+            Dim ReadOffsetFloats As Integer = 0
             ' With rate conversion a block can start before the previous one ended. The overlap is
             ' then copied from PrevBuffer and only the rest is read. Example: previous block at
             ' 1000 with 512 frames, new one at 1500: 12 frames overlap, taken from offset (512 -
@@ -126,6 +127,7 @@ Public Class FileInput
 
                         'read data from samples to align to 128 bytes
                         RequestSamples -= (SamplesDelta * SampleSize * TotalChannels)
+                        ReadOffsetFloats = SamplesDelta * TotalChannels
 
                         ReadBufferFromFile = BassModule.BASS_ChannelGetData(wHandle, PB2, RequestSamples)
                         pr.Free()
@@ -138,8 +140,8 @@ Public Class FileInput
             ' lead-in silence.
             If CalcBytes2Ignore > 0 Then
                 ReadBufferFromFile = BassModule.BASS_ChannelGetData(wHandle, CurBuffer, CalcBytes2Ignore)
-                Dim CalcSamples As Integer = RequestedSamples - (CalcBytes2Ignore \ (SampleSize * TotalChannels))
-                Dim ReadSamples As Integer = ReadBufferFromFile \ (SampleSize * TotalChannels)
+                Dim CalcSamples As Integer = (RequestedSamples - (CalcBytes2Ignore \ (SampleSize * TotalChannels))) * TotalChannels
+                Dim ReadSamples As Integer = ReadBufferFromFile \ SampleSize
                 For i As Integer = ReadSamples - 1 To 0 Step -1
                     CurBuffer(i + CalcSamples) = CurBuffer(i)
                 Next
@@ -174,7 +176,7 @@ READERR:
             ' A short read, such as at the end of the file, leaves silence after the last float
             ' read.
             Dim BufferLen As Integer = CurBuffer.GetUpperBound(0) + 1
-            Dim ValidSamples As Integer = ReadBufferFromFile \ SampleSize
+            Dim ValidSamples As Integer = ReadOffsetFloats + ReadBufferFromFile \ SampleSize
 
             Array.Clear(CurBuffer, ValidSamples, BufferLen - ValidSamples)
 
