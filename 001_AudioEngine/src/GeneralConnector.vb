@@ -228,7 +228,7 @@ Public Class GeneralConnector
     End Function
     Public Overrides Function Free(ByVal TemporaryRelease As Boolean) As Boolean
         If InputObj IsNot Nothing Then
-            Return InputObj.Free(TemporaryRelease)
+            Free = InputObj.Free(TemporaryRelease)
         End If
         If TemporaryRelease Then
             TempBuffer = Nothing
