@@ -178,12 +178,14 @@ Public Class InternalConnector
         End If
     End Function
     Public Overrides Function Free(ByVal TemporaryRelease As Boolean) As Boolean
+        Dim Res As Boolean
         If InputObj IsNot Nothing Then
-            Return InputObj.Free(TemporaryRelease)
+            Res = InputObj.Free(TemporaryRelease)
         End If
         If TemporaryRelease = False Then
             Buffer = Nothing
         End If
+        Return Res
     End Function
 
     Public Sub New(ByVal SampleRate As Integer)
