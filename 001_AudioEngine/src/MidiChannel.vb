@@ -72,6 +72,7 @@ Public Class MidiChannel
             Return wFLAG_RequestData_ReturnPreviousBuffer
         End Get
         Set(ByVal value As Boolean)
+            wFLAG_RequestData_ReturnPreviousBuffer = value
             ' Only inputs whose exact type is MidiEventsData are reached, because subclasses fail
             ' the GetType comparison.
             For Each I In Inputs
@@ -209,9 +210,9 @@ Public Class MidiChannel
     End Sub
     Private Sub ChangeVelocityByFactor(ByVal wFactor As Double)
         For Each RawEvent In RawEvents
-            ' CInt rounds to the nearest integer, and the result is masked: 100 * 1.5 = 150, which
-            ' becomes 22.
-            If RawEvent.IsNoteEvent Then RawEvent.RawData(2) = CInt(RawEvent.RawData(2) * wFactor) And &H7F
+            ' CInt rounds to the nearest integer, and the result is capped: 100 * 1.5 = 150, which
+            ' becomes 127.
+            If RawEvent.IsNoteEvent Then RawEvent.RawData(2) = Math.Min(CInt(RawEvent.RawData(2) * wFactor), 127)
         Next
     End Sub
 
