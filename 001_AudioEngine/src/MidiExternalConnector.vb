@@ -48,6 +48,7 @@ Public Class MidiExternalConnector
     End Function
 
     Public Overrides Function [Stop]() As Boolean
-        If InputObj IsNot Nothing Then Return False
+        If InputObj Is Nothing Then Return False
+        Return InputObj.Stop()
     End Function
 End Class
