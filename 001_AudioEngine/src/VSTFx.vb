@@ -47,6 +47,7 @@ Public Class VSTFx
             Me.byteSize = VstMidiEvent_Size
         End Sub
     End Structure
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> _
     Private Delegate Function VSTPluginMain( _
        ByVal Callback As VSTCALLBACK) _
        As System.IntPtr
@@ -285,7 +286,7 @@ Public Class VSTFx
                                        Nothing, _
                                        0.0F)
 
-        Me.Info.HasTail = (i = 0)
+        Me.Info.HasTail = (i <> 1)
         Dim MemPtr As IntPtr
         If Me.Info.HasEditor Then
             MemPtr = Marshal.AllocHGlobal(VstMidiEvent_Size)
@@ -406,7 +407,7 @@ Public Class VSTFx
                     End If
                     If (value And 256) <> 0 Then
                         ' A tick is 100 ns, so ticks * 100 gives nanoseconds.
-                        .nanoSeconds = DateTime.Now.Ticks * 100
+                        .nanoSeconds = DateTime.Now.Ticks * 100.0
                     End If
                     If (value And 512) <> 0 Then
                         ' Beat position and tempo are both read at CurSamplePosition, the start of
@@ -468,6 +469,9 @@ Public Class VSTFx
             If Me.wEditorForm IsNot Nothing Then Me.wEditorForm.Dispose()
         End If
         If EffOpen_Called Then
+            Me.stopProcess()
+            Me.Suspend()
+            Me.Dispatcher(Me.AEffectPTR, VstConstants.AEffectOpcodes.effClose, 0, 0, Nothing, 0.0F)
             EffOpen_Called = False
         End If
 
@@ -558,7 +562,7 @@ Public Class VSTFx
             Else
                 Marshal.WriteInt64(Me.VSTEventsPtr(CurrentBuffer), 8, 0)
             End If
-            Dim DestPtr = New IntPtr(Me.VSTEventsPtr(CurrentBuffer).ToInt64 + 4 + IntPtr.Size)
+            Dim DestPtr = New IntPtr(Me.VSTEventsPtr(CurrentBuffer).ToInt64 + IntPtr.Size + IntPtr.Size)
             Marshal.Copy(EventPtrs, 0, DestPtr, EventPtrs.Count)
             Me.Dispatcher(Me.AEffectPTR, VstConstants.AEffectOpcodes.effProcessEvents, 0, 0, Me.VSTEventsPtr(CurrentBuffer), 0.0F)
             ' Flips the slot between 0 and 1. With no events the slot is not flipped, so the empty
@@ -640,6 +644,15 @@ Public Class VSTFx
     Private ChangingProgram As Boolean
 #Region "Program and Params management"
     Private Sub EditorTimerPROC()
+        Dim Frm As frmVSTHolder = Me.wEditorForm
+        If Frm Is Nothing OrElse Not Frm.IsHandleCreated Then Return
+        Try
+            Frm.BeginInvoke(New MethodInvoker(AddressOf EditorIdle))
+        Catch ex As InvalidOperationException
+        End Try
+    End Sub
+    Private Sub EditorIdle()
+        If Me.Dispatcher Is Nothing OrElse Me.wEditorForm Is Nothing Then Return
         Me.Dispatcher(Me.AEffectPTR, VstConstants.AEffectOpcodes.effEditIdle, 0, 0, Nothing, 0.0!)
         If Me.Call_effIdle Then Me.Dispatcher(Me.AEffectPTR, VstConstants.AEffectOpcodes.effIdle, 0, 0, Nothing, 0.0!)
     End Sub
@@ -748,7 +761,7 @@ Public Class VSTFx
             ' bound minus 2 as the data size, so a 100-byte chunk gives indexes 0 to 102 and loads
             ' back as 100 bytes.
             ReDim ByteArray(Size + 2)
-            Marshal.Copy(Ptr, ByteArray, 0, Size)
+            If Size > 0 Then Marshal.Copy(Marshal.ReadIntPtr(Ptr), ByteArray, 0, Size)
             If Ptr.ToInt64 = InitialPtr Then Marshal.FreeHGlobal(Ptr)
         Else
             Dim AllParams(Me.Info.numParams) As Single
@@ -784,7 +797,7 @@ Public Class VSTFx
             FilePut(F, Size)
             If Size > 0 Then
                 Dim ByteArray(Size + 2) As Byte
-                Marshal.Copy(Ptr, ByteArray, 0, Size)
+                Marshal.Copy(Marshal.ReadIntPtr(Ptr), ByteArray, 0, Size)
                 FilePut(F, ByteArray, , False, False)
             End If
             If Ptr.ToInt64 = InitialPtr Then Marshal.FreeHGlobal(Ptr)
@@ -984,7 +997,7 @@ Public Class VSTFx
                 Dim DummyHandle As System.Runtime.InteropServices.GCHandle
 
                 If Me.InputObj IsNot Nothing Then
-                    iHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.InputObj.Buffer)
+                    iHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.InputObj.Buffer, GCHandleType.Pinned)
                     ' Buffers are planar: channel 0 starts at index 0 and channel 1 at
                     ' RequestedSamples.
                     AudioInputs(0) = Marshal.UnsafeAddrOfPinnedArrayElement(Me.InputObj.Buffer, 0)
@@ -998,7 +1011,7 @@ Public Class VSTFx
 
                 If Me.SideChainInput IsNot Nothing Then
                     Me.SideChainInput.RequestData(SampleNumber, RequestedSamples)
-                    SideChainHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.SideChainInput.Buffer)
+                    SideChainHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.SideChainInput.Buffer, GCHandleType.Pinned)
                     ' The side-chain feeds plugin inputs 2 and 3.
                     AudioInputs(2) = Marshal.UnsafeAddrOfPinnedArrayElement(Me.SideChainInput.Buffer, 0)
                     AudioInputs(3) = Marshal.UnsafeAddrOfPinnedArrayElement(Me.SideChainInput.Buffer, RequestedSamples)
@@ -1007,13 +1020,13 @@ Public Class VSTFx
                 ' Plugins with more than two inputs get EmptyBuffer for every input left unset, so
                 ' no input pointer is zero.
                 If Me.Info.numInputs > 2 Then
-                    DummyHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.EmptyBuffer)
+                    DummyHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.EmptyBuffer, GCHandleType.Pinned)
                     For c = 0 To Me.Info.numInputs
                         If AudioInputs(c).ToInt64 = 0 Then AudioInputs(c) = Marshal.UnsafeAddrOfPinnedArrayElement(Me.EmptyBuffer, 0)
                     Next
                 End If
 
-                OHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.Buffer)
+                OHandle = System.Runtime.InteropServices.GCHandle.Alloc(Me.Buffer, GCHandleType.Pinned)
                 For c = 0 To Me.Info.numOutputs - 1
                     ' Output channel c starts at RequestedSamples * c in Buffer.
                     AudioOutputs(c) = Marshal.UnsafeAddrOfPinnedArrayElement(Me.Buffer, RequestedSamples * c)
@@ -1098,6 +1111,7 @@ Public Class VSTFx
             Me.Dispatcher(Me.AEffectPTR, VstConstants.AEffectOpcodes.effSetBlockSize, 0, BufferSize_Samples, Nothing, 0.0F)
             ' Read again because the plugin may change its latency after the sample rate and block
             ' size are set.
+            Me.AEffect = Marshal.PtrToStructure(Me.AEffectPTR, GetType(VstConstants.AEffect))
             Me.Info.initialDelay = Me.AEffect.initialDelay
             Me.initialized = True
             ' Plugins built for VST 2.4 or later keep processReplacing; older ones use it only if
@@ -1131,6 +1145,7 @@ Public Class VSTFx
             Me.Started = False
             Me.stopProcess()
             Me.Suspend()
+            Return True
         End If
     End Function
 #End Region

@@ -57,6 +57,7 @@ Public Module VstConstants
     ''' <summary>Calls from the host to the plug-in (its dispatcher).</summary>
     Public Enum AEffectOpcodes As Integer
         effOpen = 0
+        effClose = 1
         effSetProgram = 2
         effGetProgram = 3
         effGetProgramName = 5
