@@ -41,13 +41,15 @@ Public Class frmAutoDuckInput
             Exit Sub
         End If
 
-        ' CInt rounds to the nearest integer with halves to even: 2.5 becomes 2, 3.5 becomes 4.
-        Dim N As Integer = CInt(Temp)
+        ' Rounds to the nearest integer with halves to even: 2.5 becomes 2, 3.5 becomes 4.
+        Dim D As Double = Math.Round(CDbl(Temp))
 
         ' Out-of-range input is dropped, not clamped.
-        If N < DrateRix.FxAutoDuckInput.MinValues(0) OrElse N > DrateRix.FxAutoDuckInput.MaxValues(0) Then
+        If Not (D >= DrateRix.FxAutoDuckInput.MinValues(0) AndAlso D <= DrateRix.FxAutoDuckInput.MaxValues(0)) Then
             Exit Sub
         End If
+
+        Dim N As Integer = CInt(D)
 
         VSTAutoDuckInput.Program_SetDeNormalizedParameter(0, N)
     End Sub
