@@ -289,6 +289,7 @@ Public Class GFEnvironment
     End Try
     ' Callers get Nothing, not an empty list, when the key or the count is missing.
     If wKey Is Nothing Then Return Nothing
+    Try
     Dim wTotal As Object = wKey.GetValue("TrackFoldersDirectories")
     ' The count must be stored as a DWORD; any other type is treated as absent.
     If wTotal Is Nothing OrElse TypeOf (wTotal) Is Integer = False Then Return Nothing
@@ -302,6 +303,9 @@ Public Class GFEnvironment
       wDirectories.Add(CStr(wDir))
     Next
     Return wDirectories
+    Finally
+      wKey.Close()
+    End Try
   End Function
 
 #End Region
