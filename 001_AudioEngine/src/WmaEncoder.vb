@@ -89,4 +89,12 @@ Public Class WmaEncoder
         CurPercentage = Pos / Length
         Return False
     End Function
+
+    ''' <summary>
+    ''' Ends an unfinished encoding: both streams are closed, as at the end of the input.
+    ''' </summary>
+    Public Sub Abort()
+        BASS_WMA_EncodeClose(wmaStream)
+        BASS_StreamFree(wavStream)
+    End Sub
 End Class

@@ -7,6 +7,7 @@ Public Class frmExport
     End Enum
 
     Private wworkMode As formMode = formMode.BounceProject
+    Private wCancelRequested As Boolean = False
 
     Public Sub New()
 
@@ -35,6 +36,8 @@ Public Class frmExport
         If wworkMode = formMode.BounceProject Then
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Me.Close()
+        ElseIf wworkMode = formMode.ConvertToWMA Then
+            wCancelRequested = True
         End If
     End Sub
 
@@ -56,10 +59,18 @@ Public Class frmExport
                 Label2.Text = CInt(Percentage * 100) & " %"
                 Threading.Thread.Sleep(1)
                 Application.DoEvents()
+                If wCancelRequested Then
+                    wwmaEncoder.Abort()
+                    Exit Do
+                End If
             Loop
 
 
-            Me.DialogResult = Windows.Forms.DialogResult.OK
+            If wCancelRequested Then
+                Me.DialogResult = Windows.Forms.DialogResult.Cancel
+            Else
+                Me.DialogResult = Windows.Forms.DialogResult.OK
+            End If
             Me.Close()
         End If
     End Sub

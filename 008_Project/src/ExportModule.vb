@@ -106,12 +106,12 @@ Public Class Export
                             With ExportFormOBJ.Create
                                 .wmaEncoder = Encode
                                 .workMode = formMode.ConvertToWMA
-                                .ShowDialog(OwnerForm)
-                                If ShowDoneDialog = True Then
+                                Dim Encoded As Boolean = (.ShowDialog(OwnerForm) = Windows.Forms.DialogResult.OK)
+                                If Encoded AndAlso ShowDoneDialog = True Then
                                     MsgBox("Done !", MsgBoxStyle.Information, "Export")
                                 End If
                                 IO.File.Delete(Project.AudioEngineOBJ.FastBounceObj.FilePath)
-                                Return True
+                                Return Encoded
                             End With
                         Else
                             MsgBox(Encode.errorString, MsgBoxStyle.Critical, "Export")
