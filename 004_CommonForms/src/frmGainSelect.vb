@@ -31,6 +31,7 @@ Public Class frmGainSelect
     End Sub
 
     Private Sub Panel1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Panel1.MouseMove, Panel2.MouseMove, Panel3.MouseMove, Panel4.MouseMove, Panel5.MouseMove
+        Dim panelChanged As Boolean = SelectedPanel IsNot sender
         SelectedPanel = DirectCast(sender, Panel)
         If SelectedLabel IsNot Nothing Then
             ' Invalidation only queues a repaint, which runs after SelectedLabel is cleared, so
@@ -39,7 +40,7 @@ Public Class frmGainSelect
             SelectedLabel = Nothing
         End If
         ' Skips work when the mouse moves only vertically.
-        If LastMouseOverX <> e.X Then
+        If LastMouseOverX <> e.X OrElse panelChanged Then
             LastMouseOverX = e.X
             Label7.Text = CStr(LastMouseOverX)
             InvalidatePanels()
@@ -126,6 +127,13 @@ Public Class frmGainSelect
 
     Private Sub frmGainSelect_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         BigFont = New Font(Label1.Font.FontFamily, Label1.Font.Size + 1, FontStyle.Bold)
+    End Sub
+
+    Private Sub frmGainSelect_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If BigFont IsNot Nothing Then
+            BigFont.Dispose()
+            BigFont = Nothing
+        End If
     End Sub
 
     Private Sub frmGainSelect_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
