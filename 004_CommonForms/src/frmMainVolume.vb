@@ -43,7 +43,7 @@ Partial Public Class frmMainVolume
     Private Sub frmMainVolume_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MouseLeave, TrackBar1.MouseLeave
         ' Leaving only closes the popup once the slider has been used; until then the 4-second
         ' timer decides.
-        If Not tmrAutoClose.Enabled Then
+        If Not tmrAutoClose.Enabled AndAlso Not Me.Bounds.Contains(Control.MousePosition) Then
             Try
                 Me.Close()
             Catch ex As Exception
