@@ -116,7 +116,7 @@ Partial Class frmPasteAt
         'btnCancel
         '
         Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.btnCancel.Location = New System.Drawing.Point(600, 3)
+        Me.btnCancel.Location = New System.Drawing.Point(357, 3)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(60, 30)
         Me.btnCancel.TabIndex = 8
