@@ -1137,11 +1137,13 @@ Partial Public Class AudioChannelController
         Dim Pnl As GFAuxPanel
 
         For Each GFControl In InsertsAuxContainer.GetChildControls
-            Pnl = GFControl
+            If TypeOf (GFControl) Is GFAuxPanel Then
+                Pnl = GFControl
 
-            If Pnl.AuxData.ID = ID Then
-                Pnl.Update()
-                Exit Sub
+                If Pnl.AuxData.ID = ID Then
+                    Pnl.Update()
+                    Exit Sub
+                End If
             End If
 
         Next
@@ -1503,7 +1505,9 @@ Partial Public Class AudioChannelController
             DrawRect.Offset(-5, 1)
             DrawRect.Width = 4
             DrawRect.Height -= 2
-            e.Graphics.FillRectangle(New SolidBrush(DrawAutomation.VolumeColor), DrawRect)
+            Using AutoBrush As New SolidBrush(DrawAutomation.VolumeColor)
+                e.Graphics.FillRectangle(AutoBrush, DrawRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, DrawRect)
         End If
 
@@ -1513,7 +1517,9 @@ Partial Public Class AudioChannelController
             DrawRect.Offset(-5, 1)
             DrawRect.Width = 4
             DrawRect.Height -= 2
-            e.Graphics.FillRectangle(New SolidBrush(DrawAutomation.PanColor), DrawRect)
+            Using AutoBrush As New SolidBrush(DrawAutomation.PanColor)
+                e.Graphics.FillRectangle(AutoBrush, DrawRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, DrawRect)
         End If
 
@@ -1523,7 +1529,9 @@ Partial Public Class AudioChannelController
             DrawRect.Offset(-5, 1)
             DrawRect.Width = 4
             DrawRect.Height -= 2
-            e.Graphics.FillRectangle(New SolidBrush(DrawAutomation.TrimColor), DrawRect)
+            Using AutoBrush As New SolidBrush(DrawAutomation.TrimColor)
+                e.Graphics.FillRectangle(AutoBrush, DrawRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, DrawRect)
         End If
     End Sub
