@@ -96,7 +96,9 @@ Public Class GFControlContainer
 #Region "Mouse events handlers"
     Private Sub GFControlContainer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
         SyncLock ThreadLock
-            For Each Ctrl As GFControlClass In ChildControls
+            ChildControls.Sort()
+            For i As Integer = ChildControls.Count - 1 To 0 Step -1
+                Dim Ctrl As GFControlClass = ChildControls(i)
                 If Ctrl.Visible AndAlso Ctrl.Global_Click(Me, PrevMouseX, PrevMouseY, GetKeyEventArgs()) Then
                     Exit Sub
                 End If
@@ -289,6 +291,7 @@ Public Class GFControlContainer
             ChildControls.Sort()
             ' The brush is rebuilt only when BackColor has changed, not on every paint.
             If BackBrush.Color.ToArgb <> Me.BackColor.ToArgb Then
+                BackBrush.Dispose()
                 BackBrush = New SolidBrush(Me.BackColor)
             End If
             e.Graphics.FillRectangle(BackBrush, Me.ClientRectangle)
@@ -382,7 +385,9 @@ Public Class GFControlContainer
 
     Private Sub GFControlContainer_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DoubleClick
         SyncLock ThreadLock
-            For Each Ctrl As GFControlClass In ChildControls
+            ChildControls.Sort()
+            For i As Integer = ChildControls.Count - 1 To 0 Step -1
+                Dim Ctrl As GFControlClass = ChildControls(i)
                 If Ctrl.Visible AndAlso Ctrl.Global_DoubleClick(Me, PrevMouseX, PrevMouseY, GetKeyEventArgs()) Then
                     Exit Sub
                 End If
