@@ -82,7 +82,7 @@ Public Class AtomWriter
         Public Shared Function GetUInt32UTCTime() As UInt32
             Dim EpochTime As New DateTime(1904, 1, 1)
             Dim TimeSinceEpoch As Int64
-            TimeSinceEpoch = Now.Ticks - EpochTime.Ticks
+            TimeSinceEpoch = DateTime.UtcNow.Ticks - EpochTime.Ticks
             ' Ticks are 100 ns, so this gives seconds since 1904-01-01, the MP4 epoch.
             TimeSinceEpoch = TimeSinceEpoch \ 10000000
 
