@@ -272,9 +272,9 @@ InputSampleLoop:
 
             ' 49152 is 6 * 8192, so Progress fires on every sixth buffer, starting at 0.
             If Me.wCurSamplePos Mod 49152L = 0 Then RaiseEvent Progress(Me.wCurSamplePos)
-            ' Exits only once the position exceeds the total, so a position equal to TotalSamples
-            ' still submits one more buffer.
-            If Me.wCurSamplePos > lDuration Then Exit Do
+            ' Exits once the position reaches the total, so no buffer starts at or past
+            ' TotalSamples.
+            If Me.wCurSamplePos >= lDuration Then Exit Do
 
             Dim Buffer1 As InputBuffer = New InputBuffer(Me.wAudioChannels, Me.InputBufferSamples, Me.wSampleRate)
             ' Input samples stay queued after ProcessInput so the encoder can still read them;
@@ -294,7 +294,7 @@ InputSampleLoop:
             Me.wCurSamplePos += Me.InputBufferSamples
             ' After the last buffer the encoder is drained, so the output loop below also collects
             ' the frames it still holds.
-            If Me.wCurSamplePos > lDuration Then mft.ProcessMessage(Transform.MFTMessageType.CommandDrain, Nothing)
+            If Me.wCurSamplePos >= lDuration Then mft.ProcessMessage(Transform.MFTMessageType.CommandDrain, Nothing)
 
             Do
                 hr = mft.GetOutputStatus(mFlags)
@@ -316,6 +316,7 @@ InputSampleLoop:
                     End With
 
                     hr = mft.ProcessOutput(0, 1, DataBuffer_ARRAY, wRESULT)
+                    Marshal.Release(DataBuffer_ARRAY(DataBuffer_COUNT).pSample)
                     ' The encoder wants more input, so control returns to the outer loop to submit
                     ' the next buffer.
                     If hr = MF_E_TRANSFORM_NEED_MORE_INPUT Then
