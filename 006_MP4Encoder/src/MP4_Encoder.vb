@@ -73,13 +73,12 @@ Public Class PropertyListClass
         PropertiesArray = Properties.ToArray
         Dim me2 As Object = Me
         Try
-            Dim _XmlWriter As Xml.XmlWriter
             Dim _XmlWriterSettings As New Xml.XmlWriterSettings
             _XmlWriterSettings.Indent = True
-            _XmlWriter = Xml.XmlWriter.Create(FilePath, _XmlWriterSettings)
-            Dim serial As New Xml.Serialization.XmlSerializer(me2.GetType)
-            serial.Serialize(_XmlWriter, me2)
-            _XmlWriter.Close()
+            Using _XmlWriter As Xml.XmlWriter = Xml.XmlWriter.Create(FilePath, _XmlWriterSettings)
+                Dim serial As New Xml.Serialization.XmlSerializer(me2.GetType)
+                serial.Serialize(_XmlWriter, me2)
+            End Using
             PropertiesArray = Nothing
             Return True
         Catch ex As Exception
@@ -98,10 +97,10 @@ Public Class PropertyListClass
         Dim me2 As New PropertyListClass
         If File.Exists(FilePath) Then
             Try
-                Dim _XmlReader As Xml.XmlReader = Xml.XmlReader.Create(FilePath)
-                Dim serial As New Xml.Serialization.XmlSerializer(me2.GetType)
-                me2 = serial.Deserialize(_XmlReader)
-                _XmlReader.Close()
+                Using _XmlReader As Xml.XmlReader = Xml.XmlReader.Create(FilePath)
+                    Dim serial As New Xml.Serialization.XmlSerializer(me2.GetType)
+                    me2 = serial.Deserialize(_XmlReader)
+                End Using
                 me2.Load_ConvertList()
                 Return me2
             Catch ex As Exception
