@@ -72,6 +72,7 @@ Public Class WaveFileReader
             fileHeader.lWaveTag = Check_lWaveValue AndAlso _
             fileHeader.lFormatTag = Check_lFormatTag AndAlso _
             fileHeader.lDataTag = Check_lDataTag) Then
+            wStream.Close()
             Throw New Exception("Invalid Wave file format")
         End If
 
@@ -80,6 +81,7 @@ Public Class WaveFileReader
             fileHeader.wBitsPerSample <> 16 OrElse _
             fileHeader.nSamplesPerSec <> 44100 _
         Then
+            wStream.Close()
             Throw New Exception("Invalid audio format, should be: Stereo 44100 KHz 16 bits")
         End If
 
