@@ -83,6 +83,7 @@ Public Class ControlVolume
         wPath.AddLine(P6, P7)
         wPath.AddCurve(New PointF() {P7, P0})
         '
+        If BorderPath IsNot Nothing Then BorderPath.Dispose()
         BorderPath = wPath
     End Sub
 
@@ -188,9 +189,14 @@ Public Class ControlVolume
         BarRect.X = BarDistance
         BarRect.Width = Me.Width - (BarDistance * 2 + 1)
         ' Twenty gaps and both margins are removed before dividing. For example, height 288 gives
-        ' (288 - 80 - 8) / 20 = 10 px.
-        Dim BarHeight As Integer = CInt((Me.ClientRectangle.Height - (TotalDisplayBars * BarDistance) - BarDistance * 2) / TotalDisplayBars)
+        ' (288 - 80 - 8) \ 21 = 9 px.
+        Dim BarHeight As Integer = CInt((Me.ClientRectangle.Height - (TotalDisplayBars * BarDistance) - BarDistance * 2) \ (TotalDisplayBars + 1))
         BarRect.Height = BarHeight
+        If Gradients IsNot Nothing Then
+            For Each wBrush As Drawing2D.LinearGradientBrush In Gradients
+                If wBrush IsNot Nothing Then wBrush.Dispose()
+            Next
+        End If
         ReDim Gradients(TotalDisplayBars)
     End Sub
 
