@@ -16,13 +16,13 @@ Public Class GetTabBackgroundColorClass
   <DllImport("uxtheme", ExactSpelling:=True)> _
   Public Shared Function IsThemeActive() As Integer
   End Function
-  <DllImport("UxTheme.dll", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.Cdecl)> _
+  <DllImport("UxTheme.dll", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.StdCall)> _
   Public Shared Function OpenThemeData(ByVal hwnd As IntPtr, ByVal pszClassList As String) As IntPtr
   End Function
-  <DllImport("UxTheme.dll", CallingConvention:=CallingConvention.Cdecl)> _
+  <DllImport("UxTheme.dll", CallingConvention:=CallingConvention.StdCall)> _
   Public Shared Function CloseThemeData(ByVal hTheme As IntPtr) As Integer
   End Function
-  <DllImport("UxTheme.dll", ExactSpelling:=True, CallingConvention:=CallingConvention.Cdecl)> _
+  <DllImport("UxTheme.dll", ExactSpelling:=True, CallingConvention:=CallingConvention.StdCall)> _
   Public Shared Function GetThemeColor(ByVal hTheme As IntPtr, _
               ByVal iPartID As Integer, ByVal iStateId As Integer, _
               ByVal iPropId As Integer, ByRef pColor As COLORREF) As Integer
@@ -66,6 +66,7 @@ Public Class GetTabBackgroundColorClass
           If Result = 0 Then
             ' COLORREF holds red, green and blue in that byte order, and alpha is set to fully
             ' opaque.
+            CloseThemeData(Theme)
             Return Drawing.Color.FromArgb(255, col.R, col.G, col.B)
           Else
             CloseThemeData(Theme)
