@@ -46,6 +46,9 @@ Public Class TTS_Class
             If Not CheckTTS() Then
                 Exit Sub
             End If
+        End If
+
+        If wTimer Is Nothing AndAlso ValidSynth Then
             ' Polls every 50 ms, so delays are rounded up to the next tick.
             wTimer = New Threading.Timer(AddressOf TimerCallback, Nothing, 0, 50)
         End If
