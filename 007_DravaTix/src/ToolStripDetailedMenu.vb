@@ -82,6 +82,7 @@ Public Overrides Property Text() As String
         End Get
         Set(ByVal value As Color)
             wBorderColor = value
+            FreeBorderPen()
         End Set
     End Property
 
@@ -299,7 +300,12 @@ Public Overrides Property Text() As String
                 If wBackBrush IsNot Nothing Then wBackBrush.Dispose()
                 If wBorderPen IsNot Nothing Then wBorderPen.Dispose()
                 If wCheckBorderPen IsNot Nothing Then wCheckBorderPen.Dispose()
-                If CheckIcon IsNot Nothing Then CheckIcon.Dispose()
+                If wCheckBackBrush IsNot Nothing Then wCheckBackBrush.Dispose()
+                If TitleFont IsNot Nothing Then TitleFont.Dispose()
+                If CheckIcon IsNot Nothing Then
+                    CheckIcon.Dispose()
+                    CheckIcon = Nothing
+                End If
                 If UnselectedBackBrush IsNot Nothing Then UnselectedBackBrush.Dispose()
             End If
             wdisposed = True
