@@ -111,7 +111,7 @@ Public Class VocalTractEstimate
         Dim HarmBinWidth As Double = 0.5 * Freq / (wSampleRate / wWindowSize)
         Dim Amp(wWindowSize) As Double
 
-        While Freq < 12000
+        While Freq < 12000 AndAlso BinAt(Freq) < VocalTractCurve.Count
             Dim BuBin As Integer = BinAt(Freq)
             Dim HarmAmp As Double = Get_Factor_from_dB(-VocalTractCurve(BuBin) + wTractCurve(BuBin))
             For i As Integer = CInt(BuBin - HarmBinWidth) To CInt(BuBin + HarmBinWidth)
@@ -183,7 +183,7 @@ Public Class VocalTractEstimate
             Dim BinWidth As Double = BinP * 0.15
             Dim gB(wWindowSize) As Double
             Dim HarmN As Integer = 1
-            While FundF < 12000
+            While FundF < 12000 AndAlso BinAt(FundF) < wTractCurve.Count
                 Dim BuBin As Integer = BinAt(FundF)
                 Dim HarmG As Double = Get_Factor_from_dB(wTractCurve(BuBin))
                 If targetHarmonics.Contains(HarmN) Then
@@ -243,6 +243,7 @@ Public Class VocalTractEstimate
 
         If OnlyHarmonics Then
             Scel_SLUp = -1
+            Array.Clear(FFTwI.inArray, 0, FFTw.outArray.Count)
         Else
             Dim FFTBufferMag As Double() = FFTw.GetMagnitudeDouble_OutArray
             For i As Integer = 1 To EndBin
@@ -360,7 +361,7 @@ Public Class VocalTractEstimate
     ''' beyond MaxFreq.
     ''' </summary>
     Public Function ShiftVocalTract(ByVal wVocalTractCurve As Double(), ByVal Factor As Double, ByVal MaxFreq As Double) As Double()
-        Dim EndBin As Integer = BinAt(MaxFreq)
+        Dim EndBin As Integer = Math.Min(BinAt(MaxFreq), wVocalTractCurve.Count - 1)
         Dim Result(wVocalTractCurve.Count - 1) As Double
 
         For i As Integer = 1 To EndBin
