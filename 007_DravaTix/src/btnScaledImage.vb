@@ -14,7 +14,7 @@ Public Class btnScaledImage
         Set(ByVal Value As Image)
             ' The control owns the assigned image. The previous image is disposed when replaced,
             ' so callers must not keep using it.
-            If wImage IsNot Nothing Then
+            If wImage IsNot Nothing AndAlso wImage IsNot Value Then
                 wImage.Dispose()
                 wImage = Nothing
             End If
@@ -86,6 +86,10 @@ Public Class btnScaledImage
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         FreeScaledImage()
+        If disposing AndAlso wImage IsNot Nothing Then
+            wImage.Dispose()
+            wImage = Nothing
+        End If
         MyBase.Dispose(disposing)
     End Sub
 End Class
