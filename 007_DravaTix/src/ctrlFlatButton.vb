@@ -115,6 +115,7 @@ Public Class ctrlFlatButton
             wHL_TranslucentFill = value
             ' The new brush starts transparent, and the pulse continues from there on the next
             ' tick.
+            HighlightBrush.Dispose()
             HighlightBrush = New SolidBrush(Color.FromArgb(0, wHL_TranslucentFill))
             Me.Invalidate()
         End Set
@@ -267,7 +268,8 @@ Public Class ctrlFlatButton
         wMouseDown = False
         util_MoveChildControls(False)
         '
-        If Me.ClientRectangle.Contains(e.X, e.Y) Then
+        Dim wPt As Point = Me.PointToClient(CType(sender, Control).PointToScreen(e.Location))
+        If Me.ClientRectangle.Contains(wPt.X, wPt.Y) Then
             RaiseEvent Clicked(Me)
         End If
     End Sub
