@@ -62,9 +62,9 @@ Public Class frmKC_PanDialog
         If wPan = 0 Then
             TextResult = "Center"
         ElseIf wPan < 0 Then
-            TextResult = CInt(Int(Me.wPan * 100 * -1)) & " % Left"
+            TextResult = CInt(Int(Math.Round(Me.wPan * 100 * -1, 6))) & " % Left"
         Else
-            TextResult = CInt(Int(Me.wPan * 100)) & " % Right"
+            TextResult = CInt(Int(Math.Round(Me.wPan * 100, 6))) & " % Right"
         End If
         TextBox1.Text = TextResult
     End Sub
