@@ -23,8 +23,9 @@ Partial Public Class frmKeyboardController
             End Get
         End Property
         Private Function util_GetKeyCode(ByVal Key As String) As System.Windows.Forms.Keys
-            ' Enum.Parse is case-sensitive here and throws if Key is Nothing or not a Keys name.
-            Return System.Enum.Parse(GetType(System.Windows.Forms.Keys), Key)
+            ' Enum.Parse ignores case here; no Key gives Keys.None, and a name that is not a Keys name throws.
+            If Key Is Nothing Then Return System.Windows.Forms.Keys.None
+            Return System.Enum.Parse(GetType(System.Windows.Forms.Keys), Key, True)
         End Function
         Sub New(ShortCut As String)
             SourceString = ShortCut
