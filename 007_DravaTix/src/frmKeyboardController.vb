@@ -415,6 +415,7 @@ Partial Public Class frmKeyboardController
                 e.Handled = True
             End If
         Catch ex As Exception
+            e.Handled = True
 
         End Try
     End Sub
