@@ -121,6 +121,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuVideoView_Snapshotbar_Click(sender As Object, e As EventArgs)
+        If ProjectOBJ Is Nothing Then Exit Sub
         ProjectOBJ.Video.ShowVideoBar = Not ProjectOBJ.Video.ShowVideoBar
     End Sub
 
@@ -178,7 +179,7 @@ Partial Public Class frmMain
         With Me.btnRecReady
             If .ImageScaled IsNot Nothing Then
                 .ImageWidth = DPI.ScaleX(.ImageWidth)
-                .ImageHeight = DPI.ScaleX(.ImageHeight)
+                .ImageHeight = DPI.ScaleY(.ImageHeight)
             End If
         End With
         Me.ImageContainer1.ResizeToDPI()
