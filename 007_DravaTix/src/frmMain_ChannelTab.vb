@@ -520,10 +520,12 @@ Partial Public Class frmMain
 
             If wTagInfo.MouseOver Then
                 ' The hovered "X" is underlined to show that a click removes the insert.
-                wFont = New Font(wFont, FontStyle.Underline)
+                Using wUnderlineFont As New Font(wFont, FontStyle.Underline)
+                    .DrawString("X", wUnderlineFont, Brushes.Blue, wX, wY)
+                End Using
+            Else
+                .DrawString("X", wFont, Brushes.Blue, wX, wY)
             End If
-
-            .DrawString("X", wFont, Brushes.Blue, wX, wY)
             ' The bounds of the "X" are stored on the first paint only. Until then MouseMove
             ' ignores the item, and a click opens the GUI.
             If wTagInfo.Rect.IsEmpty Then
