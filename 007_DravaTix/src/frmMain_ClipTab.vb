@@ -372,6 +372,7 @@ Partial Public Class frmMain
             wChn.AudioEngineEvents.LockEventList()
         End If
 
+        Try
         Dim CreatedVST As VSTFx = Manager.GetVSTObj(VSTName, AE.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock)
         Dim Loaded As Boolean = Project.VSTUtil.LoadVstEX(CreatedVST, VSTName, ProjectOBJ.GetHashCode)
 
@@ -397,9 +398,11 @@ Partial Public Class frmMain
             MsgBox("Error loading effect", MsgBoxStyle.Exclamation, "Add effect")
         End If
 
+        Finally
         If IsRunning Then
             wChn.AudioEngineEvents.UnLockEventList()
         End If
+        End Try
 
     End Sub
 
@@ -457,6 +460,10 @@ Partial Public Class frmMain
             Beep()
             Exit Sub
         End Try
+        If itemInfo Is Nothing Then
+            Beep()
+            Exit Sub
+        End If
 
         Dim p As Point = ListBox.PointToClient(New Point(e.X, e.Y))
 
@@ -622,7 +629,7 @@ Partial Public Class frmMain
     Private Sub pvClipFX_RemoveMultiple()
 
         Dim Answer As Integer = MsgBox("This will remove all effects from all " & vbCrLf & "selected clips" & vbCrLf & "Continue ?",
-                       MsgBoxStyle.Critical Or MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton1, "Remove effects")
+                       MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton1, "Remove effects")
         If Answer <> vbYes Then Exit Sub
 
         ' Channel 0 is used because this undo can span several channels, with one state per clip
