@@ -250,8 +250,8 @@ Partial Public Class frmMain
             ' The slider works in tenths of a dB, so 3.5 dB becomes 35. Tag keeps this as the
             ' baseline for later offsets. TrackBar.Value throws when set outside Minimum to
             ' Maximum, and the catch absorbs that.
-            trkClipGain.Value = CInt(newgain * 10)
             trkClipGain.Tag = CInt(newgain * 10)
+            trkClipGain.Value = CInt(newgain * 10)
         Catch ex As Exception
 
         End Try
@@ -619,7 +619,7 @@ andnow:
                 Dim AudioChn = DirectCast(obj, AudioChannel)
 
                 If AudioChn.IsMusicChannel Then
-                    Dim FrmAudioLibrary1 As New frmAudioLibrary
+                    Using FrmAudioLibrary1 As New frmAudioLibrary
 
                     FrmAudioLibrary1.pvAudioLibrary = GlobalObjs.MusicLibrary
 
@@ -634,17 +634,19 @@ andnow:
                         If NewFile.Valid Then
                             Dim CurPos = ProjectOBJ.Cursor.Position
 
-                            Dim NewFrmAddAudioFile As New frmAddAudioFile
+                            Using NewFrmAddAudioFile As New frmAddAudioFile
                             NewFrmAddAudioFile.File = FrmAudioLibrary1.SelectedFile
                             NewFrmAddAudioFile.Project = ProjectOBJ
                             NewFrmAddAudioFile.CurPosition = CurPos
                             If (NewFrmAddAudioFile.ShowDialog(Me) = Windows.Forms.DialogResult.Cancel) Then Exit Sub
 
                             pvAddAudioFile(NewFile, AudioChn, NewFrmAddAudioFile.CurPosition, NewFrmAddAudioFile.CheckBox2.Checked)
+                            End Using
                         Else
                             MsgBox("Invalid file", , "Error")
                         End If
                     End If
+                    End Using
                     Exit Sub
                 End If
             End If
