@@ -148,6 +148,7 @@ Partial Public Class frmMain
         ProjectOBJ = New ProjectClass
 
         If ProjectOBJ.SetProjectPath(wProjectPath, True) = False Then
+            ProjectOBJ = Nothing
             Return False
         Else
             ProjectOBJ.FileName = IO.Path.GetFileName(FileName)
@@ -605,7 +606,7 @@ Partial Public Class frmMain
         ' so the rest of this method is skipped.
         If CheckAndConvert_EAM1Project(FileName) Then
 
-            If Me.TrackEditor IsNot Nothing Then
+            If Me.TrackEditor IsNot Nothing AndAlso Not Me.TrackEditor.IsDisposed Then
                 Me.TrackEditor.UpdateAllChannelsEvents(False)
                 Exit Sub
             End If
