@@ -92,11 +92,13 @@ Public Class frmVSTSetup
         FolderBrowserDialog1.ShowDialog(Me)
         If FolderBrowserDialog1.SelectedPath <> "" Then
             For Each seeFolder As String In Me.ListBox1.Items
-                ' This is a case-insensitive prefix match, so a folder inside a listed one is also
-                ' rejected. For example, with C:\VST listed, choosing c:\vst\Synths reports C:\VST
-                ' as already in the list.
+                ' This is a case-insensitive prefix match on whole folder names, so a folder inside a
+                ' listed one is also rejected. For example, with C:\VST listed, choosing c:\vst\Synths
+                ' reports C:\VST as already in the list.
                 If Len(FolderBrowserDialog1.SelectedPath) >= Len(seeFolder) And _
-                    Microsoft.VisualBasic.Left(LCase(seeFolder), Len(seeFolder)) = Microsoft.VisualBasic.Left(LCase(FolderBrowserDialog1.SelectedPath), Len(seeFolder)) Then
+                    Microsoft.VisualBasic.Left(LCase(seeFolder), Len(seeFolder)) = Microsoft.VisualBasic.Left(LCase(FolderBrowserDialog1.SelectedPath), Len(seeFolder)) AndAlso _
+                    (Len(FolderBrowserDialog1.SelectedPath) = Len(seeFolder) OrElse InStr("\/", Microsoft.VisualBasic.Right(seeFolder, 1)) > 0 OrElse _
+                     InStr("\/", Mid(FolderBrowserDialog1.SelectedPath, Len(seeFolder) + 1, 1)) > 0) Then
                     MsgBox("Folder already in list:" & vbCrLf & seeFolder)
                     Exit Sub
                 End If
