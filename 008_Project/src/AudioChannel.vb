@@ -640,6 +640,7 @@ Public Class AudioChannel
         Get
             ' With this bit set, the low bits are a channel ID and that channel's name is shown.
             ' Otherwise the name comes from the device; "-" is shown when no device is found.
+            If wOutputID = -1 Then Return ("-")
             If (wOutputID And 281474976710656L) > 0 Then
                 Dim tmp As Long
                 tmp = wOutputID And 17592186044415L
