@@ -241,12 +241,15 @@ Public Class ClipboardManager
                 FirstChannelID = Project.ChannelsOrder(GroupChanOrderFirst)
             Else
                 ' Any failure of this lookup is treated as no channels. The function then returns
-                ' True without mapping destinations.
+                ' False with no destination mapped.
                 Try
-                    FirstChannelID = Project.ChannelOrder(0)
+                    FirstChannelID = Project.ChannelsOrder(0)
                 Catch ex As Exception
                     MsgBox("No channels available", , "Paste")
-                    Return True
+                    For Each CG In ClipGroups
+                        CG.DestChannelID = -1
+                    Next
+                    Return False
                 End Try
             End If
         End If
