@@ -103,9 +103,9 @@ Public Class Clipboard_AutomationEvents
                 endpoint.Value = Automation.GetValueAtPosition(BrushArea.EndBeatN)
                 endpoint.ID = -101
 
-                ' No start point is added for a brush starting at beat 0. The edge points are
-                ' appended after the inner points, and the list is not sorted.
-                If BrushArea.StartBeatN <> 0 Then Me.Points.Add(startpoint)
+                ' No start point is added for a brush starting at beat 0. The start point is
+                ' placed before the inner points and the end point is appended after them.
+                If BrushArea.StartBeatN <> 0 Then Me.Points.Insert(0, startpoint)
                 Me.Points.Add(endpoint)
 
                 Exit For
@@ -168,9 +168,9 @@ Public Class Clipboard_AutomationEvents
                 If .Points(i).BeatN > EndPos Then LastIndex = i : Exit For
             Next
             If FirstIndex > 0 Then
-                If LastIndex = 0 Then LastIndex = .Points.Count - 1 'we work in all the points
+                If LastIndex = 0 Then LastIndex = .Points.Count 'we work in all the points
                 ' Removes the points from FirstIndex to LastIndex - 1. With 10 points, FirstIndex
-                ' 3 and no point after EndPos, points 3 to 8 go and point 9 stays.
+                ' 3 and no point after EndPos, points 3 to 9 go.
                 .Points.RemoveRange(FirstIndex, LastIndex - FirstIndex) 'remove existing items
             End If
 
@@ -185,5 +185,6 @@ Public Class Clipboard_AutomationEvents
 
         End With
         Automation.UnLockEventList()
+        Return True
     End Function
 End Class
