@@ -63,6 +63,7 @@ Public Class Clipboard_MidiEvents
             OBJ.AudioEngineEvents.MidiEvents.Add(ev1)
         Next
         OBJ.AudioEngineEvents.UnLockEventList()
+        Return True
 
     End Function
 End Class
