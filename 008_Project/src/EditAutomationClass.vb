@@ -47,7 +47,7 @@ Public Class EditAutomationClass
                     Return "Center"
                 End If
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_VelocityFactor
-                Return Microsoft.VisualBasic.Format(MIDI_AutomationToValue(Auto.AutomationType, Value, 0), "#0.0%")
+                Return Microsoft.VisualBasic.Format(MIDI_AutomationToValue(Auto.AutomationType, Value, 0), "#0.0") & "%"
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Controller14Bit
                 ' Truncated, not rounded, so whole controller values are shown.
                 Return CStr(Int(MIDI_AutomationToValue(Auto.AutomationType, Value, Auto.MidiControllerNumber)))
@@ -113,9 +113,12 @@ Public Class EditAutomationClass
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Volume
                 ' dB = 40 * log10(v) + 6, so 1 gives 6.0 dB and 0.1 gives -34.0 dB.
                 Return Math.Round(Math.Log10(AutomationValue) * 40 + 6, 1)
-            Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan, AudioEngine.AutomationClass.AutomationType_ENUM.SendPan
                 ' Maps 0..1 to -1..1.
                 Return AutomationValue * 2 - 1
+            Case AudioEngine.AutomationClass.AutomationType_ENUM.SendLevel
+                ' Maps 0..1 to -42..+6 dB.
+                Return Math.Round(AutomationValue * 48 - 42, 1)
             Case AudioEngine.AutomationClass.AutomationType_ENUM.Trim
                 ' Trim spans -20..+20 dB, with 0.5 at 0.0 dB.
                 Return Math.Round(AutomationValue * 40 - 20, 1)
@@ -232,8 +235,8 @@ Public Class EditAutomationClass
                         ' MIDI volume 0..127 becomes 0..1.
                         NewValue = .Volume / MidiValueFactor
                     Case AudioEngine.AutomationClass.AutomationType_ENUM.Pan
-                        ' MIDI pan 0..127 becomes -1..1 here, e.g. 64 gives about 0.008.
-                        NewValue = .Pan / MidiValueFactor * 2 - 1
+                        ' MIDI pan 0..127 becomes 0..1.
+                        NewValue = .Pan / MidiValueFactor
                     Case AudioEngine.AutomationClass.AutomationType_ENUM.Midi_VelocityFactor
                         NewValue = .Velocity
                 End Select
