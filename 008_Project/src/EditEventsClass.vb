@@ -30,8 +30,8 @@ Public Class EditEventsClass
         ' The clip always gets a fresh ID here, even if it already has one.
         wEvent.ID = Project.IDCounter
 
-        If wEvent.FadeIN_LengthMS > 0 And wEvent.FadeIN_LengthBeats = 0 Then wEvent.FadeIN_LengthBeats = wEvent.FadeIN_LengthMS * AudioEngine.AE.SampleRate / 1000
-        If wEvent.FadeOUT_LengthMS > 0 And wEvent.FadeOUT_LengthBeats = 0 Then wEvent.FadeOUT_LengthBeats = wEvent.FadeOUT_LengthMS * AudioEngine.AE.SampleRate / 1000
+        If wEvent.FadeIN_LengthMS > 0 And wEvent.FadeIN_LengthBeats = 0 Then SetFadeInMS(wEvent, wEvent.FadeIN_LengthMS)
+        If wEvent.FadeOUT_LengthMS > 0 And wEvent.FadeOUT_LengthBeats = 0 Then SetFadeOutMS(wEvent, wEvent.FadeOUT_LengthMS)
 
         Chn.AudioEngineEvents.AddEvent(wEvent)
     End Sub
@@ -731,11 +731,13 @@ L1:
         Dim IndexMaxA As Int32 = ChnAudio.Count - 1
         Dim IndexMaxM As Int32 = ChnMidi.Count - 1
 
-        For IndexSrc As Int32 = 0 To IndexMaxA
+        For n As Int32 = 0 To IndexMaxA
+            ' Copies moving down start from the last channel, so no copy is copied again.
+            Dim IndexSrc As Int32 = If(DifTrackI > 0, IndexMaxA - n, n)
             Dim IndexDest As Int32 = Util.FixBound(IndexSrc + DifTrackI, 0, IndexMaxA)
 
             Dim SrcChn = ChnAudio(IndexSrc)
-            Dim DestChn = ChnAudio(IndexSrc)
+            Dim DestChn = ChnAudio(IndexDest)
 
             CopySelectedAudioEvents(SrcChn, DestChn, DifBeats)
         Next
@@ -902,12 +904,13 @@ L1:
             ' AddAudioEvent gives the clone a new ID before adding it.
             AddAudioEvent(MoveEvent_PrevChannelID, ev2)
         Else
-            Dim ev2 As AudioEngine.MidiEvent = ev
+            Dim ev2 As AudioEngine.MidiEvent = CType(ev, AudioEngine.MidiEvent).Clone()
             ev2.BeatN += DifBeats
             If ev2.BeatN < 0 Then
                 ev2.BeatN = 0
                 Throw New Exception("MoveEventCopy: Midi not supported")
             End If
+            AddMidiEvent(MoveEvent_PrevChannelID, ev2)
 
         End If
     End Sub
