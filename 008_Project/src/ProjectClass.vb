@@ -704,6 +704,7 @@ Public Class ProjectClass
             Me.AudioEngineOBJ.RecorderOBJ.StartRecording()
             StartRecording_SaveNewEventData()
             RaiseEvent evStartRecording(Me.Cursor)
+            Return True
         Else
             ' Starting from a stop: armed input channels leave the always-on meter mode before the
             ' engine starts in Rec mode.
@@ -798,6 +799,9 @@ Public Class ProjectClass
             End If
             Return True
         Else
+            SyncLock Me.PlaybackTimer_Lock
+                Me.PlaybackTimer.Change(Timeout.Infinite, 100)
+            End SyncLock
             Return False
         End If
     End Function
@@ -962,6 +966,7 @@ Public Class ProjectClass
                 If Me.Settings.RecordMode <> Project_Settings.RecordModeENUM.Overlap Then Me.Edit.Events.Brush_RemoveEvents(E.ChannelID, E.StartBeatN, EndBeatN, False)
                 Dim Ev As AudioEngine.WaveEventClass = Me.Edit.Events.AddAudioEvent(E.ChannelID, E.StartBeatN, Info, False)
                 Ev.Title = "Record " & E.RecordingCounter
+                Chn.AudioEngineEvents.UnLockEventList()
             End If
 
         Next
@@ -969,9 +974,6 @@ Public Class ProjectClass
         For Each Chn As AudioChannel In Me.AudioChannels
             If Chn.Type = Project.AudioChannel.AudioChannelType.Input Then
                 If Chn.Record And Chn.InputDeviceID > 0 Then
-                    ' Event lists locked for each take above are unlocked here once per armed
-                    ' channel, after all takes are in.
-                    Chn.AudioEngineEvents.UnLockEventList()
                     RaiseEvent_UpdateEventsView(Me, Chn.ID)
                 End If
             End If
@@ -987,6 +989,7 @@ Public Class ProjectClass
     End Sub
     Sub StopPlayback(ByVal HoldPosition As Boolean)
         If Me.IsPlayingOrRecording Then
+            Me.StopRecording()
             ' Taking the lock waits for a callback that is already moving the cursor to finish
             ' before the timer is disabled.
             SyncLock Me.PlaybackTimer_Lock

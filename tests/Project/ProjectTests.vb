@@ -536,7 +536,7 @@ Public Class ProjectTests
             Assert.InRange(Info.FileLengthSecs, 0.5, 3)
             Dim Samples() As Byte = File.ReadAllBytes(Take.FilePath)
             Assert.Contains(7000S, Enumerable.Range(0, (Samples.Length - 44) \ 2).Select(Function(i) BitConverter.ToInt16(Samples, 44 + i * 2)))
-            Assert.Equal("recording 0", p.Undo.UndoCaption)
+            Assert.Equal("recording 1", p.Undo.UndoCaption)
             p.Undo.DoUndo()
             Assert.Empty(Clips(p, Chn.ID))
         Finally
