@@ -68,7 +68,7 @@ Public Class Project_Settings
                         TS = CType(TS_Setting.Clone, TimeSignatureView)
                         TS_Setting.TSEventID = EventID
                         TimeSignatureViewSettingsList.Add(TS)
-                        Return TS 'TS Setting will note be attached to the timesignature because it already has one for same time Sig
+                        Return TS_Setting 'TS Setting will note be attached to the timesignature because it already has one for same time Sig
                     End If
                 End If
             Next
