@@ -355,7 +355,7 @@ Public Class PropertyListClass
     Public Function SaveToFile(ByVal FilePath As String) As Boolean
         PropertiesArray = Properties.ToArray
         Dim Obj As Object = Me
-        Dim myWriter As System.Xml.XmlWriter
+        Dim myWriter As System.Xml.XmlWriter = Nothing
         Try
             Dim WriterSettings As New System.Xml.XmlWriterSettings
             WriterSettings.Indent = True
@@ -367,6 +367,12 @@ Public Class PropertyListClass
             PropertiesArray = Nothing
             Return True
         Catch ex As Exception
+            If myWriter IsNot Nothing Then
+                Try
+                    myWriter.Close()
+                Catch
+                End Try
+            End If
             PropertiesArray = Nothing
             Return False
         End Try
@@ -388,8 +394,9 @@ Public Class PropertyListClass
     Public Shared Function LoadFromFile(ByVal FilePath As String) As PropertyListClass
         Dim Obj As New PropertyListClass
         If System.IO.File.Exists(FilePath) = True Then
+            Dim myReader As System.Xml.XmlReader = Nothing
             Try
-                Dim myReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(FilePath)
+                myReader = System.Xml.XmlReader.Create(FilePath)
 
 
                 Dim mySerializer As System.Xml.Serialization.XmlSerializer = New _
@@ -401,6 +408,7 @@ Public Class PropertyListClass
 
                 Return Obj
             Catch ex As Exception
+                If myReader IsNot Nothing Then myReader.Close()
                 Return Nothing
             End Try
         Else
