@@ -108,9 +108,10 @@ Namespace SaveFiles
 
 		Public Shared Function LoadFromFile(FilePath As String) As EAMFormat1
 			Dim res As EAMFormat1 = Nothing
+			Dim fs As XmlTextReader = Nothing
 
 			Try
-				Dim fs As New XmlTextReader(FilePath)
+				fs = New XmlTextReader(FilePath)
 				fs.XmlResolver = Nothing
 				While Not fs.IsStartElement("DalneZo_Project") And Not fs.EOF
 					fs.Read()
@@ -150,6 +151,8 @@ Namespace SaveFiles
 			Catch ex As Exception
 				MsgBox(ex.Message)
 				Return Nothing
+			Finally
+				If fs IsNot Nothing Then fs.Close()
 			End Try
 		End Function
 
@@ -428,7 +431,7 @@ LoadVerifyPaths:
 			' An inspected project leaves the open editor's settings alone.
 			If Not InspectMode Then
 				TrackEditor.AlignXValue = TrackEditorAlign
-				TrackEditor.UseMultipleInput = ProjectSettings.MultipleInputs
+				If ProjectSettings IsNot Nothing Then TrackEditor.UseMultipleInput = ProjectSettings.MultipleInputs
 			End If
 			wProject = Project
 			wProject.Paths.SetMainPath(Path.GetDirectoryName(ProjectFilePath), False)
@@ -588,8 +591,8 @@ LoadVerifyPaths:
 								Manager.SetupVSTPresetsPath(eff, VstInfo)
 								'Load VST status
 								Dim status As String = clipFx.GetVstStatusPath(Project, ProjectFilePath, 0)
-								status = Path.GetDirectoryName(status)
-								If Not eff.Program_LoadFromFile(status & "\" & clipFx.SavePath) Then
+								If status <> "" Then status = Path.GetDirectoryName(status)
+								If status = "" OrElse Not eff.Program_LoadFromFile(status & "\" & clipFx.SavePath) Then
 								Else
 									eff.Bypass = clipFx.bypass
 								End If
@@ -626,10 +629,10 @@ LoadVerifyPaths:
 							projectChn.AudioEngineChannel.FXList.Add(eff)
 							Manager.SetupVSTPresetsPath(eff, VstInfo)
 							'Load VST status
+							NewVstIDs.Add(New NewID_Class(savedFx.ID, eff.ObjectID))
 							If Not eff.Program_LoadFromFile(savedFx.GetVstStatusPath(Project, ProjectFilePath)) Then
 								errStr &= eff.DisplayName & vbCrLf
 							Else
-								NewVstIDs.Add(New NewID_Class(savedFx.ID, eff.ObjectID))
 								eff.Bypass = savedFx.bypass
 							End If
 							If MinorVersion >= 2 Then
