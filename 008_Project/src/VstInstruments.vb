@@ -93,7 +93,7 @@ Public Class VstInstruments
         End If
 
         With wProject.AudioEngineOBJ
-            Dim Vst As VSTFx
+            Dim Vst As VSTFx = Nothing
 
             Select Case LCase(VstPath)
                 Case "gf\gmsynth"
@@ -102,7 +102,7 @@ Public Class VstInstruments
             End Select
 
 
-            If Vst.LoadVST(VstPath, 0) Then
+            If Vst IsNot Nothing AndAlso Vst.LoadVST(VstPath, 0) Then
                 ' The same result object must go to ResumeEngine after the engine lists are
                 ' changed.
                 Dim tmp As Project.ProjectClass.StallEngineResult = Nothing
