@@ -72,6 +72,7 @@ Public Class WaveSnapshot
             Return False
         End If
 
+        Try
         Bass.BassModule.BASS_ChannelGetInfo(Chnl, channel_info)
 
         FileSampleRate = channel_info.freq
@@ -156,8 +157,10 @@ Public Class WaveSnapshot
 
 
         data_Ubound = Data.GetUpperBound(0)
-        Bass.BassModule.BASS_StreamFree(Chnl)
         Return True
+        Finally
+            Bass.BassModule.BASS_StreamFree(Chnl)
+        End Try
     End Function
 
     Default Public Overridable ReadOnly Property SafeData(ByVal Index As Integer) As UShort
@@ -187,6 +190,7 @@ Public Class WaveSnapshot
         Buffer.BlockCopy(Data, 0, WorkData, 0, Data.Count * 2)
         FilePut(FileNUM, WorkData, , False)
         FileClose(FileNUM)
+        result = True
         Return result
     End Function
 
@@ -211,9 +215,10 @@ Public Class WaveSnapshot
             FileGet(FileNUM, Arr, , False)
             data_Ubound = Lm
             Buffer.BlockCopy(Arr, 0, Data, 0, Data.Count * 2)
-            FileClose(FileNUM)
         Catch ex As Exception
             Return False
+        Finally
+            FileClose(FileNUM)
         End Try
         Return True
     End Function
