@@ -45,9 +45,9 @@ Public Class dlgFileNotFound
             wReplacement = OpenFileDialog1.FileName
             Me.Close()
         Else
-            ' Setting DialogResult closes a modal form, so a cancelled browse ends the dialog with
-            ' Cancel.
-            Me.DialogResult = DialogResult.Cancel
+            ' Setting DialogResult to None keeps a modal form open, so a cancelled browse returns to
+            ' the dialog.
+            Me.DialogResult = DialogResult.None
         End If
 
 
