@@ -676,7 +676,11 @@ proc:           If ev_BeatN < ViewEndBeatN And ev_EndBeatN > ViewBeatPos Then
             If TypeOf ctrl Is GFWaveformCtrl Then
                 Dim wav As GFWaveformCtrl = CType(ctrl, GFWaveformCtrl)
                 ' Turning editing off deselects both the control and its event.
-                If wEventsEditable = False Then wav.Selected = False : WaveEvent(wav.EventID).Selected = False
+                If wEventsEditable = False Then
+                    wav.Selected = False
+                    Dim wev As WaveEventClass = WaveEvent(wav.EventID)
+                    If wev IsNot Nothing Then wev.Selected = False
+                End If
                 wav.Editable = wEventsEditable
             End If
         Next
