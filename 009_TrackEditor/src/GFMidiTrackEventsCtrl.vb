@@ -185,10 +185,13 @@ Public Class GFMidiTrackEventsCtrl
         For Each ItemEV As EventClass In Events
             If ItemEV.Selected Then
                 ItemEV.Selected = False
-                ' Model and view copies are cleared together. Only notes in the current view list
-                ' are touched.
+                ' Model and view copies are cleared together. Notes outside the current view list
+                ' are cleared in the model below.
                 Me.MidiEvent(ItemEV.ID).Selected = False
             End If
+        Next
+        For Each ev As MidiEvent In MidiEventsObj.MidiEvents
+            ev.Selected = False
         Next
     End Sub
 
@@ -611,6 +614,7 @@ Public Class GFMidiTrackEventsCtrl
         ' ************************************************************************************************
         DrawEvents(e)
         G2.ResetTransform()
+        G2.SetClip(New Rectangle(Rect.X, Rect.Y, Rect.Width + 1, Rect.Height + 1))
         G2.DrawRectangle(Pens.Gray, Rect)
 
 
@@ -652,6 +656,7 @@ Public Class GFMidiTrackEventsCtrl
                 G.DrawRectangle(Pens.Black, SharpKeysRect(a))
             End If
         Next
+        SF.Dispose()
 
         G.ResetTransform()
         G.FillRectangle(Brushes.LightGray, BtnScrollUp.Rect)
