@@ -28,6 +28,7 @@ Public Class frmChnAutomationSetup
 
     Private Sub frmChnAutomationSetup_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         LoadedForms.Remove(Me)
+        Project = Nothing
     End Sub
 
     Private Sub frmChnAutomationSetup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -77,7 +78,9 @@ Public Class frmChnAutomationSetup
         rect.Width -= 8
         rect.Y += 2
         rect.Height -= 4
-        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(CInt(e.SubItem.Text))), rect)
+        Using swatchBrush As New SolidBrush(Color.FromArgb(CInt(e.SubItem.Text)))
+            e.Graphics.FillRectangle(swatchBrush, rect)
+        End Using
 
     End Sub
 
