@@ -36,6 +36,12 @@ Public Class frmChnProperties
     End Sub
 
     Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Close()
+    End Sub
+
+    Private Sub frmChnProperties_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        If Me.DialogResult = Windows.Forms.DialogResult.OK Then Return
         If OrderChanged OrElse UndoStates.Count > 0 Then
             Project.ChannelsOrder = OrderListCopy
             For Each state As UndoState.UndoState_ParentClass In UndoStates
@@ -44,9 +50,6 @@ Public Class frmChnProperties
             Project.RaiseEvent_UpdateTracksView(Me)
             Project.RaiseEvent_UpdateEventsView(Me, -1)
         End If
-
-        Me.DialogResult = Windows.Forms.DialogResult.Cancel
-        Close()
     End Sub
 
     Private Sub frmChnProperties_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -124,7 +127,7 @@ Public Class frmChnProperties
             ' This indexes ChannelsOrder by list position, so the list must mirror ChannelsOrder.
             ' UpdateOrderView keeps the two in sync.
             tmp.Add(Project.ChannelsOrder(i))
-            If ListBox1.SelectedIndices.Contains(i) AndAlso i > 0 Then
+            If ListBox1.SelectedIndices.Contains(i) AndAlso i > 0 AndAlso Not SelectedIDs.Contains(tmp(i - 1)) Then
                 Dim tmp2 = tmp(i)
                 tmp(i) = tmp(i - 1)
                 tmp(i - 1) = tmp2
@@ -155,7 +158,7 @@ Public Class frmChnProperties
         ' Walking backwards from Count-2 keeps i+1 in range and moves a selected run down as a
         ' block. For example, [A,B,C] with A and B selected gives [C,A,B].
         For i = ListBox1.Items.Count - 2 To 0 Step -1
-            If ListBox1.SelectedIndices.Contains(i) Then
+            If ListBox1.SelectedIndices.Contains(i) AndAlso Not SelectedIDs.Contains(tmp(i + 1)) Then
                 Dim tmp2 = tmp(i)
                 tmp(i) = tmp(i + 1)
                 tmp(i + 1) = tmp2
@@ -187,7 +190,9 @@ Public Class frmChnProperties
                 e.Graphics.DrawString(.Title, Me.Font, Brushes.Gray, 24, e.Bounds.Top)
             End If
             'draw color
-            e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(.EventsColorRGB Or &HFF000000)), New Rectangle(2, e.Bounds.Top + 1, 16, e.Bounds.Height - 2))
+            Using swatchBrush As New SolidBrush(Color.FromArgb(.EventsColorRGB Or &HFF000000))
+                e.Graphics.FillRectangle(swatchBrush, New Rectangle(2, e.Bounds.Top + 1, 16, e.Bounds.Height - 2))
+            End Using
         End With
     End Sub
 
