@@ -382,6 +382,7 @@ Partial Public Class frmTrackEditor
                 DrawX += DrawWidth
                 DrawBeatPos += BeatsPerSnapshot
             Loop
+            g.Dispose()
 
             Me.VideoBar_CacheBitmap = b
             Me.VideoBar_PrevBeatPos = Me.ViewBeatPos
