@@ -27,8 +27,8 @@ Partial Public Class frmTrackEditor
 
         Dim lChannels As List(Of Long)
         ProjectHasSelectedAudioClips(lChannels)
-        ' When the selected clips disagree, the state is Indeterminate and the check mark keeps
-        ' whatever it had from the last time the menu was shown. The "mute" case toggles based on
+        ' When the selected clips disagree, the state is Indeterminate and the check mark is
+        ' cleared, so choosing mute mutes them all. The "mute" case toggles based on
         ' that mark.
         Dim st As CheckState = GetClipsMuteStatus(lChannels)
         Select Case st
@@ -37,6 +37,7 @@ Partial Public Class frmTrackEditor
             Case CheckState.Unchecked
                 MuteMnu.Checked = False
             Case CheckState.Indeterminate
+                MuteMnu.Checked = False
         End Select
 
         ' Keep these values in descending order, because the gap test below compares each entry
@@ -514,6 +515,7 @@ Partial Public Class frmTrackEditor
                         oChn = Project.AudioChannel(CLng(Me.mnuAudChannelGridRClick.Tag))
                         iMainFormObj.pvAddAudioFile(oInfo, oChn, frmAdd.CurPosition, frmAdd.Checkbox2_Checked)
                     End If
+                    DirectCast(frmAdd, IDisposable).Dispose()
                 Else
                     MsgBox("Invalid file", , "Error")
                 End If
