@@ -181,9 +181,9 @@ Partial Public Class frmTrackEditor
         For Each wEvent As AudioEngine.MidiEvent In MidiChn.AudioEngineEvents.MidiEvents
             If wEvent.Selected AndAlso wEvent.IsNoteOnEvent Then
                 If TmpStartBeatN = -1 Then TmpStartBeatN = wEvent.BeatN
-                ' The end comes from the last selected note in list order, not the largest
-                ' end. Notes 0-2 then 1-1.5 give a zone from 0 to 1.5.
-                TmpEndBeatN = wEvent.EndBeatN
+                ' The end is the largest end among the selected notes. Notes 0-2 then
+                ' 1-1.5 give a zone from 0 to 2.
+                If wEvent.EndBeatN > TmpEndBeatN Then TmpEndBeatN = wEvent.EndBeatN
             End If
         Next
 
