@@ -316,11 +316,11 @@ Partial Public Class frmTrackEditor
 
                 ElseIf VerticalMoveMode = WorkMode_Enum.Audio Then
 
-                    ' The target track is taken from audio channels only, and with no audio track
+                    ' The target track is taken from input audio channels only, and with no such track
                     ' under the cursor nothing changes.
                     Dim OutputChannel As Long = -1
                     For Each xData As ChannelData In Channels
-                        If xData.IsAudioChannel Then
+                        If xData.IsAudioChannel AndAlso wProject.AudioChannel(xData.ID).Type = AudioChannel.AudioChannelType.Input Then
                             With xData.TrackEventsCtrl
                                 If .Rect.Contains(.Rect.X, e.Y) Then
                                     OutputChannel = xData.ID
@@ -425,9 +425,9 @@ Partial Public Class frmTrackEditor
     ''' </summary>
     ''' <remarks></remarks>
     Private Function pvGetTrackDistances(ByVal channelID1 As Long, ByVal channelID2 As Long) As Integer
-        ' The distance counts all audio channels in display order, not only Normal ones.
-        Dim n1 As Integer = pvGetAudioTrackNumber(channelID1, False)
-        Dim n2 As Integer = pvGetAudioTrackNumber(channelID2, False)
+        ' The distance counts only Normal audio channels in display order.
+        Dim n1 As Integer = pvGetAudioTrackNumber(channelID1, True)
+        Dim n2 As Integer = pvGetAudioTrackNumber(channelID2, True)
         Return n2 - n1
     End Function
 
