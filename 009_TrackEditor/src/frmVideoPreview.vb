@@ -70,7 +70,7 @@ Public Class frmVideoPreview
     End Function
 
     ''' <summary>
-    ''' The null renderer is created only on the first call. If no filter named "Default DirectSound
+    ''' The null renderer is created once for each graph. If no filter named "Default DirectSound
     ''' Device" is found, the graph is left as rendered.
     ''' </summary>
     Private Sub AddNullAudioRenderer()
@@ -178,6 +178,7 @@ Public Class frmVideoPreview
                     Dim mt As New DirectShowLib.AMMediaType
                     hr = med.get_StreamMediaType(mt)
                     If hr = 0 Then
+                        Marshal.FreeCoTaskMem(mt.formatPtr)
                         If mt.formatType = DirectShowLib.FormatType.VideoInfo Then
                             VideoStream = True
                             Exit For
@@ -187,6 +188,8 @@ Public Class frmVideoPreview
                 Next
             End If
         End If
+
+        Marshal.ReleaseComObject(m)
 
         Me.win = CType(Me.fg, IVideoWindow)
         Me.win.put_Caption("Preview")
@@ -277,6 +280,8 @@ Public Class frmVideoPreview
 
             ' Release COM objects.
             Marshal.ReleaseComObject(Me.fg)
+            If Me.nullAudioRender IsNot Nothing Then Marshal.ReleaseComObject(Me.nullAudioRender)
+            Me.nullAudioRender = Nothing
         End If
 
         Me.fg = New FilterGraph
