@@ -72,10 +72,10 @@ Public Class Util
         Try
             Dim xmlSettings As New XmlWriterSettings()
             xmlSettings.Indent = True
-            Dim xmlToSerialize As XmlWriter = XmlWriter.Create(FilePath, xmlSettings)
-            Dim serial As XmlSerializer = New XmlSerializer(Obj.GetType)
-            serial.Serialize(xmlToSerialize, Obj)
-            xmlToSerialize.Close()
+            Using xmlToSerialize As XmlWriter = XmlWriter.Create(FilePath, xmlSettings)
+                Dim serial As XmlSerializer = New XmlSerializer(Obj.GetType)
+                serial.Serialize(xmlToSerialize, Obj)
+            End Using
 
             Return True
         Catch ex As Exception
@@ -91,10 +91,10 @@ Public Class Util
     Public Shared Function DeSerializeOBJ_FromFile(ByVal FilePath As String, ByRef Obj As Object) As Boolean
         If File.Exists(FilePath) Then
             Try
-                Dim xmlToDeSerialize As XmlReader = XmlReader.Create(FilePath)
-                Dim serial As XmlSerializer = New XmlSerializer(Obj.GetType())
-                Obj = serial.Deserialize(xmlToDeSerialize)
-                xmlToDeSerialize.Close()
+                Using xmlToDeSerialize As XmlReader = XmlReader.Create(FilePath)
+                    Dim serial As XmlSerializer = New XmlSerializer(Obj.GetType())
+                    Obj = serial.Deserialize(xmlToDeSerialize)
+                End Using
 
                 Return True
             Catch ex As Exception
