@@ -111,6 +111,9 @@ Public Class frmVideoMixWMF
         End If
         writer.Dispose()
         writer = Nothing
+        btnStart.Enabled = True
+        ComboBox1.Enabled = True
+        ComboBox2.Enabled = True
 
         ' This runs whether the file was written, cancelled or failed to initialise.
         If (Not Pars Is Nothing) AndAlso (Pars.EncodeOptions.CloseWhenFinished) Then
