@@ -172,12 +172,13 @@ Public Class frmAutoDuck
         ' InputBox returns an empty string on Cancel, so cancelling leaves the channel unchanged.
         If res = "" Then Exit Sub
         If IsNumeric(res) = False Then Exit Sub
-        ' CInt rounds to the nearest even integer on a tie, so "2.5" becomes 2 and "3.5" becomes
+        ' Rounds to the nearest even integer on a tie, so "2.5" becomes 2 and "3.5" becomes
         ' 4.
-        Dim NewVal As Integer = CInt(res)
+        Dim D As Double = Math.Round(CDbl(res))
         ' Channel bounds come from FxAutoDuckInput, not FxAutoDuck; an out-of-range number is
         ' dropped without any message.
-        If NewVal < FxAutoDuckInput.MinValues(0) OrElse NewVal > FxAutoDuckInput.MaxValues(0) Then Exit Sub
+        If Not (D >= FxAutoDuckInput.MinValues(0) AndAlso D <= FxAutoDuckInput.MaxValues(0)) Then Exit Sub
+        Dim NewVal As Integer = CInt(D)
         VSTAutoDuck.Program_SetDeNormalizedParameter(5, NewVal)
     End Sub
 End Class
