@@ -554,7 +554,9 @@ Partial Public Class MidiChannelController
             AutoRect.Offset(OffsetX, OffsetY)
             AutoRect.Width = 4
             AutoRect.Height = AutoRect.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(AutoInfo.VolumeColor), AutoRect)
+            Using AutoBrush As New SolidBrush(AutoInfo.VolumeColor)
+                e.Graphics.FillRectangle(AutoBrush, AutoRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, AutoRect)
         End If
 
@@ -563,7 +565,9 @@ Partial Public Class MidiChannelController
             AutoRect.Offset(OffsetX, OffsetY)
             AutoRect.Width = 4
             AutoRect.Height = AutoRect.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(AutoInfo.PanColor), AutoRect)
+            Using AutoBrush As New SolidBrush(AutoInfo.PanColor)
+                e.Graphics.FillRectangle(AutoBrush, AutoRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, AutoRect)
         End If
 
@@ -572,7 +576,9 @@ Partial Public Class MidiChannelController
             AutoRect.Offset(OffsetX, OffsetY)
             AutoRect.Width = 4
             AutoRect.Height = AutoRect.Height - 2
-            e.Graphics.FillRectangle(New SolidBrush(AutoInfo.VelocityColor), AutoRect)
+            Using AutoBrush As New SolidBrush(AutoInfo.VelocityColor)
+                e.Graphics.FillRectangle(AutoBrush, AutoRect)
+            End Using
             e.Graphics.DrawRectangle(Pens.DimGray, AutoRect)
         End If
 
