@@ -259,6 +259,7 @@ Public Class AE_FastBounce
         For n% = 0 To ASIO_BufferSize - 1
             ' For example, 0.5 becomes 16384 and 1.2 becomes 39320, which is then clamped to
             ' 32767.
+            If Single.IsNaN(tempbuffer(n)) Then tempbuffer(n) = 0
             temp = tempbuffer(n) * 32767.0F
             If temp > 32767 Then temp = 32767
             If temp < -32768 Then temp = -32768

@@ -65,6 +65,7 @@ Public Class FileWriter
         For i As Integer = First To RequestedSamples - 1
             For c As Integer = 0 To TotalChannels - 1
                 Dim v As Single = If(Result = RequestDataResult.Valid, Src(i + c * R), 0)
+                If Single.IsNaN(v) Then v = 0
                 Writer.Write(CShort(Math.Max(-1.0F, Math.Min(1.0F, v)) * 32767))
             Next
         Next
