@@ -296,6 +296,7 @@ READEND:
 
     Public Overrides Function [Stop]() As Boolean
         Started = False
+        Return True
     End Function
 
     Public Overrides Function Free(ByVal TemporaryRelease As Boolean) As Boolean

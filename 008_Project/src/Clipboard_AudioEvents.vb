@@ -218,6 +218,7 @@ Public Class Clipboard_AudioEvents
             End If
         Next
         OBJ.AudioEngineEvents.UnLockEventList()
+        Return True
     End Function
 
 End Class

@@ -384,6 +384,7 @@ Public Class FxAmpSim
                 frmAmpSimOBJ = Nothing
             End If
         End If
+        Return True
     End Function
 
     ''' <summary>
