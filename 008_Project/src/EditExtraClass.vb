@@ -23,6 +23,7 @@ Public Class EditExtraClass
     Public Sub ResetAllClipsFX(ByVal AudChn As AudioChannel)
         ' The event list stays locked for the whole rebuild and is unlocked only at the end.
         AudChn.AudioEngineEvents.LockEventList()
+        Try
         For Each Ev As WaveEventClass In AudChn.AudioEngineEvents.EventsList
             If Ev.IsMIDI = False Then
                 If Ev.FXSettings.FXCount > 0 Then
@@ -51,7 +52,9 @@ Public Class EditExtraClass
                 End If
             End If
         Next
+        Finally
         AudChn.AudioEngineEvents.UnLockEventList()
+        End Try
     End Sub
 
 End Class

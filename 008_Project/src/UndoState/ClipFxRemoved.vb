@@ -44,6 +44,7 @@ Public Class ClipFxRemoved
                 ' The event list is locked only while the audio engine is running.
                 Dim engine As Boolean = Project.AudioEngineOBJ.IsRunning
                 If engine Then chn.AudioEngineEvents.LockEventList()
+                Try
                 ' A fresh clone is used, so the saved copy stays unchanged for a later restore.
                 wev.FXSettings = DirectCast(FX_SettingsCopy.Clone, AudioEngine.AudioClipFX_Settings)
                 ' The clone shares the saved snapshot, which is cleared on the clip, so a later
@@ -69,7 +70,9 @@ Public Class ClipFxRemoved
                         AudioEngine.AudioClipFX_Settings.ClipFXPool.AddVST(VstObj)
                     End If
                 Next
+                Finally
                 If engine Then chn.AudioEngineEvents.UnLockEventList()
+                End Try
             End If
             Project.RaiseEvent_UpdateEventsView(Me, ChannelID)
         End If
