@@ -52,7 +52,7 @@ Public Class frmPasteAt
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
         ' Answering No leaves the combo on the new channel but keeps the current mapping.
         If SettingsChanged Then
-            If MsgBox("Modified settings will be restored to default." & vbCrLf & "Continue ?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Change first channel") = MsgBoxResult.No Then
+            If MsgBox("Modified settings will be restored to default." & vbCrLf & "Continue ?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Change first channel") = MsgBoxResult.No Then
                 Exit Sub
             End If
         End If
@@ -279,7 +279,7 @@ Public Class frmPasteAt
         If TypeOf DestChannel Is Project.AudioChannel Then
             Channel_Audio = CType(DestChannel, Project.AudioChannel)
             If util_DestChannelIsAlreadyMapped(Channel_Audio.ID) Then
-                If MsgBox("Channel already mapped. Change current settings ?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Easy audio mixer") = MsgBoxResult.No Then
+                If MsgBox("Channel already mapped. Change current settings ?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Easy audio mixer") = MsgBoxResult.No Then
                     Exit Sub
                 End If
                 util_UnMapChannel(Channel_Audio.ID)
@@ -288,7 +288,7 @@ Public Class frmPasteAt
         Else
             Channel_Midi = CType(DestChannel, Project.MidiChannel)
             If util_DestChannelIsAlreadyMapped(Channel_Midi.ID) Then
-                If MsgBox("Channel already mapped. Change current settings ?", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Easy audio mixer") = MsgBoxResult.No Then
+                If MsgBox("Channel already mapped. Change current settings ?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Easy audio mixer") = MsgBoxResult.No Then
                     Exit Sub
                 End If
                 util_UnMapChannel(Channel_Midi.ID)
