@@ -481,7 +481,7 @@ Partial Public Class frmMain
             Dim w As Integer = Me.btnRecord.DropDown.Height
             btnRecord.DropDown.AutoSize = False
             btnRecord.DropDown.Width = mnuBlendRecMode.Width + DPI.ScaleX(4)
-            btnRecord.DropDown.Height = (RowCount * mnuBlendRecMode.Height) + DPI.ScaleX(8)
+            btnRecord.DropDown.Height = (RowCount * mnuBlendRecMode.Height) + DPI.ScaleY(8)
         Catch ex As Exception
         End Try
 
