@@ -404,6 +404,7 @@ Public Class frmVideoExtract
                 .SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
                 .DrawImage(bmp, New RectangleF(XOFfset, YOffset, SW, SH))
             End With
+            gh.Dispose()
             ' File name is the folder, the prefix and the snapshot number, for example prefix snap
             ' and number 3 give snap3.jpg.
             ' Saved through a FileStream, whose path the runtime maps on every system.
@@ -1085,6 +1086,7 @@ Public Class frmVideoExtract
                 .SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
                 .DrawImage(PreviewBitmap, New RectangleF(0, 0, Wd, Hg))
             End With
+            G.Dispose()
         End If
     End Sub
 
