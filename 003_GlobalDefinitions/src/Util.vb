@@ -346,10 +346,10 @@ Public Class Util
     Public Shared Function DeSerializeOBJ_FromFile(FilePath As String, ByRef Obj As Object) As Boolean
         If IO.File.Exists(FilePath) Then
             Try
-                Dim reader As XmlReader = XmlReader.Create(FilePath)
-                Dim x As XmlSerializer = New XmlSerializer(Obj.GetType)
-                Obj = x.Deserialize(reader)
-                reader.Close()
+                Using reader As XmlReader = XmlReader.Create(FilePath)
+                    Dim x As XmlSerializer = New XmlSerializer(Obj.GetType)
+                    Obj = x.Deserialize(reader)
+                End Using
 
                 Return True
             Catch ex As Exception
