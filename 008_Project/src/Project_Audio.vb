@@ -665,7 +665,7 @@ Retry:
 
         'Route main channels:
         For Each Chn As AudioChannel In Project.AudioChannels
-            If Chn.Type = AudioChannel.AudioChannelType.Main Then
+            If Chn.Type = AudioChannel.AudioChannelType.Main AndAlso Chn.OutputDeviceID <> -1 Then
                 Dim OutputID As Integer = CInt(Chn.OutputDeviceID And Project_Audio.IDMask)
                 Dim OutputID2 As Integer = OutputID + 1
                 ' Both devices of the pair are marked, so the fast connector pass below opens

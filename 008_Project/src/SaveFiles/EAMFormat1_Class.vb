@@ -305,7 +305,7 @@ Namespace SaveFiles
 
 			'salvar direcciones de duplicación 
 			For Each chn As EAMFormat1.AudioChannel In AudioChannelsList
-				If (chn.OutputID And &H1000000000000) > 0 Then
+				If chn.OutputID <> -1 AndAlso (chn.OutputID And &H1000000000000) > 0 Then
 					'output
 					Dim tmpID As Long = chn.OutputID And &HFFFFFFFFFFF
 					chn.OutputID = utilGetNewID(tmpID) + &H1000000000000
