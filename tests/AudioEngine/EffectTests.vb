@@ -249,10 +249,37 @@ Public Class EffectTests
             Source.RequestData(Pos, N)
             Assert.Equal(0.5F, Source.Buffer(3))
             Duck.RequestData(Pos, N)
+            ' The first attack falls from full level, not from silence.
+            If Pos = 0 Then Assert.Equal(0.5, Duck.Buffer(0), 3)
             Last = Duck.Buffer(N - 1)
         Next
         ' -12 dB on the engine's scale is a quarter.
         Assert.Equal(0.125, Last, 3)
+    End Sub
+
+    <Fact>
+    Public Sub ReverbKeepsItsTailWhenOnlyTheMixIsSetAgain()
+        Dim A As Object = MakeFx("Reverb")
+        Dim B As Object = MakeFx("Reverb")
+        For Each Fx In {A, B}
+            Fx.Program_SetDeNormalizedParameter(0, 1)
+            Fx.Program_SetDeNormalizedParameter(1, 10)
+            Fx.Program_SetDeNormalizedParameter(2, 0.5)
+            Assert.True(Fx.Init(0, N, Rate, False))
+            Fx.Start()
+        Next
+        For Block As Integer = 0 To 40
+            ' B gets its Mix (index 2) again mid-tail; A is left alone.
+            If Block = 10 Then B.Program_SetDeNormalizedParameter(2, 0.5)
+            For Each Fx In {A, B}
+                For i As Integer = 0 To 2 * N - 1
+                    Fx.InputObj.Buffer(i) = If(Block = 0 AndAlso i = 0, 1.0F, 0.0F)
+                Next
+                Assert.Equal(DataFlow_ParentClass.RequestDataResult.Valid, Fx.RequestData(Block * N, N))
+            Next
+            ' Only the left side: the right side's offsets are drawn at random on each setting.
+            Assert.Equal(CType(A.Buffer, Single()).Take(N), CType(B.Buffer, Single()).Take(N))
+        Next
     End Sub
 
     <Fact>

@@ -140,4 +140,23 @@ Public Class InputMidiTests
         ' 120 BPM: beat 1 is 22050 and beat 4 is 88200; then 60 BPM: beat 5 is 132300.
         Assert.Equal({"0:90,60,100", "22050:80,60,0", "88200:90,64,100", "132300:80,64,0"}, Heard.ToArray())
     End Sub
+
+    <Fact>
+    Public Sub ChannelVelocityFactorCapsLoudNotesAt127InsteadOfWrapping()
+        Dim Import As New MidiFileImport
+        Dim wPath As String = MakeMidiFile()
+        Assert.True(Import.ImportFile(wPath), Import.ErrorString)
+        File.Delete(wPath)
+        Dim Clock As New MidiClock(New Object) With {.TempoEvents = Import.Tempo, .SampleRate = Rate}
+        Clock.SingleBPM_Mode = False
+        Clock.TempoChanged()
+        Dim Channel As New MidiChannel With {.VelocityFactor = 1.5}
+        Channel.Inputs.Add(New MidiEventsData(Import.Channels(0)) With {.MidiClock = Clock})
+        Assert.True(Channel.Init(0, 512, Rate), Channel.ErrorString)
+        Channel.Start()
+        Assert.Equal(MidiDataFlow_ParentClass.RequestDataResult.Valid, Channel.RequestData(0, 512))
+        ' The file's C4 has velocity 100; 1.5 times that is past what MIDI carries, so it is held at 127.
+        Dim NoteOn As RawMidiEvent = Channel.RawEvents.Single(Function(E) (E.RawData(0) And &HF0) = &H90)
+        Assert.Equal(127, NoteOn.RawData(2))
+    End Sub
 End Class
