@@ -22,6 +22,22 @@ Public Class ControlContainerTests
     End Sub
 
     <Fact>
+    Public Sub A_click_where_two_elements_overlap_goes_to_the_topmost_element()
+        Dim C As New TestContainer
+        Dim Under As New GFButton("Under", "") With {.Rect = New Rectangle(10, 10, 60, 30), .zOrder = 2}
+        Dim Over As New GFButton("Over", "") With {.Rect = New Rectangle(40, 10, 60, 30), .zOrder = 3}
+        C.AddControl(Under)
+        C.AddControl(Over)
+        Dim Fired As New List(Of String)
+        AddHandler Under.Click, Sub(b) Fired.Add("under")
+        AddHandler Over.Click, Sub(b) Fired.Add("over")
+
+        C.ClickAt(50, 20)
+
+        Assert.Equal(New String() {"over"}, Fired.ToArray())
+    End Sub
+
+    <Fact>
     Public Sub A_removed_element_gets_no_more_mouse_events()
         Dim C As New TestContainer
         Dim Btn As New GFButton("X", "") With {.Rect = New Rectangle(10, 10, 40, 20)}

@@ -128,6 +128,7 @@ Public Class CommonFormsTests
             ' Started on the music channel, the group of the copied channel goes there.
             Dim f As New frmPasteAt With {.Project = p, .StartChannelID = Music(p).ID}
             f.Show()
+            Assert.True(f.ClientRectangle.Contains(H_.Control(Of Button)(f, "btnCancel").Bounds))
             Dim Tree As TreeView = H_.Control(Of TreeView)(f, "TreeView1")
             Assert.Equal("Channel 1... to ... Music 1", Tree.Nodes(0).Text)
             Assert.Equal({0, 0}, {Tree.Nodes(0).ImageIndex, Tree.Nodes(0).Nodes(0).ImageIndex})

@@ -90,6 +90,18 @@ Public Class MP4EncoderTests
     End Sub
 
     <Fact>
+    Public Sub AnInputOfExactlyEightInputBuffersGetsNoExtraSilentBufferNorLosesItsTail()
+        Dim wWave As String = MakeWave(65536)
+        Using wReader As New WaveFileReader(wWave)
+            Dim wEncoder As New MP4Encoder With {.WaveInputStream = wReader, .AvgBytesPerSecond = MP4Encoder.AAC_AvgBytesPerSecondEnum.kbps160}
+            wEncoder.StartEncode()
+            ' 64 frames of 1024 plus the encoder's delay; a ninth 8192-frame buffer would make 72 or more.
+            Assert.InRange(wEncoder.RawDataBlockSize_List.Count, 64, 68)
+        End Using
+        File.Delete(wWave)
+    End Sub
+
+    <Fact>
     Public Sub WritesChunkTablesThatCoverEveryBlockAndEndsWithTheData()
         ' 10 blocks fit one chunk; 50 blocks make chunks of 21, 21 and 8.
         For Each wBlocks As Integer In {10, 50}
