@@ -173,6 +173,23 @@ Public Class KC_KeyboardControllerTests
     End Sub
 
     <Fact>
+    Public Sub PanDialogShowsElevenPercentAfterElevenUpPressesFromCenter()
+        P.AudioChannel(Selected()).Pan = 0
+        Dim Shown As String = Nothing
+        H.OnForm(Of DravaTix.frmDialogEX)(Sub(f) H_.Control(Of Button)(f, "OK_Button").PerformClick())
+        H.OnForm(Of DravaTix.frmKC_PanDialog)(Sub(f)
+                                                  Dim Box = H_.Control(Of TextBox)(f, "TextBox1")
+                                                  For i As Integer = 1 To 11
+                                                      H_.Run(f, "TextBox1_KeyDown", Box, New KeyEventArgs(Keys.Up))
+                                                  Next
+                                                  Shown = Box.Text
+                                                  H_.Control(Of Button)(f, "Cancel_Button").PerformClick()
+                                              End Sub)
+        H_.Run(KC, "btnPan_Click", KC, EventArgs.Empty)
+        Assert.Equal("11 % Right", Shown)
+    End Sub
+
+    <Fact>
     Public Sub SetClipPositionOffersTheClipsTimeAndMovesItThere()
         Dim Clock = P.AudioEngineOBJ.MidiClock
         Dim Clip = AddMusicAt(Clock.GetBeatN_From_Sample(10 * AudioEngine.AE.SampleRate, 0))

@@ -122,6 +122,19 @@ Public Class Panel_ClipTabTests
     End Sub
 
     <Fact>
+    Public Sub GainOfAClipOutsideTheSlidersRangeMovesFromItsOwnGain()
+        Using H As New MainWindowHarness
+            Dim S As New PanelSong(H)
+            Dim Clip = S.Clips(0)
+            Clip.Gain = 8
+            S.SelectClips(Clip)
+            S.Field(Of TrackBar)("trkClipGain").Value = 30
+            S.Run("trkClipGain_Scroll", S.Main, EventArgs.Empty)
+            Assert.Equal(3.0, Clip.Gain, 3)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GainOfClipsWithDifferentGainsMovesEachByTheSameStep()
         Using H As New MainWindowHarness
             Dim S As New PanelSong(H)
