@@ -394,6 +394,56 @@ Public Class ProjectTests
         p.Undo.DoRedo()
         Assert.Equal(3, p.Util.GetAutomationObj(Chn.ID, Auto.ID).Points.Count)
     End Sub
+
+    <Fact>
+    Public Sub CopyMovingAMidiNoteKeepsTheOriginalNote()
+        Dim p As ProjectClass = NewProject("midicopy")
+        Dim MidiID As Long = p.Edit.Track.AddNewMidiTrack()
+        Dim Note As MidiEvent = MidiEvent.CreateEvent_NoteOn(0, 60, 100, 1)
+        p.Edit.Events.AddMidiEvent(MidiID, Note)
+        ' As the track editor copies a dragged note: the list locked, the copy two beats on.
+        With p.MidiChannel(MidiID).AudioEngineEvents
+            .LockEventList()
+            p.Edit.Events.MoveEventCopy(Note.ID, 2, MidiID)
+            .UnLockEventList()
+            Assert.Equal({1.0, 3.0}, .MidiEvents.Select(Function(ev) ev.BeatN).ToArray())
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub PastedAutomationPointsReplaceEveryOldPointInTheirRange()
+        Dim p As ProjectClass = NewProject("autopaste")
+        Dim Chn As AudioChannel = p.AudioChannels(0)
+        Dim Auto As AutomationClass = p.Edit.Automation.AddAutomationToChannel(Chn.ID, AutomationClass.AutomationType_ENUM.Volume, 0, 0, 0)
+        Auto.LockEventList()
+        For Each BeatN In {1, 3, 5, 6}
+            p.Edit.Automation.AddPoint(Auto, BeatN, 0.5)
+        Next
+        Auto.UnLockEventList()
+        Dim Old = Auto.Points.Where(Function(pt) pt.BeatN >= 5).Select(Function(pt) pt.ID).ToArray()
+        ' The points at beats 1 and 3 are copied and pasted at beat 4, so they cover beats 4 to 6.
+        p.Edit.Automation.SelectPoints(Auto, 1, 3, True)
+        ProjectClass.Clipboard.Copy(False, False)
+        Assert.True(ProjectClass.Clipboard.PrepareToPaste(Chn.ID))
+        Assert.True(ProjectClass.Clipboard.PasteAt(4, Nothing, False))
+        Assert.Equal({1.0, 3.0, 4.0, 6.0}, Auto.Points.Skip(2).Select(Function(pt) pt.BeatN).ToArray())
+        Assert.DoesNotContain(Auto.Points, Function(pt) Old.Contains(pt.ID))
+    End Sub
+
+    <Fact>
+    Public Sub SendLevelCaptionReadsInDecibelsAndMidiVelocityInPercent()
+        Dim p As ProjectClass = NewProject("captions")
+        Dim AuxID As Long = p.Edit.Track.AddNewAuxiliar()
+        Dim Chn As AudioChannel = p.AudioChannels(0)
+        Chn.Sends.Add(New SendClass(p) With {.AuxID = AuxID, .Level = -6})
+        p.Audio.GetAuxiliarConnector(Chn, AuxID, True)
+        ' The send level curve starts at the send's level.
+        Dim Send As AutomationClass = p.Edit.Automation.AddAutomationToChannel(Chn.ID, AutomationClass.AutomationType_ENUM.SendLevel, AuxID, 0, 0)
+        Assert.Equal("-6.0 dB", p.Edit.Automation.GetAutomationValueCaption(Send, Send.Points(0).Value))
+        ' A velocity curve spans 0 to 300 %.
+        Dim Velocity As AutomationClass = p.Edit.Automation.AddAutomationToChannel(p.Edit.Track.AddNewMidiTrack(), AutomationClass.AutomationType_ENUM.Midi_VelocityFactor, 0, 0, 0)
+        Assert.Equal("150.0%", p.Edit.Automation.GetAutomationValueCaption(Velocity, 0.5))
+    End Sub
     ''' <summary>
     ''' A saved project: a named channel with a clip, the built-in reverb with a parameter set, and
     ''' a volume curve with a point.
