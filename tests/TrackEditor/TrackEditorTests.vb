@@ -161,6 +161,22 @@ Public Class TrackEditorTests
     End Sub
 
     <Fact>
+    Public Sub DraggingAClipAcrossAnAuxLandsOnTheInputLaneUnderThePointer()
+        Dim AuxID As Long = P.Edit.Track.AddNewAuxiliar()
+        Dim ThirdID As Long = P.Edit.Track.AddNewAudioTrack()
+        Dim Order As Long() = {MusicID, AuxID, AudioID, ThirdID}
+        P.ChannelsOrder = Order.Concat(P.ChannelsOrder.Except(Order)).ToList()
+        Editor.UpdateChannelsControls()
+        Editor.UpdateAllChannelsEvents()
+        Dim From As Point = Body(ClipCtrl(MusicID))
+        Dim Target As Rectangle = Lane(AudioID).Rect
+        Drag(From, 0, Target.Y + Target.Height * 3 \ 4 - From.Y)
+        Assert.Empty(Clips(MusicID))
+        Assert.Empty(Clips(ThirdID))
+        Assert.Equal({1.0, 8.0}, Clips(AudioID).Select(Function(c) c.BeatPos).OrderBy(Function(b) b).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub DraggingTheEdgesResizesTheClip()
         Dim PPB As Double = Lane(AudioID).PixelsPerBeat
         Dim Ctrl As GFWaveformCtrl = ClipCtrl(AudioID)
@@ -343,6 +359,22 @@ Public Class TrackEditorTests
         Assert.Equal(8, Clips(Copy.ID).Single().BeatPos, 3)
         Assert.Equal("clone channel", P.Undo.UndoCaption)
         Assert.Contains(Box.ChildControls.OfType(Of GFTrackEventsCtrlParentClass), Function(l) l.SourceChannelID = Copy.ID)
+    End Sub
+
+    <Fact>
+    Public Sub MovingUpTheTopTwoSelectedChannelsKeepsTheirOrder()
+        Dim Order As Long() = P.ChannelsOrder.ToArray()
+        Dim Title As New Point(Controller(AudioID).Rect.X + 30, Controller(AudioID).Rect.Y + 8)
+        AnswerMenu("ChannelTitleBar_ContextMenu", "Properties")
+        AnswerDialog(Of frmChnProperties)(Sub(f)
+                                              Dim List As ListBox = CType(f.Controls.Find("ListBox1", True)(0), ListBox)
+                                              List.SetSelected(0, True)
+                                              List.SetSelected(1, True)
+                                              CType(f.Controls.Find("btnMoveUp", True)(0), Button).PerformClick()
+                                              CType(f.Controls.Find("OK_Button", True)(0), Button).PerformClick()
+                                          End Sub)
+        ClickAt(Title, MouseButtons.Right)
+        Assert.Equal(Order, P.ChannelsOrder.ToArray())
     End Sub
 
 #Region "The mouse, as WinForms raises it on the container"
