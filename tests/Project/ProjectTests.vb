@@ -444,6 +444,25 @@ Public Class ProjectTests
         Dim Velocity As AutomationClass = p.Edit.Automation.AddAutomationToChannel(p.Edit.Track.AddNewMidiTrack(), AutomationClass.AutomationType_ENUM.Midi_VelocityFactor, 0, 0, 0)
         Assert.Equal("150.0%", p.Edit.Automation.GetAutomationValueCaption(Velocity, 0.5))
     End Sub
+
+    <Fact>
+    Public Sub ChannelWithNoOutputIsSavedAndLoadsBackUnrouted()
+        Dim p As ProjectClass = NewProject("nooutput")
+        ' The only stereo output already has a main fader, so a second one gets no output.
+        Dim MainID As Long = p.Edit.Track.AddNewMain()
+        Assert.Equal(-1L, p.AudioChannel(MainID).OutputDeviceID)
+        Assert.True(SaveFileManager.SaveProject(p, False))
+        Dim FilePath As String = p.MainPath & "\" & p.FileName
+        p.Close()
+        Opened.Remove(p)
+
+        Dim q As ProjectClass = SaveFileManager.LoadProject(FilePath, Nothing)
+        Assert.NotNull(q)
+        Opened.Add(q)
+        Assert.Equal(-1L, q.AudioChannel(q.ChannelsOrder(3)).OutputDeviceID)
+        Assert.Equal(AE.ASIOOutputs(0).ID + Project_Audio.StereoFlag, q.AudioChannel(q.ChannelsOrder(2)).OutputDeviceID)
+    End Sub
+
     ''' <summary>
     ''' A saved project: a named channel with a clip, the built-in reverb with a parameter set, and
     ''' a volume curve with a point.
