@@ -290,19 +290,19 @@ Public Class GFEnvironment
     ' Callers get Nothing, not an empty list, when the key or the count is missing.
     If wKey Is Nothing Then Return Nothing
     Try
-    Dim wTotal As Object = wKey.GetValue("TrackFoldersDirectories")
-    ' The count must be stored as a DWORD; any other type is treated as absent.
-    If wTotal Is Nothing OrElse TypeOf (wTotal) Is Integer = False Then Return Nothing
-    Dim wDirectories As New List(Of String)
-    ' A count of 2 reads TrackFoldersDirectories0 and TrackFoldersDirectories1. A count of zero
-    ' or below gives an empty list.
-    For i As Integer = 0 To CInt(wTotal) - 1
-      Dim wDir As Object = wKey.GetValue("TrackFoldersDirectories" & i)
-      ' Missing or non-string entries are skipped, so the list can be shorter than the count.
-      If wDir Is Nothing OrElse TypeOf (wDir) Is String = False Then Continue For
-      wDirectories.Add(CStr(wDir))
-    Next
-    Return wDirectories
+      Dim wTotal As Object = wKey.GetValue("TrackFoldersDirectories")
+      ' The count must be stored as a DWORD; any other type is treated as absent.
+      If wTotal Is Nothing OrElse TypeOf (wTotal) Is Integer = False Then Return Nothing
+      Dim wDirectories As New List(Of String)
+      ' A count of 2 reads TrackFoldersDirectories0 and TrackFoldersDirectories1. A count of zero
+      ' or below gives an empty list.
+      For i As Integer = 0 To CInt(wTotal) - 1
+        Dim wDir As Object = wKey.GetValue("TrackFoldersDirectories" & i)
+        ' Missing or non-string entries are skipped, so the list can be shorter than the count.
+        If wDir Is Nothing OrElse TypeOf (wDir) Is String = False Then Continue For
+        wDirectories.Add(CStr(wDir))
+      Next
+      Return wDirectories
     Finally
       wKey.Close()
     End Try

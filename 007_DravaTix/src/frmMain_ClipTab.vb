@@ -373,35 +373,35 @@ Partial Public Class frmMain
         End If
 
         Try
-        Dim CreatedVST As VSTFx = Manager.GetVSTObj(VSTName, AE.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock)
-        Dim Loaded As Boolean = Project.VSTUtil.LoadVstEX(CreatedVST, VSTName, ProjectOBJ.GetHashCode)
+            Dim CreatedVST As VSTFx = Manager.GetVSTObj(VSTName, AE.SampleRate, ProjectOBJ.AudioEngineOBJ.MidiClock)
+            Dim Loaded As Boolean = Project.VSTUtil.LoadVstEX(CreatedVST, VSTName, ProjectOBJ.GetHashCode)
 
-        If Loaded Then
-            wEvent.FXSettings.AddVST(CreatedVST)
-            CreatedVST.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
-            CreatedVST.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
+            If Loaded Then
+                wEvent.FXSettings.AddVST(CreatedVST)
+                CreatedVST.workMode = VSTFx.workMode_Enum.WorkDirectlyWithBuffers
+                CreatedVST.Init(0, AE.ASIO_BufferSize, AE.SampleRate, False)
 
-            If RuntimeSettings.VSTOwnerForm Is Nothing Then
-                Throw New Exception("RuntimeSettings.VSTOwnerForm is Nothing")
+                If RuntimeSettings.VSTOwnerForm Is Nothing Then
+                    Throw New Exception("RuntimeSettings.VSTOwnerForm is Nothing")
+                Else
+                    CreatedVST.ShowEditor(RuntimeSettings.VSTOwnerForm, RuntimeSettings.VSTOwnerForm)
+                End If
+
+                wEvent.FXSettings.ChangeFXPathOrderFLAG = True
+
+                ' Replacing the WithEvents handler detaches it from the old list, so bypass events
+                ' come from the updated effect list.
+                FXListHandler = Nothing ' release
+                FXListHandler = New FXList_HandlerClass(wEvent)
+                ProjectOBJ.RaiseEvent_UpdateEventsView(Me, ChnID)
             Else
-                CreatedVST.ShowEditor(RuntimeSettings.VSTOwnerForm, RuntimeSettings.VSTOwnerForm)
+                MsgBox("Error loading effect", MsgBoxStyle.Exclamation, "Add effect")
             End If
 
-            wEvent.FXSettings.ChangeFXPathOrderFLAG = True
-
-            ' Replacing the WithEvents handler detaches it from the old list, so bypass events
-            ' come from the updated effect list.
-            FXListHandler = Nothing ' release
-            FXListHandler = New FXList_HandlerClass(wEvent)
-            ProjectOBJ.RaiseEvent_UpdateEventsView(Me, ChnID)
-        Else
-            MsgBox("Error loading effect", MsgBoxStyle.Exclamation, "Add effect")
-        End If
-
         Finally
-        If IsRunning Then
-            wChn.AudioEngineEvents.UnLockEventList()
-        End If
+            If IsRunning Then
+                wChn.AudioEngineEvents.UnLockEventList()
+            End If
         End Try
 
     End Sub

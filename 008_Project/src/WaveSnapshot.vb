@@ -73,91 +73,91 @@ Public Class WaveSnapshot
         End If
 
         Try
-        Bass.BassModule.BASS_ChannelGetInfo(Chnl, channel_info)
+            Bass.BassModule.BASS_ChannelGetInfo(Chnl, channel_info)
 
-        FileSampleRate = channel_info.freq
-        Me.FilePath = FilePath
+            FileSampleRate = channel_info.freq
+            Me.FilePath = FilePath
 
-        Me.Channels = channel_info.chans
+            Me.Channels = channel_info.chans
 
-        ' Samples per block for all channels: 44100 Hz, RatioMS 2, stereo gives Int(88.2) * 2 =
-        ' 176.
-        BufferSamples = (Int(channel_info.freq / 1000 * RatioMS) * Channels)
+            ' Samples per block for all channels: 44100 Hz, RatioMS 2, stereo gives Int(88.2) * 2 =
+            ' 176.
+            BufferSamples = (Int(channel_info.freq / 1000 * RatioMS) * Channels)
 
-        Dim ChnlTotBts As Long = Bass.BassModule.BASS_ChannelGetLength(Chnl, 0)
+            Dim ChnlTotBts As Long = Bass.BassModule.BASS_ChannelGetLength(Chnl, 0)
 
-        ' Each read below takes 4-byte Single values. 10 s of stereo at 44100 Hz is 3,528,000
-        ' bytes, so the size is 3528000 \ 176 * 2 \ 4 + 2 = 10024 as the upper bound. That is just
-        ' above the 10000 positions the loop reaches.
-        ReDim Data((ChnlTotBts \ BufferSamples) * Channels \ 4 + Channels)
-        ' One slot larger than Data, so a stereo pair written at LastPos + 1 stays in range.
-        Dim SnapshotData(Data.Count) As Double
+            ' Each read below takes 4-byte Single values. 10 s of stereo at 44100 Hz is 3,528,000
+            ' bytes, so the size is 3528000 \ 176 * 2 \ 4 + 2 = 10024 as the upper bound. That is just
+            ' above the 10000 positions the loop reaches.
+            ReDim Data((ChnlTotBts \ BufferSamples) * Channels \ 4 + Channels)
+            ' One slot larger than Data, so a stereo pair written at LastPos + 1 stays in range.
+            Dim SnapshotData(Data.Count) As Double
 
 
-        ReDim BassBuffer(BufferSamples)
-        LastPos = 0
+            ReDim BassBuffer(BufferSamples)
+            LastPos = 0
 
-        Do
-            If LastPos >= Data.Count Then Exit Do
-            BufferedBTs = Bass.BassModule.BASS_ChannelGetPosition(Chnl, 0)
-            Seconds = Bass.BassModule.BASS_ChannelBytes2Seconds(Chnl, BufferedBTs)
-            ' The slot comes from the stream position in seconds, not from a read counter: 10 s at
-            ' RatioMS 2 in stereo is 10000.
-            LastPos = Seconds * 1000 / RatioMS * Channels
-            iMax = Bass.BassModule.BASS_ChannelGetData(Chnl, BassBuffer, BufferSamples * 4) \ 4 - 1
-            If iMax > 0 Then
-                If Channels = 1 Then
-                    Dim Md As Double = 0
-                    For i = 0 To iMax
-                        Md += Math.Abs(BassBuffer(i))
-                    Next
-                    Md /= i
-                    SnapshotData(LastPos) = Md
-                ElseIf Channels = 2 Then
-                    ' Clears the low bit so each left/right pair starts at an even index.
-                    LastPos = LastPos And &H3FFFFFFE 'Double Block
-                    If LastPos < SnapshotData.Count - 1 Then
+            Do
+                If LastPos >= Data.Count Then Exit Do
+                BufferedBTs = Bass.BassModule.BASS_ChannelGetPosition(Chnl, 0)
+                Seconds = Bass.BassModule.BASS_ChannelBytes2Seconds(Chnl, BufferedBTs)
+                ' The slot comes from the stream position in seconds, not from a read counter: 10 s at
+                ' RatioMS 2 in stereo is 10000.
+                LastPos = Seconds * 1000 / RatioMS * Channels
+                iMax = Bass.BassModule.BASS_ChannelGetData(Chnl, BassBuffer, BufferSamples * 4) \ 4 - 1
+                If iMax > 0 Then
+                    If Channels = 1 Then
                         Dim Md As Double = 0
-                        Dim Mr As Double = 0
-                        For i = 0 To iMax Step 2
+                        For i = 0 To iMax
                             Md += Math.Abs(BassBuffer(i))
-                            Mr += Math.Abs(BassBuffer(i + 1))
                         Next
-                        Md /= (i / 2)
-                        Mr /= (i / 2)
+                        Md /= i
                         SnapshotData(LastPos) = Md
-                        SnapshotData(LastPos + 1) = Mr
+                    ElseIf Channels = 2 Then
+                        ' Clears the low bit so each left/right pair starts at an even index.
+                        LastPos = LastPos And &H3FFFFFFE 'Double Block
+                        If LastPos < SnapshotData.Count - 1 Then
+                            Dim Md As Double = 0
+                            Dim Mr As Double = 0
+                            For i = 0 To iMax Step 2
+                                Md += Math.Abs(BassBuffer(i))
+                                Mr += Math.Abs(BassBuffer(i + 1))
+                            Next
+                            Md /= (i / 2)
+                            Mr /= (i / 2)
+                            SnapshotData(LastPos) = Md
+                            SnapshotData(LastPos + 1) = Mr
+                        End If
+                    Else
+                        Throw New Exception("WaveSnapshot::GenerateSnapshotFromFile - " & vbCrLf & "Invalid channel number")
                     End If
+                End If
+                ' A local declared inside the loop keeps its value between passes, so this counts
+                ' reads and raises progress every 100 blocks.
+                Dim BlkCounter As Integer
+                BlkCounter += 1
+                If BlkCounter Mod 100 = 0 Then RaiseEvent GeneratingSnapshot(Me, LastPos, SnapshotData.Count)
+            Loop Until iMax <= 0
+
+            'Move and convert data from snapshot data to shortarray
+            For i = 0 To Data.GetUpperBound(0)
+                ' Levels become 0..65535 with a gain of 2.5, so an average of 0.2 gives 32767, and 0.4
+                ' or more stays at 65535. Results of 0 leave the slot at 0.
+                If SnapshotData(i) = 0 Then
+                    Data(i) = 0
                 Else
-                    Throw New Exception("WaveSnapshot::GenerateSnapshotFromFile - " & vbCrLf & "Invalid channel number")
+                    Dim Val As Double = Int(SnapshotData(i) * 65535 * 2.5)
+                    If Val > 0 AndAlso Val < 65535 Then
+                        Data(i) = CType(Val, UShort)
+                    ElseIf Val >= 65535 Then
+                        Data(i) = 65535
+                    End If
                 End If
-            End If
-            ' A local declared inside the loop keeps its value between passes, so this counts
-            ' reads and raises progress every 100 blocks.
-            Dim BlkCounter As Integer
-            BlkCounter += 1
-            If BlkCounter Mod 100 = 0 Then RaiseEvent GeneratingSnapshot(Me, LastPos, SnapshotData.Count)
-        Loop Until iMax <= 0
-
-        'Move and convert data from snapshot data to shortarray
-        For i = 0 To Data.GetUpperBound(0)
-            ' Levels become 0..65535 with a gain of 2.5, so an average of 0.2 gives 32767, and 0.4
-            ' or more stays at 65535. Results of 0 leave the slot at 0.
-            If SnapshotData(i) = 0 Then
-                Data(i) = 0
-            Else
-                Dim Val As Double = Int(SnapshotData(i) * 65535 * 2.5)
-                If Val > 0 AndAlso Val < 65535 Then
-                    Data(i) = CType(Val, UShort)
-                ElseIf Val >= 65535 Then
-                    Data(i) = 65535
-                End If
-            End If
-        Next
+            Next
 
 
-        data_Ubound = Data.GetUpperBound(0)
-        Return True
+            data_Ubound = Data.GetUpperBound(0)
+            Return True
         Finally
             Bass.BassModule.BASS_StreamFree(Chnl)
         End Try

@@ -45,33 +45,33 @@ Public Class ClipFxRemoved
                 Dim engine As Boolean = Project.AudioEngineOBJ.IsRunning
                 If engine Then chn.AudioEngineEvents.LockEventList()
                 Try
-                ' A fresh clone is used, so the saved copy stays unchanged for a later restore.
-                wev.FXSettings = DirectCast(FX_SettingsCopy.Clone, AudioEngine.AudioClipFX_Settings)
-                ' The clone shares the saved snapshot, which is cleared on the clip, so a later
-                ' restore of the clip does not load its plug-ins into the pool a second time.
-                wev.FXSettings.VSTDataSnapshot = Nothing
-                wev.FXSettings.ChangeFXPathOrderFLAG = True
-                For Each VstObjID In ListOfFxRemoved
-                    Dim vstsnap = FX_SettingsCopy.VSTDataSnapshot.Item(VstObjID)
-                    Dim fxpath As String = vstsnap.VSTPath
-                    Dim VstObj = VSTManager.Manager.GetVSTObj(fxpath, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
-                    If VSTUtil.LoadVstEX(VstObj, fxpath, Project.GetHashCode) Then
-                        VstObj.workMode = AudioEngine.VSTFx.workMode_Enum.WorkDirectlyWithBuffers
-                        VstObj.Bypass = vstsnap.Bypass
-                        ' The original ID must come back, so the IDs in the restored FXIDList find
-                        ' this object in the pool.
-                        VstObj.ObjectID = vstsnap.OriginalID 'ReAsign original ID to the fx obj
-                        VstObj.DisplayName = vstsnap.DisplayName
+                    ' A fresh clone is used, so the saved copy stays unchanged for a later restore.
+                    wev.FXSettings = DirectCast(FX_SettingsCopy.Clone, AudioEngine.AudioClipFX_Settings)
+                    ' The clone shares the saved snapshot, which is cleared on the clip, so a later
+                    ' restore of the clip does not load its plug-ins into the pool a second time.
+                    wev.FXSettings.VSTDataSnapshot = Nothing
+                    wev.FXSettings.ChangeFXPathOrderFLAG = True
+                    For Each VstObjID In ListOfFxRemoved
+                        Dim vstsnap = FX_SettingsCopy.VSTDataSnapshot.Item(VstObjID)
+                        Dim fxpath As String = vstsnap.VSTPath
+                        Dim VstObj = VSTManager.Manager.GetVSTObj(fxpath, AudioEngine.AE.SampleRate, Project.AudioEngineOBJ.MidiClock)
+                        If VSTUtil.LoadVstEX(VstObj, fxpath, Project.GetHashCode) Then
+                            VstObj.workMode = AudioEngine.VSTFx.workMode_Enum.WorkDirectlyWithBuffers
+                            VstObj.Bypass = vstsnap.Bypass
+                            ' The original ID must come back, so the IDs in the restored FXIDList find
+                            ' this object in the pool.
+                            VstObj.ObjectID = vstsnap.OriginalID 'ReAsign original ID to the fx obj
+                            VstObj.DisplayName = vstsnap.DisplayName
 
-                        ' Init runs before the program chunk is loaded, so the state goes into an
-                        ' initialised plug-in.
-                        VstObj.Init(0, AudioEngine.AE.ASIO_BufferSize, AudioEngine.AE.SampleRate, False)
-                        VstObj.Program_LoadFromArray(vstsnap.ChunkData)
-                        AudioEngine.AudioClipFX_Settings.ClipFXPool.AddVST(VstObj)
-                    End If
-                Next
+                            ' Init runs before the program chunk is loaded, so the state goes into an
+                            ' initialised plug-in.
+                            VstObj.Init(0, AudioEngine.AE.ASIO_BufferSize, AudioEngine.AE.SampleRate, False)
+                            VstObj.Program_LoadFromArray(vstsnap.ChunkData)
+                            AudioEngine.AudioClipFX_Settings.ClipFXPool.AddVST(VstObj)
+                        End If
+                    Next
                 Finally
-                If engine Then chn.AudioEngineEvents.UnLockEventList()
+                    If engine Then chn.AudioEngineEvents.UnLockEventList()
                 End Try
             End If
             Project.RaiseEvent_UpdateEventsView(Me, ChannelID)
