@@ -637,6 +637,7 @@ Partial Public Class AudioChannelController
         ' when the title colour index changes. The background is the title colour with 50 taken
         ' off each RGB channel.
         If AudioChannel.TitleColorIndex <> PrevColor Then
+            If TitleColorBrush IsNot Nothing Then TitleColorBrush.Dispose() : BackColorBrush.Dispose()
             TitleColorBrush = New SolidBrush(GFColor.GetColorObj(AudioChannel.TitleColorIndex).Color2)
             BackColorBrush = New SolidBrush(ColorsUtil.AddRGB(TitleColorBrush.Color, -50, -50, -50))
 

@@ -314,6 +314,7 @@ Partial Public Class MidiChannelController
     ''' </summary>
     Private Sub CreateColorsBrush()
         If MidiChannel.TitleColorIndex <> PrevColor Then
+            If TitleColorBrush IsNot Nothing Then TitleColorBrush.Dispose() : BackColorBrush.Dispose()
             TitleColorBrush = New SolidBrush(GFColor.GetColorObj(MidiChannel.TitleColorIndex).Color2)
             BackColorBrush = New SolidBrush(ColorsUtil.AddRGB(TitleColorBrush.Color, -50, -50, -50))
             PrevColor = MidiChannel.TitleColorIndex
