@@ -6,11 +6,11 @@
 Public Class Video_ExportTests
 
     ''' <summary>
-    ''' VideoTools, a program of its own, reports "Done" in a message box: its OK is clicked once
-    ''' it shows.
+    ''' VideoTools, a program of its own, reports "Done" in a message box: its OK is pressed once
+    ''' it shows, and again while it stays, since a press that comes before the box takes input is lost.
     ''' </summary>
     Private Shared Function PressDoneInVideoTools() As Process
-        Return Process.Start(New ProcessStartInfo("xdotool", "search --sync --onlyvisible --name ""^OK$"" mousemove --window %1 10 10 click 1") With {.UseShellExecute = False})
+        Return Process.Start(New ProcessStartInfo("sh", "-c ""until xdotool search --onlyvisible --name '^OK$' >/dev/null; do sleep 0.2; done; while xdotool search --onlyvisible --name '^OK$' >/dev/null; do xdotool search --onlyvisible --name '^OK$' | head -1 | xargs -I{} xdotool key --window {} space; sleep 1; done""") With {.UseShellExecute = False})
     End Function
 
     ''' <summary>Export, the shareware notice answered, and in the export dialog Choose, then Create with Output picked.</summary>
