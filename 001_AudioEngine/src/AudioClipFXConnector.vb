@@ -192,16 +192,9 @@ Public Class AudioClipFXConnector
             If wFXSettings.ChangeFXPathOrderFLAG = True Then
                 For I = 0 To wFXSettings.FXCount - 1
                     Dim vstObj As VSTFx = wFXSettings.FXList(I)
-                    If I = 0 Then
-                        If DoEQ = True Then
-                            vstObj.InputObj = Me
-                        Else
-                            vstObj.InputObj = Me.InputObj
-                        End If
-                    Else
-                        ' Each later plugin reads the output of the one before it.
-                        vstObj.InputObj = vstFinalOutput
-                    End If
+                    ' Each later plugin reads the output of the one before it. The first one's input
+                    ' is set below on every block, because DoEQ can change while playing.
+                    If I > 0 Then vstObj.InputObj = vstFinalOutput
 
                     vstFinalOutput = vstObj
                 Next

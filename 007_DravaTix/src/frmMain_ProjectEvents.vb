@@ -250,10 +250,9 @@ Partial Public Class frmMain
     End Sub
     Private Sub btnStop_Click(ByVal sender As Object, ByVal e As EventArgs)
         If ProjectOBJ Is Nothing Then Exit Sub
-        ' Recording is stopped before playback, with the toolbar disabled until both are done.
-        ' Stop and pause differ only in the argument to StopPlayback.
+        ' StopPlayback stops recording before playback, with the toolbar disabled until both are
+        ' done. Stop and pause differ only in the argument to StopPlayback.
         mainBar.Enabled = False
-        If ProjectOBJ.IsRecording Then ProjectOBJ.StopRecording()
         ProjectOBJ.StopPlayback(False)
         ProjectOBJ.StartStopIdleIfNecessary()
         mainBar.Enabled = True
@@ -262,7 +261,6 @@ Partial Public Class frmMain
     Private Sub btnPause_Click(ByVal sender As Object, ByVal e As EventArgs)
         If ProjectOBJ Is Nothing Then Exit Sub
         mainBar.Enabled = False
-        If ProjectOBJ.IsRecording Then ProjectOBJ.StopRecording()
         ProjectOBJ.StopPlayback(True)
         ProjectOBJ.StartStopIdleIfNecessary()
         mainBar.Enabled = True

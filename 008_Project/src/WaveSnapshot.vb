@@ -174,7 +174,6 @@ Public Class WaveSnapshot
 
     Public Function SaveDataArray(ByVal filePath As String) As Boolean
         Dim FileNUM As Integer = FreeFile()
-        Dim result As Boolean
         ' Binary mode does not shorten an existing file, so opening for Output first empties it
         ' before the binary write.
         FileOpen(FileNUM, filePath, OpenMode.Output)
@@ -190,8 +189,7 @@ Public Class WaveSnapshot
         Buffer.BlockCopy(Data, 0, WorkData, 0, Data.Count * 2)
         FilePut(FileNUM, WorkData, , False)
         FileClose(FileNUM)
-        result = True
-        Return result
+        Return True
     End Function
 
     Public Function LoadDataArray(ByVal filePath As String) As Boolean

@@ -185,11 +185,9 @@ Public Class GFMidiTrackEventsCtrl
         For Each ItemEV As EventClass In Events
             If ItemEV.Selected Then
                 ItemEV.Selected = False
-                ' Model and view copies are cleared together. Notes outside the current view list
-                ' are cleared in the model below.
-                Me.MidiEvent(ItemEV.ID).Selected = False
             End If
         Next
+        ' The model's notes are cleared too, also those outside the current view list.
         For Each ev As MidiEvent In MidiEventsObj.MidiEvents
             ev.Selected = False
         Next

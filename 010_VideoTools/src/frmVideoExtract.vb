@@ -1067,8 +1067,6 @@ Public Class frmVideoExtract
         If wVideoCallback Is Nothing Then Exit Sub
         PreviewBitmap = wVideoCallback.GetImage
         If PreviewBitmap IsNot Nothing Then
-            Dim G As Graphics
-            G = Graphics.FromImage(PreviewBitmap)
             Dim Wd As Integer
             Dim Hg As Integer
             Wd = Panel1.Width
@@ -1086,7 +1084,6 @@ Public Class frmVideoExtract
                 .SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
                 .DrawImage(PreviewBitmap, New RectangleF(0, 0, Wd, Hg))
             End With
-            G.Dispose()
         End If
     End Sub
 
