@@ -452,13 +452,7 @@ Public Class ProjectTests
         Dim MainID As Long = p.Edit.Track.AddNewMain()
         Assert.Equal(-1L, p.AudioChannel(MainID).OutputDeviceID)
         Assert.True(SaveFileManager.SaveProject(p, False))
-        Dim FilePath As String = p.MainPath & "\" & p.FileName
-        p.Close()
-        Opened.Remove(p)
-
-        Dim q As ProjectClass = SaveFileManager.LoadProject(FilePath, Nothing)
-        Assert.NotNull(q)
-        Opened.Add(q)
+        Dim q As ProjectClass = Reloaded(p)
         Assert.Equal(-1L, q.AudioChannel(q.ChannelsOrder(3)).OutputDeviceID)
         Assert.Equal(AE.ASIOOutputs(0).ID + Project_Audio.StereoFlag, q.AudioChannel(q.ChannelsOrder(2)).OutputDeviceID)
     End Sub
@@ -467,6 +461,17 @@ Public Class ProjectTests
     ''' A saved project: a named channel with a clip, the built-in reverb with a parameter set, and
     ''' a volume curve with a point.
     ''' </summary>
+    ''' <summary>A saved project, closed and loaded back from its file.</summary>
+    Private Function Reloaded(ByVal p As ProjectClass) As ProjectClass
+        Dim FilePath As String = p.MainPath & "\" & p.FileName
+        p.Close()
+        Opened.Remove(p)
+        Dim q As ProjectClass = SaveFileManager.LoadProject(FilePath, Nothing)
+        Assert.NotNull(q)
+        Opened.Add(q)
+        Return q
+    End Function
+
     Private Function SavedProject(ByVal Name As String) As ProjectClass
         Dim p As ProjectClass = NewProject(Name)
         Dim Chn As AudioChannel = p.AudioChannels(0)
@@ -489,13 +494,7 @@ Public Class ProjectTests
     Public Sub SavedProjectLoadsBackWithItsChannelsClipsEffectsAndAutomation()
         Dim p As ProjectClass = SavedProject("saved")
         Assert.False(p.FileChanged)
-        Dim FilePath As String = p.MainPath & "\" & p.FileName
-        p.Close()
-        Opened.Remove(p)
-
-        Dim q As ProjectClass = SaveFileManager.LoadProject(FilePath, Nothing)
-        Assert.NotNull(q)
-        Opened.Add(q)
+        Dim q As ProjectClass = Reloaded(p)
         Assert.Equal({"Voice", "Music 1", "Main 1"}, q.ChannelsOrder.Select(Function(id) q.AudioChannel(id).ChannelName).ToArray())
         Assert.Equal(AudioChannel.AudioChannelType.Main, q.AudioChannel(q.ChannelsOrder(2)).Type)
         Assert.Contains(q.AudioChannel(q.ChannelsOrder(2)).AudioEngineChannel, q.AudioEngineOBJ.MainChannels)
