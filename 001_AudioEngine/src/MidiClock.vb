@@ -83,6 +83,7 @@ ItsInRange:
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             Return Me.BPM
         Else
+            If PrevUsedTempoMap > TotalTempoMaps Then PrevUsedTempoMap = 0
             If wTempoMap(PrevUsedTempoMap).StartSampleN <= SampleN And wTempoMap(PrevUsedTempoMap).EndSampleN >= SampleN Then GoTo ItsInRange
             If SampleN > wTempoMap(PrevUsedTempoMap).EndSampleN Then
                 PrevUsedTempoMap = SetPosition(SampleN, PrevUsedTempoMap + 1) '- Going towards new tempo regions
@@ -100,6 +101,7 @@ ItsInRange:
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             Return Me.BPM
         Else
+            If PrevUsedTempoMap > TotalTempoMaps Then PrevUsedTempoMap = 0
             If wTempoMap(PrevUsedTempoMap).StartBeatN <= BeatN And wTempoMap(PrevUsedTempoMap).EndBeatN >= BeatN Then GoTo ItsInRange
             If BeatN > wTempoMap(PrevUsedTempoMap).EndBeatN Then
                 PrevUsedTempoMap = SetPosition(BeatN, PrevUsedTempoMap + 1) '- Going towards new tempo regions
@@ -118,6 +120,7 @@ ItsInRange:
         If (TempoEvents Is Nothing) Or SingleBPM_Mode Then
             Return SampleN / (SampleRate / (Me.BPM / 60))
         Else
+            If PrevUsedTempoMap > TotalTempoMaps Then PrevUsedTempoMap = 0
             If wTempoMap(PrevUsedTempoMap).StartSampleN <= SampleN And wTempoMap(PrevUsedTempoMap).EndSampleN >= SampleN Then GoTo ItsInRange
             If SampleN > wTempoMap(PrevUsedTempoMap).EndSampleN Then
                 PrevUsedTempoMap = SetPosition(SampleN, PrevUsedTempoMap + 1) '- Going towards new tempo regions
