@@ -178,6 +178,7 @@ ItsInRange:
         If ((Not wSingleBPM_Mode) And ((TempoEvents Is Nothing) OrElse (TempoEvents.Count = 0))) Then Throw New Exception("MidiClock::UpdateTempoList - Empty tempo list")
 
         Dim TempMap_Internal(TempoEvents.Count - 1) As TempoRegion
+        Dim TotalRegions As Integer = 0
         ' Each region's start is taken from the end of the one before it in list order, so events
         ' are read as already sorted by beat.
         For EventN As Integer = 0 To TempoEvents.Count - 1
@@ -200,7 +201,8 @@ ItsInRange:
                     .StartBeatN = I.BeatN
                 End With
                 CurTempoMap = I2
-                TempMap_Internal(EventN) = I2
+                TempMap_Internal(TotalRegions) = I2
+                TotalRegions += 1
             End If
         Next
         If CurTempoMap IsNot Nothing Then
@@ -211,6 +213,8 @@ ItsInRange:
             Dim SampleDifference As Long = CLng(BeatDiff * (60 / CurTempoMap.BPM * SampleRate))
             CurTempoMap.EndSampleN = SampleDifference + CurTempoMap.StartSampleN
         End If
+        ' Other events in the list take no slot, so the table is cut to the regions made.
+        ReDim Preserve TempMap_Internal(TotalRegions - 1)
         ' The table is built outside the lock and swapped in together with its last index.
         SyncLock wLock
             TotalTempoMaps = TempMap_Internal.Count - 1
