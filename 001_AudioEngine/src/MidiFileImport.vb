@@ -268,7 +268,8 @@ Public Class MidiFileImport
                 PitchWheel = True
                 ControllerNum = &H80
                 ChannelN = CurEvent.MidiChannel
-                CurMidasValue = CurEvent.Data(MidiEvent.ControllerEvent_Type) * 128 + CurEvent.Data(MidiEvent.ControllerEvent_Value)
+                ' The first data byte holds the low seven bits, the second the high seven.
+                CurMidasValue = CurEvent.Data(MidiEvent.ControllerEvent_Value) * 128 + CurEvent.Data(MidiEvent.ControllerEvent_Type)
                 ' &H2000 is 8192, the 14-bit center, just as 64 is the 7-bit center.
                 DefaultAutomationValue = &H2000
             ElseIf CurEvent.EventType = MidiEvent.MidiEvent_Type.Controller AndAlso Not NoAutomatizedControllers.Contains(CurEvent.Data(MidiEvent.ControllerEvent_Type)) Then
