@@ -509,10 +509,11 @@ Retry:
 
         For I = 0 To AE.ASIOOutputs.Count - 1
             Dev = AE.ASIOOutputs(I)
-            ' Only a device at an odd index changes the lookup: its own ID is tried with the
-            ' stereo flag. The match below is exact, flags included.
+            ' Only a device at an odd index changes the lookup: it is the second of a pair, so
+            ' the pair's first device is tried with the stereo flag. The match below is exact,
+            ' flags included.
             If Dev.ID = DevID And I Mod 2 = 1 Then
-                OutputID = DevID + Project_Audio.StereoFlag
+                OutputID = AE.ASIOOutputs(I - 1).ID + Project_Audio.StereoFlag
                 Exit For
             End If
         Next
