@@ -617,7 +617,8 @@ Retry:
         Dim DevID2 As Long = (mainChn.OutputDeviceID And Project_Audio.IDMask) + 1
 
         For Each Chn As AudioChannel In Project.AudioChannels
-            If Chn.Type <> AudioChannel.AudioChannelType.Main Then
+            ' A channel routed to a subgroup stays there, whatever its subgroup's ID.
+            If Chn.Type <> AudioChannel.AudioChannelType.Main AndAlso (Chn.OutputDeviceID And Project_Audio.SubgroupFlag) = 0 Then
                 If (Chn.OutputDeviceID And Project_Audio.IDMask) = DevID Or _
                     (Chn.OutputDeviceID And Project_Audio.IDMask) = DevID2 Then
                     RemoveChannelFromOutput(Chn)
