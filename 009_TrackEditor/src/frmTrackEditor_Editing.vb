@@ -30,6 +30,7 @@ Partial Public Class frmTrackEditor
         UR.ChannelID = 0
         UR.UndoType = BriteRel.UndoStateTypeENUM.Events
         UR.Title = "delete event(s)"
+        Dim ResetBrushAreas As Boolean = False
 
         ' Automation points go first and add their states to the same UR, so one undo restores
         ' both.
@@ -74,17 +75,9 @@ Partial Public Class frmTrackEditor
                         If ret Then
                             UR.States.Add(newState)
 
-                            If ShuffleMode Then
-                                'reset brush area
-                                For Each ChData As ChannelData In Channels
-                                    ' This resets every channel, including this one, before this
-                                    ' channel's automation step and before later channels in the
-                                    ' loop read their brush area.
-                                    ChData.TrackEventsCtrl.BrushArea.StartBeatN = 0
-                                    ChData.TrackEventsCtrl.BrushArea.EndBeatN = 0
-                                    ChData.TrackEventsCtrl.Redraw()
-                                Next
-                            End If
+                            ' The brush areas are reset after the last channel, so this
+                            ' channel's automation and the later channels are still brushed.
+                            If ShuffleMode Then ResetBrushAreas = True
 
                             wProject.Edit.UpdateEventsView(Nothing, -1)
                         End If
@@ -116,6 +109,14 @@ Partial Public Class frmTrackEditor
                 End If
             End If
         Next
+        If ResetBrushAreas Then
+            'reset brush area
+            For Each ChData As ChannelData In Channels
+                ChData.TrackEventsCtrl.BrushArea.StartBeatN = 0
+                ChData.TrackEventsCtrl.BrushArea.EndBeatN = 0
+                ChData.TrackEventsCtrl.Redraw()
+            Next
+        End If
         ' When nothing changed, there is no undo entry, no VST data scan and no selection-changed
         ' event.
         If UR.States.Count > 0 Then
