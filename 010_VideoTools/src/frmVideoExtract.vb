@@ -61,6 +61,8 @@ Public Class frmVideoExtract
         Public CurPos As Double
 #End Region
         Public Format As WaveFormatEx
+        ' The source's channel count when Format was relabelled as stereo; 0 otherwise.
+        Public SourceChannels As Integer
 
         Public Property OutputFile As String
             Get
@@ -100,6 +102,17 @@ Public Class frmVideoExtract
             ' again. The old contents may be dropped because Marshal.Copy overwrites them.
             If BufferLen > ByteArray.GetUpperBound(0) Then ReDim ByteArray(BufferLen + 1000)
             Marshal.Copy(pBuffer, ByteArray, 0, BufferLen)
+
+            ' A multichannel source still delivers all its channels, so only the first two of
+            ' each frame are kept, as the header says.
+            If SourceChannels > Format.nChannels Then
+                Dim SampleBytes As Integer = Format.nBlockAlign \ Format.nChannels
+                Dim Frames As Integer = BufferLen \ (SampleBytes * SourceChannels)
+                For F As Integer = 0 To Frames - 1
+                    Buffer.BlockCopy(ByteArray, F * SampleBytes * SourceChannels, ByteArray, F * Format.nBlockAlign, Format.nBlockAlign)
+                Next
+                BufferLen = Frames * Format.nBlockAlign
+            End If
 
             If Format.wBitsPerSample > 16 Then
                 If Format.wFormatTag = WAVE_FORMAT_IEEE_FLOAT Then
@@ -805,10 +818,11 @@ Public Class frmVideoExtract
                 With wAudioCallback.Format
                     ' Relabels a multichannel format as stereo and scales the rates to match:
                     ' 6-channel 16-bit audio at 48 kHz goes from 576000 to 192000 bytes per second
-                    ' and from a block of 12 to 4.
+                    ' and from a block of 12 to 4. BufferCB keeps the first two channels.
                     If .nChannels > 2 Then
                         Dim Tmp As Integer
                         Tmp = .nChannels
+                        wAudioCallback.SourceChannels = Tmp
                         .nChannels = 2
                         .nAvgBytesPerSec = .nAvgBytesPerSec / Tmp * 2
                         .nBlockAlign = .nBlockAlign / Tmp * 2
