@@ -440,6 +440,8 @@ Public Class AE_WDM
 
         BASS_RecordSetDevice(currentDevice)
         BASS_ChannelPlay(outStream, 0)
+        ' After a Stop the worker is gone or has ended, so a new one is made.
+        If wThread Is Nothing OrElse wThread.ThreadState <> Threading.ThreadState.Unstarted Then wThread = New Threading.Thread(AddressOf ThreadProc)
         wThread.Priority = Threading.ThreadPriority.AboveNormal
         wThread.Start()
         Return True
