@@ -286,6 +286,7 @@ Public Class MusicLibraryClass
         If dynamicPath Then
             Dim wPath As String = IO.Path.GetDirectoryName(FilePath)
             wFileName = IO.Path.GetFileName(FilePath)
+            If Not IO.Directory.Exists(wPath) Then Return False
             Dim wFiles As String() = IO.Directory.GetFiles(wPath, wFileName)
             Dim wDate As DateTime
 
