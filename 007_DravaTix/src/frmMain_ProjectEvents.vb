@@ -330,18 +330,18 @@ Partial Public Class frmMain
     End Sub
     Private Sub SetTimeSignatureMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim str As String = InputBox("New time signature", , "4")
-        ' An empty answer, which includes Cancel, leaves the signature unchanged. Only the first
-        ' entry in the list is changed, and it gets a fresh ID from IDCounter.
-        If str <> "" Then
+        ' An empty or non-numeric answer, which includes Cancel, leaves the signature unchanged.
+        ' Only the first entry in the list is changed, and it gets a fresh ID from IDCounter.
+        If IsNumeric(str) Then
             ProjectOBJ.TimeSignatureList.Item(0).Data(0) = CInt(str)
             ProjectOBJ.TimeSignatureList.Item(0).ID = CInt(ProjectOBJ.IDCounter)
         End If
     End Sub
 
     Private Sub SetTempoMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Current BPM is offered as the default; an empty answer keeps it.
+        ' Current BPM is offered as the default; an empty or non-numeric answer keeps it.
         Dim str As String = InputBox("New tempo", , CStr(ProjectOBJ.AudioEngineOBJ.MidiClock.BPM))
-        If str <> "" Then
+        If IsNumeric(str) Then
             ProjectOBJ.AudioEngineOBJ.MidiClock.BPM = CDbl(str)
         End If
     End Sub
