@@ -135,8 +135,8 @@ Public Class frmPasteAt
                     Exit For
                 End If
             Next
-            ' This list holds the destination automation IDs claimed so far in this group only. A
-            ' second clip mapped to the same ID is disabled.
+            ' This list holds the destination automation IDs claimed so far in this group only, by
+            ' clips set to paste. A second clip mapped to the same ID is disabled.
             Dim UsedAutomationList As New List(Of Long)
             UsedAutomationList.Clear()
             Dim DestAutomationList As List(Of AutomationClass) = Project.Util.GetChannelAutomationList(ClipGroup.DestChannelID)
@@ -159,7 +159,8 @@ Public Class frmPasteAt
                         For Each DestAuto In DestAutomationList
                             If ClipAuto.Paste_Automation_ID = DestAuto.ID Then
                                 If Not UsedAutomationList.Contains(DestAuto.ID) Then
-                                    UsedAutomationList.Add(DestAuto.ID)
+                                    ' A skipped clip shows its mapping but leaves the automation free.
+                                    If ClipAuto.Paste Then UsedAutomationList.Add(DestAuto.ID)
                                     AutoDestName = Project.Util.GetAutomationTitle(DestAuto)
                                     MapFound = True
                                     Exit For
