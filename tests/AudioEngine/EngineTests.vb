@@ -321,10 +321,14 @@ Public Class EngineTests
         Dim Pos As Long = Engine.PlaybackSamplePos
         Dim Elapsed As Double = Clock.Elapsed.TotalSeconds
         Engine.Stop()
+        Dim BeatPos As Double = AE.PlaybackBeatPos
+        ' Started again without a new Init, it plays on.
+        Assert.True(Engine.Start())
+        Engine.Stop()
         Engine.Free(True, True)
         ' The prefill runs ahead of the device by the buffer, the rest at real-time pace.
         Assert.InRange(Pos, CLng(0.5 * Rate), CLng((Elapsed + 0.5) * Rate))
-        Assert.Equal(AE.PlaybackBeatPos, Pos / Rate, 6)
+        Assert.Equal(BeatPos, Pos / Rate, 6)
         File.Delete(Source)
     End Sub
 End Class

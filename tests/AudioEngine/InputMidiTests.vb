@@ -92,12 +92,12 @@ Public Class InputMidiTests
 
     ''' <summary>
     ''' A two-track file: tempo 120 then 60 from beat 4; C4 from beat 0 to 1, E4 from 4 to 5, and
-    ''' volume 80 at beat 1 on channel 1.
+    ''' volume 80 and a pitch bend to 12288 (low part 0, high part &amp;H60) at beat 1 on channel 1.
     ''' </summary>
     Private Shared Function MakeMidiFile() As String
         Dim Header() As Byte = {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 1, 0, 2, 1, &HE0}
         Dim Tempo() As Byte = {0, &HFF, &H51, 3, 7, &HA1, &H20, &H8F, 0, &HFF, &H51, 3, &HF, &H42, &H40, 0, &HFF, &H2F, 0}
-        Dim Notes() As Byte = {0, &H90, &H3C, &H64, &H83, &H60, &H80, &H3C, &H40, 0, &HB0, 7, 80, &H8B, &H20, &H90, &H40, &H64, &H83, &H60, &H80, &H40, 0, 0, &HFF, &H2F, 0}
+        Dim Notes() As Byte = {0, &H90, &H3C, &H64, &H83, &H60, &H80, &H3C, &H40, 0, &HB0, 7, 80, 0, &HE0, 0, &H60, &H8B, &H20, &H90, &H40, &H64, &H83, &H60, &H80, &H40, 0, 0, &HFF, &H2F, 0}
         Dim wPath As String = EngineTests.TempPath(".mid")
         Using w As New FileStream(wPath, FileMode.Create)
             w.Write(Header, 0, Header.Length)
@@ -122,6 +122,8 @@ Public Class InputMidiTests
         ' The lane starts at the controller's centre and reaches the file's value at beat 1.
         Assert.Equal(64 / 127, Volume.GetValueAtPosition(0), 6)
         Assert.Equal(80 / 127, Volume.GetValueAtPosition(2), 6)
+        ' The bend's second data byte is its high part: 12288 of 16384.
+        Assert.Equal(0.75, Import.Automations(0, &H80).GetValueAtPosition(2), 6)
 
         Dim Clock As New MidiClock(New Object) With {.TempoEvents = Import.Tempo, .SampleRate = Rate}
         Clock.SingleBPM_Mode = False
@@ -139,6 +141,29 @@ Public Class InputMidiTests
         Next
         ' 120 BPM: beat 1 is 22050 and beat 4 is 88200; then 60 BPM: beat 5 is 132300.
         Assert.Equal({"0:90,60,100", "22050:80,60,0", "88200:90,64,100", "132300:80,64,0"}, Heard.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TempoMapTakesOnlyTempoEventsAndForgetsAHintPastItsEnd()
+        Dim Import As New MidiFileImport
+        Dim wPath As String = MakeMidiFile()
+        Assert.True(Import.ImportFile(wPath), Import.ErrorString)
+        File.Delete(wPath)
+        ' Time signatures between and after the two tempos make no region.
+        Dim Events As New List(Of MidiEvent)(Import.Tempo)
+        Events.Insert(1, New MidiEvent With {.EventType = MidiEvent.MidiEvent_Type.TimeSignature, .BeatN = 2})
+        Events.Add(New MidiEvent With {.EventType = MidiEvent.MidiEvent_Type.TimeSignature, .BeatN = 6})
+        Dim Clock As New MidiClock(New Object) With {.TempoEvents = Events, .SampleRate = Rate}
+        Clock.SingleBPM_Mode = False
+        Clock.TempoChanged()
+        Assert.Equal(60.0, Clock.GetLastTempoBPM())
+        Dim Hint As Integer = 0
+        Assert.Equal(132300L, Clock.GetSample_From_BeatN(5.0, Hint))
+        Assert.Equal(1, Hint)
+        ' With the second tempo gone, the kept hint lies past the table.
+        Clock.TempoEvents = New List(Of MidiEvent) From {Import.Tempo(0)}
+        Clock.TempoChanged()
+        Assert.Equal(120.0, Clock.GetTempo_At_SampleN(132300, Hint))
     End Sub
 
     <Fact>
