@@ -151,6 +151,44 @@ Public Class CommonFormsTests
     End Sub
 
     <Fact>
+    Public Sub PasteAtLetsAClipTakeTheLaneOfASkippedClip()
+        Dim p As ProjectClass = NewProject("pasteauto")
+        Dim Voice As AudioChannel = p.AudioChannels(0)
+        ' Points on a volume and a pan lane of one channel are copied: one group, two clips.
+        Dim Lanes As New List(Of AutomationClass)
+        For Each Kind In {AutomationClass.AutomationType_ENUM.Volume, AutomationClass.AutomationType_ENUM.Pan}
+            Dim Auto As AutomationClass = p.Edit.Automation.AddAutomationToChannel(Voice.ID, Kind, 0, 0, 0)
+            Auto.LockEventList()
+            p.Edit.Automation.AddPoint(Auto, 1, 0.25)
+            p.Edit.Automation.AddPoint(Auto, 2, 0.75)
+            Auto.UnLockEventList()
+            p.Edit.Automation.SelectPoints(Auto, 1, 2, True)
+            Lanes.Add(Auto)
+        Next
+        ProjectClass.Clipboard.Copy(False, False)
+        p.Cursor.SetPosition(10)
+        Dim f As New frmPasteAt With {.Project = p, .StartChannelID = Voice.ID}
+        f.Show()
+        Dim Tree As TreeView = H_.Control(Of TreeView)(f, "TreeView1")
+        Dim Clips = Function() Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single().Nodes
+        Assert.Equal({"Volume ...to... Volume", "Pan ...to... Pan"}, Clips().Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+        ' The volume clip is skipped, then the pan clip is mapped to the volume lane it leaves free.
+        Tree.SelectedNode = Clips()(0)
+        H_.Control(Of Button)(f, "btnSkipSelected").PerformClick()
+        Tree.SelectedNode = Clips()(1)
+        Dim LaneList As ListBox = H_.Control(Of ListBox)(f, "ListBox1")
+        Assert.Equal({"Volume"}, LaneList.Items.Cast(Of Object).Select(Function(i) i.ToString()).ToArray())
+        LaneList.SelectedIndex = 0
+        ' The pan clip keeps the lane and still pastes; only the skipped clip is off.
+        Assert.Equal("Pan ...to... Volume", Clips()(1).Text)
+        Assert.True(CType(Clips()(1).Tag, Clipboard_AutomationEvents).Paste)
+        Assert.Equal({1, 0}, {Clips()(0).ImageIndex, Clips()(1).ImageIndex})
+        H_.Control(Of Button)(f, "btnPaste").PerformClick()
+        Assert.Equal({10.0, 11.0}, Lanes(0).Points.Where(Function(pt) pt.BeatN >= 10).Select(Function(pt) pt.BeatN).ToArray())
+        Assert.DoesNotContain(Lanes(1).Points, Function(pt) pt.BeatN >= 10)
+    End Sub
+
+    <Fact>
     Public Sub ClipGainReportsDecibelsWithOneUndoPerPopUp()
         Dim Changes As New List(Of Tuple(Of Double, Boolean))
         Dim f As New frmClipGainV2
