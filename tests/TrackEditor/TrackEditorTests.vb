@@ -217,6 +217,25 @@ Public Class TrackEditorTests
     End Sub
 
     <Fact>
+    Public Sub ShuffleBrushDeleteRemovesWhatTheAreaCoversOnEveryLane()
+        CType(Editor.Controls.Find("btnEditBrush", True)(0), Button).PerformClick()
+        Key(Keys.F)
+        Assert.True(Editor.ShuffleMode)
+        ' A brush drag from beat 0.5 on the audio lane to beat 16.5 on the music lane covers both
+        ' clips and the volume points at beats 2 and 6.
+        Dim PPB As Double = Lane(AudioID).PixelsPerBeat
+        Dim From As New Point(Lane(AudioID).Rect.X + CInt(0.5 * PPB), Lane(AudioID).Rect.Y + Lane(AudioID).Rect.Height \ 8)
+        Dim [To] As New Point(Lane(MusicID).Rect.X + CInt(16.5 * PPB), Lane(MusicID).Rect.Y + Lane(MusicID).Rect.Height \ 2)
+        Drag(From, [To].X - From.X, [To].Y - From.Y)
+        Key(Keys.Delete)
+        ' Every lane is brushed before the areas are cleared, so both clips and the points go.
+        Assert.Empty(Clips(AudioID))
+        Assert.Empty(Clips(MusicID))
+        Assert.DoesNotContain(Volume.Points, Function(pt) pt.BeatN = 2 OrElse pt.BeatN = 6)
+        Assert.Equal("delete event(s)", P.Undo.UndoCaption)
+    End Sub
+
+    <Fact>
     Public Sub ClipMenuSetsTheGainOfTheSelectedClips()
         AnswerMenu("AudioEvent_ContextMenu", "Gain", Format(-3, "#0.0") & " dB")
         ClickAt(Body(ClipCtrl(AudioID)), MouseButtons.Right)
