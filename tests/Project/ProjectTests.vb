@@ -153,6 +153,36 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ChannelOnTheSecondOutputOfAPairGoesToThePairsMainFader()
+        Dim p As ProjectClass = NewProject("secondoutput")
+        Dim Chn As AudioChannel = p.AudioChannels(0)
+        Dim Main As AudioChannel = p.AudioChannels(2)
+        ' The main fader holds both outputs of the pair, so a mono route to the second one is heard through it.
+        Chn.OutputDeviceID = AE.ASIOOutputs(1).ID
+        Assert.Contains(Chn.AudioEngineChannel, Main.AudioEngineChannel.Inputs)
+    End Sub
+
+    <Fact>
+    Public Sub MainFaderLeavesAChannelInItsSubgroup()
+        ' As a converted project is built: its channels first, then the main fader.
+        Dim p As New ProjectClass
+        Opened.Add(p)
+        Assert.True(p.SetProjectPath(Path.Combine(Folder, "subgroup"), True))
+        p.FileName = "subgroup.dravatix"
+        Dim SubID As Long = p.Edit.Track.AddNewSubGroup()
+        Dim Chn As AudioChannel = p.AudioChannel(p.Edit.Track.AddNewAudioTrack())
+        Chn.OutputDeviceID = SubID Or Project_Audio.SubgroupFlag
+        ' The subgroup's ID is also the number of the pair's second output.
+        Assert.Equal(AE.ASIOOutputs(1).ID, SubID)
+        Dim Main As AudioChannel = p.AudioChannel(p.Edit.Track.AddNewMain())
+        Assert.True(p.Activate())
+        ' The main fader takes the subgroup, which is on its pair, but not the channel routed to the subgroup.
+        Assert.Contains(p.AudioChannel(SubID).AudioEngineChannel, Main.AudioEngineChannel.Inputs)
+        Assert.Contains(Chn.AudioEngineChannel, p.AudioChannel(SubID).AudioEngineChannel.Inputs)
+        Assert.DoesNotContain(Chn.AudioEngineChannel, Main.AudioEngineChannel.Inputs)
+    End Sub
+
+    <Fact>
     Public Sub ChannelsAreAddedAndRemovedWithUndoAndRedo()
         Dim p As ProjectClass = NewProject("channels")
         ' Adding, as the add-channel menu does: the channel, then its undo step.
