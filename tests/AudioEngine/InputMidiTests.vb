@@ -91,10 +91,11 @@ Public Class InputMidiTests
     End Sub
 
     ''' <summary>
-    ''' A two-track file: tempo 120 then 60 from beat 4; C4 from beat 0 to 1, E4 from 4 to 5, and
-    ''' volume 80 and a pitch bend to 12288 (low part 0, high part &amp;H60) at beat 1 on channel 1.
+    ''' A two-track file, imported: tempo 120 then 60 from beat 4; C4 from beat 0 to 1, E4 from 4
+    ''' to 5, and volume 80 and a pitch bend to 12288 (low part 0, high part &amp;H60) at beat 1 on
+    ''' channel 1.
     ''' </summary>
-    Private Shared Function MakeMidiFile() As String
+    Private Shared Function ImportMidiFile() As MidiFileImport
         Dim Header() As Byte = {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 1, 0, 2, 1, &HE0}
         Dim Tempo() As Byte = {0, &HFF, &H51, 3, 7, &HA1, &H20, &H8F, 0, &HFF, &H51, 3, &HF, &H42, &H40, 0, &HFF, &H2F, 0}
         Dim Notes() As Byte = {0, &H90, &H3C, &H64, &H83, &H60, &H80, &H3C, &H40, 0, &HB0, 7, 80, 0, &HE0, 0, &H60, &H8B, &H20, &H90, &H40, &H64, &H83, &H60, &H80, &H40, 0, 0, &HFF, &H2F, 0}
@@ -106,15 +107,23 @@ Public Class InputMidiTests
                 w.Write(Track, 0, Track.Length)
             Next
         End Using
-        Return wPath
+        Dim Import As New MidiFileImport
+        Assert.True(Import.ImportFile(wPath), Import.ErrorString)
+        File.Delete(wPath)
+        Return Import
+    End Function
+
+    ''' <summary>A clock that follows the tempo map of these events.</summary>
+    Private Shared Function TempoMapClock(ByVal TempoEvents As List(Of MidiEvent)) As MidiClock
+        Dim Clock As New MidiClock(New Object) With {.TempoEvents = TempoEvents, .SampleRate = Rate}
+        Clock.SingleBPM_Mode = False
+        Clock.TempoChanged()
+        Return Clock
     End Function
 
     <Fact>
     Public Sub MidiFileGivesNotesAtTheTempoMapsSamples()
-        Dim Import As New MidiFileImport
-        Dim wPath As String = MakeMidiFile()
-        Assert.True(Import.ImportFile(wPath), Import.ErrorString)
-        File.Delete(wPath)
+        Dim Import As MidiFileImport = ImportMidiFile()
         Assert.Equal({120.0, 60.0}, Import.Tempo.Select(Function(t) t.FloatData).ToArray())
 
         Dim Volume As AutomationClass = Import.Automations(0, 7)
@@ -125,9 +134,7 @@ Public Class InputMidiTests
         ' The bend's second data byte is its high part: 12288 of 16384.
         Assert.Equal(0.75, Import.Automations(0, &H80).GetValueAtPosition(2), 6)
 
-        Dim Clock As New MidiClock(New Object) With {.TempoEvents = Import.Tempo, .SampleRate = Rate}
-        Clock.SingleBPM_Mode = False
-        Clock.TempoChanged()
+        Dim Clock As MidiClock = TempoMapClock(Import.Tempo)
         Dim Events As New MidiEventsData(Import.Channels(0)) With {.MidiClock = Clock}
         Assert.Equal(2, Events.MidiEvents.Count)
         Events.Init(0, 512, Rate)
@@ -145,17 +152,12 @@ Public Class InputMidiTests
 
     <Fact>
     Public Sub TempoMapTakesOnlyTempoEventsAndForgetsAHintPastItsEnd()
-        Dim Import As New MidiFileImport
-        Dim wPath As String = MakeMidiFile()
-        Assert.True(Import.ImportFile(wPath), Import.ErrorString)
-        File.Delete(wPath)
+        Dim Import As MidiFileImport = ImportMidiFile()
         ' Time signatures between and after the two tempos make no region.
         Dim Events As New List(Of MidiEvent)(Import.Tempo)
         Events.Insert(1, New MidiEvent With {.EventType = MidiEvent.MidiEvent_Type.TimeSignature, .BeatN = 2})
         Events.Add(New MidiEvent With {.EventType = MidiEvent.MidiEvent_Type.TimeSignature, .BeatN = 6})
-        Dim Clock As New MidiClock(New Object) With {.TempoEvents = Events, .SampleRate = Rate}
-        Clock.SingleBPM_Mode = False
-        Clock.TempoChanged()
+        Dim Clock As MidiClock = TempoMapClock(Events)
         Assert.Equal(60.0, Clock.GetLastTempoBPM())
         Dim Hint As Integer = 0
         Assert.Equal(132300L, Clock.GetSample_From_BeatN(5.0, Hint))
@@ -168,13 +170,8 @@ Public Class InputMidiTests
 
     <Fact>
     Public Sub ChannelVelocityFactorCapsLoudNotesAt127InsteadOfWrapping()
-        Dim Import As New MidiFileImport
-        Dim wPath As String = MakeMidiFile()
-        Assert.True(Import.ImportFile(wPath), Import.ErrorString)
-        File.Delete(wPath)
-        Dim Clock As New MidiClock(New Object) With {.TempoEvents = Import.Tempo, .SampleRate = Rate}
-        Clock.SingleBPM_Mode = False
-        Clock.TempoChanged()
+        Dim Import As MidiFileImport = ImportMidiFile()
+        Dim Clock As MidiClock = TempoMapClock(Import.Tempo)
         Dim Channel As New MidiChannel With {.VelocityFactor = 1.5}
         Channel.Inputs.Add(New MidiEventsData(Import.Channels(0)) With {.MidiClock = Clock})
         Assert.True(Channel.Init(0, 512, Rate), Channel.ErrorString)
