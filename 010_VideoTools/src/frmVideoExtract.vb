@@ -189,12 +189,13 @@ Public Class frmVideoExtract
             With WavFormatHeader
                 .nChannels = Format.nChannels
                 ' Sources above 16 bits are stored as 32-bit float, matching the conversion in
-                ' BufferCB; all others are declared as 16-bit PCM.
+                ' BufferCB; all others are declared as PCM of the source's own width, as BufferCB
+                ' writes them unchanged.
                 If Format.wBitsPerSample > 16 Then
                     .wBitsPerSample = 32
                     .wCompFormatTag = WAVE_FORMAT_IEEE_FLOAT
                 Else
-                    .wBitsPerSample = 16
+                    .wBitsPerSample = Format.wBitsPerSample
                     .wCompFormatTag = WAVE_FORMAT_PCM
                 End If
                 ' For 16-bit stereo this gives 2 * 2 = 4 bytes per frame, and at 44100 Hz an
@@ -337,8 +338,8 @@ Public Class frmVideoExtract
                 Dim Retake As Boolean
                 Retake = False
 
-                ' Keeps the upper bound equal to BufferLen; the stride used below is therefore
-                ' BufferLen \ Height. For 320x240 RGB24, 230400 \ 240 gives 960.
+                ' Keeps the upper bound equal to BufferLen; without a BitmapStride the stride used
+                ' below is therefore BufferLen \ Height. For 320x240 RGB24, 230400 \ 240 gives 960.
                 If Buffer.GetUpperBound(0) <> BufferLen Then
                     ReDim Buffer(BufferLen)
                 End If
@@ -372,14 +373,16 @@ Public Class frmVideoExtract
                             Stride = Buffer.GetUpperBound(0) \ Height
                         End If
 
-                        Dim bmp As New Bitmap(Width, Height, Buffer.GetUpperBound(0) \ Height, BitmapFormat, handle.AddrOfPinnedObject())
+                        Dim bmp As New Bitmap(Width, Height, Stride, BitmapFormat, handle.AddrOfPinnedObject())
                         ' Without Flip the rows are treated as stored bottom-up and turned right
                         ' side up.
                         If Flip = False Then
                             bmp.RotateFlip(RotateFlipType.RotateNoneFlipY)
                         End If
-                        handle.Free()
+                        ' The bitmap reads Buffer itself, so the buffer stays pinned until the
+                        ' snapshot is saved.
                         SaveSnap(bmp, Tmp)
+                        handle.Free()
                     End If
                 End If
                 ValidData = True
@@ -439,7 +442,11 @@ Public Class frmVideoExtract
             SyncLock (Lock)
                 If ValidData = True Then
                     Dim handle As GCHandle = GCHandle.Alloc(Buffer, GCHandleType.Pinned)
-                    Dim bmp As New Bitmap(Width, Height, Buffer.GetUpperBound(0) \ Height, BitmapFormat, handle.AddrOfPinnedObject())
+                    ' The frame is copied out of Buffer, which BufferCB goes on overwriting once
+                    ' the lock is released.
+                    Dim Frame As New Bitmap(Width, Height, If(BitmapStride = 0, Buffer.GetUpperBound(0) \ Height, BitmapStride), BitmapFormat, handle.AddrOfPinnedObject())
+                    Dim bmp As New Bitmap(Frame)
+                    Frame.Dispose()
                     If Flip = False Then
                         bmp.RotateFlip(RotateFlipType.RotateNoneFlipY)
                     End If
@@ -952,7 +959,7 @@ Public Class frmVideoExtract
                 Else
                     .ExitCode = -2
                 End If
-                If vtPars.ExtractOptions.ExtractAudioOnly = False Then
+                If vtPars.ExtractOptions.ExtractAudioOnly = False AndAlso wVideoCallback IsNot Nothing Then
                     .TotalSnaps = wVideoCallback.LastShot
                 End If
             End With
@@ -1049,7 +1056,7 @@ Public Class frmVideoExtract
                 Else
                     .ExitCode = -2
                 End If
-                If vtPars.ExtractOptions.ExtractAudioOnly = False Then
+                If vtPars.ExtractOptions.ExtractAudioOnly = False AndAlso wVideoCallback IsNot Nothing Then
                     .TotalSnaps = wVideoCallback.LastShot
                 End If
             End With

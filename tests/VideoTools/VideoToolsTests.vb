@@ -110,6 +110,43 @@ Public Class VideoToolsTests
         Assert.Equal(-2, wPars.Result.ExitCode)
         Assert.False(File.Exists(wWave))
         Assert.Equal(2, wPars.Result.TotalSnaps)
+
+        ' A source that is no video: its error is shown, and the job still gets its result.
+        Dim wNoVideo As String = TempPath(".mp4")
+        File.WriteAllText(wNoVideo, "no video")
+        wPars = ExtractJob(wNoVideo, wFolder, wWave)
+        Using H As New MainWindowHarness, wForm As New frmVideoExtract
+            H.OnMessageBox("OK")
+            wForm.LoadParameters(wPars)
+            ' What the form's Shown does for a job started when loaded.
+            GetType(frmVideoExtract).GetMethod("btnStart_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wForm, {wForm, EventArgs.Empty})
+            Assert.Equal(0, H.Unanswered)
+        End Using
+        Assert.Equal(-2, wPars.Result.ExitCode)
+    End Sub
+
+    ''' <summary>
+    ''' The preview as the Media Foundation path feeds it (BGRA rows): a red frame, then half a
+    ''' second later a blue one into the same buffer.
+    ''' </summary>
+    <Fact>
+    Public Sub PreviewKeepsTheFrameItWasTakenFrom()
+        Dim wCallback As Object = Activator.CreateInstance(GetType(frmVideoExtract).GetNestedType("VideoCallbackClass", Reflection.BindingFlags.NonPublic), True)
+        wCallback.Width = 4 : wCallback.Height = 2 : wCallback.BitmapStride = 16 : wCallback.Flip = True
+        wCallback.BitmapFormat = Imaging.PixelFormat.Format32bppRgb
+        Dim wFrame(31) As Byte
+        Dim wHandle As Runtime.InteropServices.GCHandle = Runtime.InteropServices.GCHandle.Alloc(wFrame, Runtime.InteropServices.GCHandleType.Pinned)
+        Try
+            For i As Integer = 0 To 31 Step 4 : wFrame(i + 2) = 255 : wFrame(i + 3) = 255 : Next
+            wCallback.BufferCB(0.0, wHandle.AddrOfPinnedObject(), 32)
+            Using wPreview As Bitmap = wCallback.GetImage()
+                For i As Integer = 0 To 31 Step 4 : wFrame(i) = 255 : wFrame(i + 2) = 0 : Next
+                wCallback.BufferCB(0.5, wHandle.AddrOfPinnedObject(), 32)
+                Assert.Equal(Color.FromArgb(255, 255, 0, 0), wPreview.GetPixel(1, 1))
+            End Using
+        Finally
+            wHandle.Free()
+        End Try
     End Sub
 
     ''' <summary>What the mix form's start button does: Init, then WriteLoop.</summary>
