@@ -343,7 +343,7 @@ Loop1:
                     ' before the next rebuild. Static items in this menu must not have names
                     ' starting with "x".
                     mnu.Name = "xxxx" & i
-                    mnuParentChannelSelect.Items.Insert(i, mnu)
+                    mnuParentChannelSelect.Items.Insert(ChnNum - 1, mnu)
                     ChnNum += 1
                 End If
             End If

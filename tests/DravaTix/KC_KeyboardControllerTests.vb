@@ -102,6 +102,8 @@ Public Class KC_KeyboardControllerTests
         H_.Run(KC, "UpdateChannelSelectionMenu")
         Dim Menu = DirectCast(H_.GetField(KC, "mnuParentChannelSelect"), ContextMenuStrip)
         Dim Second = Menu.Items.OfType(Of ToolStripMenuItem)().First(Function(m) m.Text.EndsWith("(2)"))
+        ' The numbered channels come first, one after the other, above the menu's own items.
+        Assert.Same(Second, Menu.Items(1))
         Press(Keys.D2)
         Assert.Equal(CLng(Second.Tag), Selected())
         Assert.True(P.AudioChannel(Selected()).IsMusicChannel)
