@@ -197,14 +197,6 @@ Partial Public Class frmTrackEditor
     Dim MiddleButtonScroll As New MiddleButtonScrollClass
 
     Dim WithEvents VUMeterTimer As New System.Windows.Forms.Timer
-    ''' <summary>
-    ''' The previous left and right playback levels and the two recording levels below all start at
-    ''' -100, which is far below any audible level.
-    ''' </summary>
-    Dim prev_dBL As Double = -100
-    Dim prev_dBR As Double = -100
-    Dim prev_RECdBL As Double = -100
-    Dim prev_RECdBR As Double = -100
 
 
 

@@ -119,15 +119,15 @@ Partial Public Class frmTrackEditor
                         ' Rises show at once, while falls move halfway each tick. Example:
                         ' previous -10 dB and a new reading of -30 dB give -20 dB, then -25 dB on
                         ' the next tick.
-                        If dBL < prev_dBL Then
+                        If dBL < ChannelData.prev_dBL Then
                             'Questo effetto "caduta" funziona solo quando il grafico viene visualizzato alla velocità nominale (1 campione = 1 frame). Per per ora funziona.
-                            dBL = (prev_dBL + dBL) / 2 'Incrementa VELOCITA caduta meter solo se dBL è al minimo.. Così se c'è un suono sostenuto la decrementazione non viene incrementata.
+                            dBL = (ChannelData.prev_dBL + dBL) / 2 'Incrementa VELOCITA caduta meter solo se dBL è al minimo.. Così se c'è un suono sostenuto la decrementazione non viene incrementata.
                         End If
-                        If dBR < prev_dBR Then
-                            dBR = (prev_dBR + dBR) / 2
+                        If dBR < ChannelData.prev_dBR Then
+                            dBR = (ChannelData.prev_dBR + dBR) / 2
                         End If
-                        prev_dBL = dBL
-                        prev_dBR = dBR
+                        ChannelData.prev_dBL = dBL
+                        ChannelData.prev_dBR = dBR
                         .Clear_AverageLevel()
                     End With
                     ' -100 dB is the record-side value the meter gets when the channel is not
@@ -144,14 +144,14 @@ Partial Public Class frmTrackEditor
                         With wProject.AudioChannel(ChannelData.ID).AudioEngineChannel
                             dB_Rec_L = dB_Functions.Get_dB_from_Value(.REC_AverageLevel_Left)
                             dB_Rec_R = dB_Functions.Get_dB_from_Value(.REC_AverageLevel_Right)
-                            If dB_Rec_L < prev_RECdBL Then
-                                dB_Rec_L = (prev_RECdBL + dB_Rec_L) / 2
+                            If dB_Rec_L < ChannelData.prev_RECdBL Then
+                                dB_Rec_L = (ChannelData.prev_RECdBL + dB_Rec_L) / 2
                             End If
-                            If dB_Rec_R < prev_RECdBR Then
-                                dB_Rec_R = (prev_RECdBR + dB_Rec_R) / 2
+                            If dB_Rec_R < ChannelData.prev_RECdBR Then
+                                dB_Rec_R = (ChannelData.prev_RECdBR + dB_Rec_R) / 2
                             End If
-                            prev_RECdBL = dB_Rec_L
-                            prev_RECdBR = dB_Rec_R
+                            ChannelData.prev_RECdBL = dB_Rec_L
+                            ChannelData.prev_RECdBR = dB_Rec_R
                             .Clear_RecAverageLevel()
                         End With
                     End If

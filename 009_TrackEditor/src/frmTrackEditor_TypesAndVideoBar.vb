@@ -29,6 +29,15 @@ Partial Public Class frmTrackEditor
         Public MidiController As MidiChannelController
 
         ''' <summary>
+        ''' The previous left and right playback levels and the two recording levels of this
+        ''' channel's meter all start at -100, which is far below any audible level.
+        ''' </summary>
+        Public prev_dBL As Double = -100
+        Public prev_dBR As Double = -100
+        Public prev_RECdBL As Double = -100
+        Public prev_RECdBR As Double = -100
+
+        ''' <summary>
         ''' Only the controller that matches IsAudioChannel is created. AudioChannel or MidiChannel
         ''' must be assigned by the caller before ID is read.
         ''' </summary>

@@ -396,6 +396,34 @@ Public Class TrackEditorTests
         Assert.Equal(Order, P.ChannelsOrder.ToArray())
     End Sub
 
+    ''' <summary>
+    ''' The meters as the editor's timer sets them: the audio lane sounds at 0 dB and the music
+    ''' lane below it at -40 dB, first on playback, then on the record side of both channels armed.
+    ''' </summary>
+    <Fact>
+    Public Sub EachMeterShowsItsOwnChannelsLevel()
+        Const Hidden As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim Tick = Sub() GetType(frmTrackEditor).GetMethod("PlaybackTimer_Tick", Hidden).Invoke(Editor, {Editor, EventArgs.Empty})
+        Dim MusicMeter = Function() As Double
+                             Dim Data As Object = DirectCast(GetType(frmTrackEditor).GetField("Channels", Hidden).GetValue(Editor), IEnumerable).Cast(Of Object).Single(Function(d) CLng(d.ID) = MusicID)
+                             Dim Meter As Object = GetType(AudioChannelController).GetProperty("VUMeter", Hidden).GetValue(Data.AudioController)
+                             Return CDbl(GetType(GFVUMeter).GetField("wLeftDb", Hidden).GetValue(Meter))
+                         End Function
+        Dim Audio = P.AudioChannel(AudioID).AudioEngineChannel
+        Dim Music = P.AudioChannel(MusicID).AudioEngineChannel
+        Audio.AverageLevel_Left = 1 : Music.AverageLevel_Left = 0.01
+        Tick()
+        Assert.Equal(-40.0, MusicMeter(), 6)
+
+        ' Several channels are armed at once in the multiple-inputs mode.
+        P.Settings.MultipleInputs = True
+        GlobalSettings.Engine.DefaultInput = AE.ASIOInputs(0).DisplayName
+        P.AudioChannel(AudioID).Record = True : P.AudioChannel(MusicID).Record = True
+        Audio.REC_AverageLevel_Left = 1 : Music.REC_AverageLevel_Left = 0.01
+        Tick()
+        Assert.Equal(-40.0, MusicMeter(), 6)
+    End Sub
+
 #Region "The mouse, as WinForms raises it on the container"
     Private Sub Raise(ByVal Name As String, ByVal e As EventArgs)
         GetType(Control).GetMethod("On" & Name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Box, New Object() {e})
