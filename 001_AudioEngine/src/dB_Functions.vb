@@ -40,8 +40,9 @@ Public Class dB_Functions
         End If
     End Sub
     Public Shared Function Get_dB_from_Factor(ByVal Factor As Double) As Double
-        ' Zero returns MaxAttenuation_dB instead of the logarithm of zero.
-        If Factor = 0 Then Return MaxAttenuation_dB
+        ' Zero returns -MaxAttenuation_dB instead of the logarithm of zero, which is minus
+        ' infinity.
+        If Factor = 0 Then Return -MaxAttenuation_dB
         Return Math.Log(Factor, 2.0#) * 6
     End Function
     Public Shared Function Get_dB_from_Value(ByVal Value As Double) As Double
