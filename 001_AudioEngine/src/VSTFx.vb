@@ -514,6 +514,7 @@ Public Class VSTFx
         Else
             If Me.SingleMidiInput.RequestData(SampleNumber, RequestedSamples) <> MidiDataFlow_ParentClass.RequestDataResult.Valid Then _
                 Exit Sub
+            MidiEvents.AddRange(Me.SingleMidiInput.RawEvents)
         End If
 
         MidiEvents.Sort()
