@@ -585,6 +585,8 @@ Partial Public Class frmTrackEditor
             NewHScrollBarVal_Beats = 0
         End If
         Dim NewHScrollBarVal As Integer = CInt(NewHScrollBarVal_Beats)
+        ' A cursor put past the end of the scroll range stops the view at that end.
+        If NewHScrollBarVal > HScrollBar1.Maximum Then NewHScrollBarVal = Int(HScrollBar1.Maximum)
         If HScrollBar1.Enabled Then
             If HScrollBar1.Value <> NewHScrollBarVal Then
                 HScrollBar1.Value = NewHScrollBarVal 'Il refresh avverrà con l'evento valueChanged/t 

@@ -337,6 +337,12 @@ Public Class TrackEditorTests
         Scroll.Value = 7
         Assert.Equal(7, Lane(AudioID).ViewBeatPos, 3)
         Assert.Equal(Lane(AudioID).Rect.X + CInt(PPB), ClipCtrl(AudioID).Rect.X, 1)
+        ' Scrolled to the end, with the cursor put past it on the ruler, a zoom in stops the view
+        ' at the end of the scroll range.
+        Scroll.Value = Scroll.Maximum
+        P.Seek(Scroll.Maximum + 4)
+        Key(Keys.Add)
+        Assert.Equal(Int(Scroll.Maximum), Lane(AudioID).ViewBeatPos, 3)
     End Sub
 
     <Fact>
