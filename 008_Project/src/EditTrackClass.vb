@@ -64,6 +64,8 @@ Public Partial Class EditTrackClass
 
     Public Function AddNewMusicTrack() As Long
         Dim Ch As Long = AddNewAudioTrack()
+        ' -1 while recording, when no channel was made.
+        If Ch = -1 Then Return -1
         ' The name is computed before IsMusicChannel is set, so this track is not yet flagged as
         ' music. With two Input music tracks already present it becomes "Music 3". Setting the
         ' flag first could let the track count itself.

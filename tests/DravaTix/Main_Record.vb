@@ -24,6 +24,14 @@ Public Class Main_Record
             Assert.Equal("Undo recording 2", S.Part("btnUndo").Text)
             S.Click("btnUndo_Click")
             Assert.Equal(1, MainSession.Clips(Chn).Count)
+
+            ' A music channel asked for while recording is refused, and the take goes on.
+            S.Click("ibtnRecord_ButtonClick")
+            S.Click("mnuAddMusicChannel_Click")
+            MainWindowHarness.Pump(500)
+            S.Click("ibtnRecord_ButtonClick")
+            Assert.Equal(2, MainSession.Clips(Chn).Count)
+            Assert.Single(S.P.AudioChannels, Function(c) c.IsMusicChannel)
         End Using
     End Sub
 
