@@ -709,7 +709,7 @@ Retry:
         For Each wConnDT As DataFlow_ParentClass In AuxChannel.AudioEngineChannel.Inputs
             If TypeOf (wConnDT) Is InternalConnector Then
                 Conn = CType(wConnDT, InternalConnector)
-                If Conn.InputObj Is SrcChannel.AudioEngineChannel Then
+                If Conn.InputObj Is SrcChannel.AudioEngineChannel OrElse Conn.InputObj Is SrcChannel.AudioEngineChannel.Out_PreFader Then
                     ' The removal happens under the channel lock, the same lock
                     ' GetAuxiliarConnector holds when adding while the engine runs.
                     AuxChannel.AudioEngineChannel.LockChannel()
@@ -732,7 +732,7 @@ Retry:
         For Each wConnDT As DataFlow_ParentClass In AuxChannel.AudioEngineChannel.Inputs
             If TypeOf (wConnDT) Is InternalConnector Then
                 Dim Conn As InternalConnector = CType(wConnDT, InternalConnector)
-                If Conn.InputObj Is SrcChannel.AudioEngineChannel Then
+                If Conn.InputObj Is SrcChannel.AudioEngineChannel OrElse Conn.InputObj Is SrcChannel.AudioEngineChannel.Out_PreFader Then
                     Return CType(wConnDT, InternalConnector)
                 End If
             End If

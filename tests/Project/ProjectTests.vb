@@ -744,13 +744,19 @@ Public Class ProjectTests
         Dim Aux As AudioChannel = p.AudioChannel(AuxID)
         Dim A As AudioChannel = p.AudioChannels(0), B As AudioChannel = p.AudioChannels(1)
         ' Sends as the aux menu adds them: the send, then its connector on the aux channel.
-        For Each Chn In {A, B}
+        Dim C As AudioChannel = p.AudioChannel(p.Edit.Track.AddNewAudioTrack())
+        For Each Chn In {A, B, C}
             Chn.Sends.Add(New SendClass(p) With {.AuxID = AuxID})
             p.Audio.GetAuxiliarConnector(Chn, AuxID, True)
         Next
+        ' C's send is made pre-fader on its strip, then its level is set.
+        C.ChangeAuxSettings(AuxID, New BriteRel.iAudioChannelDefinitions.AuxDataClass With {.isPreFader = True})
+        C.ChangeAuxSettings(AuxID, New BriteRel.iAudioChannelDefinitions.AuxDataClass With {.isPreFader = True, .Level = -3})
         Assert.True(p.Edit.Track.RemoveChannel(A.ID))
         Assert.DoesNotContain(Aux.AudioEngineChannel.Inputs, Function(i) TypeOf i Is InternalConnector AndAlso CType(i, InternalConnector).InputObj Is A.AudioEngineChannel)
         Assert.Contains(Aux.AudioEngineChannel.Inputs, Function(i) TypeOf i Is InternalConnector AndAlso CType(i, InternalConnector).InputObj Is B.AudioEngineChannel)
+        Assert.True(p.Edit.Track.RemoveChannel(C.ID))
+        Assert.DoesNotContain(Aux.AudioEngineChannel.Inputs, Function(i) TypeOf i Is InternalConnector AndAlso CType(i, InternalConnector).InputObj Is C.AudioEngineChannel.Out_PreFader)
         Assert.True(p.Edit.Track.RemoveChannel(AuxID))
         Assert.Empty(B.Sends)
     End Sub
