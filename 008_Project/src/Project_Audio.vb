@@ -251,14 +251,15 @@ Retry:
 
             If ClickedItemSTR = "" Then Return -1
 
-            ' A ";" marks an instrument output pair, and only then is CurOutputChannel
-            ' changed. Mono, stereo and plain instrument tags are Longs stored as text and
-            ' parsed back whole.
+            ' A ";" marks an instrument output pair, which sets CurOutputChannel. Mono, stereo and
+            ' plain instrument tags are Longs stored as text and parsed back whole, and take the
+            ' first output pair.
             If ClickedItemSTR.Contains(";") Then
                 Dim Ar() As String = Split(ClickedItemSTR, ";")
                 CurOutputChannel = CInt(Ar(1))
                 Return CLng(Ar(0))
             Else
+                CurOutputChannel = 0
                 Return CLng(ClickedItemSTR)
             End If
         Else
