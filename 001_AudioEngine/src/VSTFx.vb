@@ -1036,6 +1036,8 @@ Public Class VSTFx
                 If Me.callProcessReplace Then
                     Me.processReplacing(Me.AEffectPTR, AudioInputs, AudioOutputs, RequestedSamples)
                 Else
+                    ' The accumulating call adds to what the outputs hold, which is the last block.
+                    Array.Clear(Me.Buffer, 0, Me.Buffer.Length)
                     Me.processAccumulate(Me.AEffectPTR, AudioInputs, AudioOutputs, RequestedSamples)
                 End If
                 If iHandle.IsAllocated Then iHandle.Free()
