@@ -408,12 +408,11 @@ Public Class TrackEditorTests
     ''' </summary>
     <Fact>
     Public Sub EachMeterShowsItsOwnChannelsLevel()
-        Const Hidden As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim Tick = Sub() GetType(frmTrackEditor).GetMethod("PlaybackTimer_Tick", Hidden).Invoke(Editor, {Editor, EventArgs.Empty})
+        ' The handler is called without pumping, so the editor's own timer takes no reading between.
+        Dim Tick = Sub() GetType(frmTrackEditor).GetMethod("PlaybackTimer_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Editor, {Editor, EventArgs.Empty})
         Dim MusicMeter = Function() As Double
-                             Dim Data As Object = DirectCast(GetType(frmTrackEditor).GetField("Channels", Hidden).GetValue(Editor), IEnumerable).Cast(Of Object).Single(Function(d) CLng(d.ID) = MusicID)
-                             Dim Meter As Object = GetType(AudioChannelController).GetProperty("VUMeter", Hidden).GetValue(Data.AudioController)
-                             Return CDbl(GetType(GFVUMeter).GetField("wLeftDb", Hidden).GetValue(Meter))
+                             Dim Data As Object = DirectCast(MainWindowHarness.GetField(Editor, "Channels"), IEnumerable).Cast(Of Object).Single(Function(d) CLng(d.ID) = MusicID)
+                             Return CDbl(MainWindowHarness.GetField(MainWindowHarness.GetField(Data.AudioController, "VUMeter"), "wLeftDb"))
                          End Function
         Dim Audio = P.AudioChannel(AudioID).AudioEngineChannel
         Dim Music = P.AudioChannel(MusicID).AudioEngineChannel

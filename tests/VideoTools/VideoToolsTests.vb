@@ -119,7 +119,7 @@ Public Class VideoToolsTests
             H.OnMessageBox("OK")
             wForm.LoadParameters(wPars)
             ' What the form's Shown does for a job started when loaded.
-            GetType(frmVideoExtract).GetMethod("btnStart_Click", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(wForm, {wForm, EventArgs.Empty})
+            MainWindowHarness.Run(wForm, "btnStart_Click", wForm, EventArgs.Empty)
             Assert.Equal(0, H.Unanswered)
         End Using
         Assert.Equal(-2, wPars.Result.ExitCode)
